@@ -1,0 +1,12 @@
+Namespace App
+
+Module AppPaths
+    ''' <summary>
+    ''' The log file is kept in the application's own directory.
+    ''' </summary>
+    Dim fg As String = My.Application.Info.DirectoryPath + "\VelriVan.log"
+    Dim fh As Boolean = False
+
+End Module
+
+End Namespace

@@ -1,0 +1,661 @@
+using System;
+using System.Collections.Generic;
+using Microsoft.VisualBasic;
+using System.IO;
+using System.Windows.Forms;
+using BriveLia;
+using System.Text;
+
+namespace BriveLia
+{
+    public partial class clsTin
+    {
+        public int wNodes(string outFileName, bool bType, bool bNoFlat, ref frmRun frmProg)//Save node shapefile
+        {
+            int dna = default, dcon = default;
+            bool boolFound;
+            bool boolVert;
+            BinaryWriter bw = new BinaryWriter(File.Open(outFileName, FileMode.Create));
+
+            int shpType;
+            int rkkk = 0;
+
+            shpType = 0;
+            bool goodProg = false;
+            int retVal;
+            double prec;
+            int num;
+            Exception ex;
+            try
+            {
+                if (frmProg != null) goodProg = true;
+                if (goodProg)
+                {
+                    tCommon.dz(ref _dnodes, ref dna, ref dcon);
+                    frmProg.initStep(ML_MA.messages.GetString("MA0038"), "", 0, dna, dcon);
+                    frmProg.Show();
+                    Application.DoEvents();
+                }
+                // This is computed from the vertex count but is not read anywhere below.
+                prec = Math.Floor(Math.Log10(checked(this._vList.Count - 4.0)));
+                for (num = 0; num <= checked(_vList.Count - 1); num++) //Var is vertex counter
+                {
+                    if (goodProg)
+                    {
+                        // Cancel and progress are checked every dcon written points, not every
+                        // dcon vertices visited. While rkkk does not change, the same test
+                        // repeats.
+                        if ((rkkk % dcon) == (0))
+                        {
+                            if ((frmProg.cancelPressed))
+                            {
+                                tCommon.logDel tmpddel = tCommon.ET_WriteLogEntry;
+                                var tmpa = ML_MA.messages.GetString("MA0248"); var tmpb = ML_MA.messages.GetString("MA0038"); var tmpc = false;
+                                bool calcexp = tmpddel(ref tmpa, ref tmpb, ref tmpc);
+                                // 1000001 means cancelled and 1000099 means an exception. Success
+                                // returns the negated point count, so callers can tell the three
+                                // cases apart by sign and value.
+                                retVal = 1000001;
+                                bw.Close();
+                                return retVal;
+                            }
+                            else
+                            {
+                                frmProg.updateProgress("", "", (rkkk));
+                            }
+                        }
+                    }
+                    // The first four vertices are skipped and never written; only indices from 4
+                    // up are tested.
+                    if (num > 3)
+                    {
+                        boolFound = false;
+                        boolVert = false;
+
+                        var he = this._vList[num].he;
+                        clsVertex pVert = null;
+                        clsHEdge testShed = he;
+                        bool firstHedge = true;
+                        bool boolMinCheck = true;
+                        if (this._vList[num].z != _zNAN)
+                        {
+                            // This walks the ring of half-edges around the vertex with
+                            // nextHE.twinHE until it comes back to the starting half-edge "he".
+                            // The loop depends on that ring closing, so every vertex it visits
+                            // needs a complete twin chain.
+                            do
+                            {
+                                // In min/max mode, boolMinCheck stays true only while no neighbour
+                                // is lower, and firstHedge stays true only while no neighbour is
+                                // higher. Neighbours with a z of _zNAN are ignored.
+                                if (bType)
+                                {
+                                    // Only edges that touch at least one kept triangle (inDA != 0)
+                                    // count as neighbours.
+                                    if ((testShed.triangle.inDA != 0 | testShed.twinHE.triangle.inDA != 0))
+                                    {
+                                        // Vertex indices stored in v2 are 1-based, so 1 is
+                                        // subtracted to index _vList.
+                                        pVert = this._vList[checked(testShed.twinHE.v2 - 1)];
+                                        // With bNoFlat set, a neighbour at equal height clears
+                                        // both flags, so a vertex on a flat patch is never
+                                        // reported as a minimum or maximum.
+                                        if ((bNoFlat))
+                                        {
+                                            if (pVert.z != _zNAN)
+                                            {
+                                                if ((this._vList[num].z > pVert.z))
+                                                {
+                                                    boolMinCheck = false;
+                                                }
+                                                else if ((this._vList[num].z < pVert.z))
+                                                {
+                                                    firstHedge = false;
+                                                }
+                                                else if ((this._vList[num].z == pVert.z))
+                                                {
+                                                    boolMinCheck = false;
+                                                    firstHedge = false;
+                                                }
+                                            }
+                                            // Once the vertex has both a lower and a higher
+                                            // neighbour it cannot be an extremum, so the walk
+                                            // stops early with boolVert false.
+                                            if ((!firstHedge & !boolMinCheck))
+                                            {
+                                                boolVert = false;
+                                                boolFound = true;
+                                            }
+                                        }
+                                        else
+                                        {
+                                            if (pVert.z != _zNAN)
+                                            {
+                                                if ((this._vList[num].z > pVert.z))
+                                                {
+                                                    boolMinCheck = false;
+                                                }
+                                                else if ((this._vList[num].z < pVert.z))
+                                                {
+                                                    firstHedge = false;
+                                                }
+                                            }
+                                            if ((!firstHedge & !boolMinCheck))
+                                            {
+                                                boolVert = false;
+                                                boolFound = true;
+                                            }
+                                        }
+                                    }
+                                    testShed = testShed.nextHE.twinHE;
+                                    if (ReferenceEquals(testShed, he))
+                                    {
+                                        // After a full turn, the vertex is kept if it was never
+                                        // exceeded on one side. For example, neighbours at 5, 7
+                                        // and 9 around a vertex at 4 leave boolMinCheck true, so
+                                        // the vertex is written as a minimum.
+                                        boolVert = (firstHedge | boolMinCheck);
+                                        boolFound = true;
+                                    }
+                                }
+                                else
+                                {
+                                    // Outside min/max mode, a vertex is written as soon as any
+                                    // triangle in its ring is kept, and shpType stays 0 for every
+                                    // record.
+                                    if ((testShed.triangle.inDA != 0))
+                                    {
+                                        boolVert = true;
+                                        boolFound = true;
+                                    }
+                                    else
+                                    {
+                                        testShed = testShed.nextHE.twinHE;
+                                    }
+                                    // If no kept triangle is found after a full turn, the walk
+                                    // stops without writing the vertex.
+                                    if (ReferenceEquals(testShed, he))
+                                    {
+                                        boolFound = true;
+                                    }
+                                }
+
+                            } while (!boolFound);
+                        }
+                        if ((boolVert))
+                        {
+                            if ((bType))
+                            {
+                                // A minimum takes priority. If every kept neighbour was at _zNAN,
+                                // both flags stay true and the vertex is written as type 1.
+                                if ((boolMinCheck))
+                                {
+                                    shpType = 1; //this is a minimum vertex
+                                }
+                                else if ((firstHedge))
+                                {
+                                    shpType = 2; //this is a maximum vertex
+                                }
+                            }
+                            // Each record is an int type followed by the x, y and z doubles. The
+                            // reader has to use the same layout and order.
+                            bw.Write(shpType);
+                            bw.Write(_vList[num].x);
+                            bw.Write(_vList[num].y);
+                            bw.Write(_vList[num].z);
+                            rkkk = checked(rkkk + 1);
+                        }
+                    }
+                }
+                if (goodProg)
+                    frmProg.Hide();
+                bw.Close();
+                // The point count is negated, so 0 means nothing was written and any negative
+                // value means success.
+                retVal = checked(0 - rkkk);
+            }
+            catch (Exception ex7)
+            {
+                ex = ex7;
+                tCommon.logDel tmpbdel = tCommon.ET_WriteLogEntry;
+                var tmpfal = ML_MA.messages.GetString("MA0099") + ex.Message + (tCommon.ET_GetVerString());
+                var tmptit = ML_MA.messages.GetString("MA0038"); var tmpfalse = false;
+                bool calcvert = tmpbdel(ref tmpfal, ref tmptit, ref tmpfalse);
+                retVal = 1000099;
+                Information.Err().Clear();
+            }
+            return retVal;
+        }//end wNodes
+
+        /// <summary>
+        /// Writes every edge of kept triangles once, filtered by edge type. The result is negative
+        /// on success and 1000099 on failure.
+        /// </summary>
+        public int wEdges(string outFileName, string sOption, ref frmRun frmProg)//Save on gx and gy to save shapefile
+        {
+            int iOption = default;
+            bool percentThere;
+            BinaryWriter bw = new BinaryWriter(File.Open(outFileName, FileMode.Create));
+            bool goodProg;
+            clsHEdge he;
+            clsTriangle tri;
+            int cnt = 0;
+            goodProg = false;
+            percentThere = false;
+            int retVal;
+            double sang;
+            int ik;
+            Exception ex;
+            try
+            {
+                if (frmProg != null)
+                    goodProg = true;
+                if (goodProg)
+                {
+                    frmProg.initStep(ML_MA.messages.GetString("MA0034"), ML_MA.messages.GetString("MA0039"), 1, 2, 1);
+                    frmProg.Show();
+                    
+                    Application.DoEvents();
+                }
+                sang = Math.Floor(Math.Log10(checked(_tList.Count - 4.0)));
+                    // If sOption matches none of the three keys, iOption stays 0. In that case
+                    // only edges whose edgeType is 0 pass the filter below.
+                    if (Strings.StrComp(sOption, ML_MA.loglevel.GetString("LS"), CompareMethod.Binary) == 0)
+                        iOption = 0; //gL string for SMOOTHEDGES
+                    else if (Strings.StrComp(sOption, ML_MA.loglevel.GetString("LE"), CompareMethod.Binary) == 0)
+                        iOption = 1; //gL string for ELEVATIONIZEDEDGES 
+                    else if (Strings.StrComp(sOption, ML_MA.loglevel.GetString("LET"), CompareMethod.Binary) == 0)
+                        iOption = 2; //gL string for ELEVATIONIZEDTRIANGLES
+
+                    int val_ik = _tList.Count-1;
+                    for (ik = 0; ik <= val_ik; ik++)
+                    {
+                        tri = _tList[ik];
+                        percentThere = false;
+                        if ((tri.inDA != 0))
+                        {
+                            he = tri.he;
+                            // The "LS" option writes every edge regardless of edgeType. The other
+                            // options write only edges whose edgeType equals iOption.
+                            bool or = (Strings.StrComp(sOption, ML_MA.loglevel.GetString("LS"), CompareMethod.Binary) == 0 || he.edgeType == iOption);
+                            // index 0 marks an edge not yet written. Both half-edges are set to -1
+                            // afterwards, so an edge shared by two kept triangles is written only
+                            // once. These marks stay on the mesh after the call, so a second call
+                            // over the same mesh writes only edges still marked 0.
+                            bool and = (he.index == 0 & or);
+                            if (and)
+                            {
+                                // Each record is the option as an int, then the start vertex (the
+                                // twin's v2) and the end vertex (he.v2) as x, y and z doubles.
+                                bw.Write(iOption);
+                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].x));
+                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].y));
+                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].z));
+                                bw.Write((_vList[checked((he.v2 - 1))].x));
+                                bw.Write((_vList[checked((he.v2 - 1))].y));
+                                bw.Write((_vList[checked((he.v2 - 1))].z));
+                                he.index = -1;
+                                he.twinHE.index = -1;
+                                cnt = checked(cnt + 1);
+                            }
+                            // The three blocks cover the three half-edges of the triangle in
+                            // nextHE order.
+                            he = he.nextHE;
+                            bool or1 = (Strings.StrComp(sOption, ML_MA.loglevel.GetString("LS"), CompareMethod.Binary) == 0 || he.edgeType == iOption);
+                            bool and1 = (he.index == 0 & or1);
+                            if (and1)
+                            {
+                                bw.Write(iOption);
+                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].x));
+                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].y));
+                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].z));
+                                bw.Write((_vList[checked((he.v2 - 1))].x));
+                                bw.Write((_vList[checked((he.v2 - 1))].y));
+                                bw.Write((_vList[checked((he.v2 - 1))].z));
+                                he.index = -1;
+                                he.twinHE.index = -1;
+                                cnt = checked(cnt + 1);
+                            }
+                            he = he.nextHE;
+                            bool or2 = (Strings.StrComp(sOption, ML_MA.loglevel.GetString("LS"), CompareMethod.Binary) == 0 || he.edgeType == iOption);
+                            bool and2 = (he.index == 0 & or2);
+                            if (and2)
+                            {
+                                bw.Write(iOption);
+                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].x));
+                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].y));
+                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].z));
+                                bw.Write((_vList[checked((he.v2 - 1))].x));
+                                bw.Write((_vList[checked((he.v2 - 1))].y));
+                                bw.Write((_vList[checked((he.v2 - 1))].z));
+                                he.index = -1;
+                                he.twinHE.index = -1;
+
+                                cnt = checked(cnt + 1);
+                            }
+                        }
+                    }
+                if (goodProg)
+                    frmProg.Hide();
+                bw.Close();
+                retVal = checked(0 - cnt);
+            }
+            catch (Exception ex7)
+            {
+                ex = ex7;
+                tCommon.logDel tmpdel = tCommon.ET_WriteLogEntry;
+                var tmpmsg2 = ML_MA.messages.GetString("MA0099") + ex.Message + (tCommon.ET_GetVerString());
+                var tmpcap2 = ML_MA.messages.GetString("MA0039"); var tmpstart2 = false;
+                bool cbastard = tmpdel(ref tmpmsg2, ref tmpcap2, ref tmpstart2);
+                retVal = 1000099;
+                Information.Err().Clear();
+            }
+            return retVal;
+        }
+
+        //Dummy point concave hull
+        public int wConcaveHull(double dDist,string outFileName, ref frmRun frmProg)//Save on gx and gy to save shapefile
+        {
+            bool percentThere;
+            List<clsHEdge> boundaryHEdgeList = new List<clsHEdge>();
+            int cnt;
+            List<clsEdge> edgeSortStack = new List<clsEdge>();
+
+            cnt = 0;
+            percentThere = false;
+            int retVal;
+            int nextIndex, hes;
+            bool firstHedge, boolMinCheck, foundNext;
+            double dis;
+            int ijj, ijk, ijl;
+            clsHEdge he;
+            clsVertex v;
+            clsHEdge nextHedge;
+            clsEdge tempEdge;
+            bool added;
+            bool boolInserted;
+            clsHEdge nextHedge1, nextHedge2;
+            int index;
+            clsHEdge nextHedge3;
+            clsEdge tempfEdgeSortStack;
+            bool boolQueue;
+            Exception ex;
+            int val;
+            string tmpmsg;
+            string tmpcap;
+            bool tmpstart;
+            try
+            {
+
+                if (frmProg != null)
+                    percentThere = true;
+                if (percentThere)
+                {
+                    frmProg.initStep(ML_MA.messages.GetString("MA0040"), ML_MA.messages.GetString("MA0039"), 1, 3, 1);
+                    frmProg.Show();
+                    Application.DoEvents();
+                }
+
+                // The search starts from the vertex at index 1 and turns around it until a
+                // half-edge with no twin is reached.
+                v = _vList[1];
+                he = v.he;
+                
+                while (he.twinHE != null)
+                {
+                    he = he.twinHE.nextHE.nextHE;
+                }
+                he = he.nextHE; //move to boundary hedge
+                hes = he.v2;
+                // A boundary half-edge lies in an outside triangle (inDA 0) and has a twin inside
+                // a kept triangle (inDA > 0). hes remembers the v2 of the starting edge, which
+                // marks where the loop closes.
+                foundNext = (((he.triangle.inDA == 0) && (he.twinHE.triangle.inDA > 0)));
+                while (!foundNext)
+                {
+                    he = he.twinHE.nextHE.nextHE;
+                    foundNext = (((he.triangle.inDA == 0) && (he.twinHE.triangle.inDA > 0)));
+                } // first boundary hedge found
+                //Edges
+                dis = calculateLength(ref he);
+                // Only edges longer than dDist are queued. Those are the candidates for cutting
+                // inward. The queued edge is the twin, which lies in the kept triangle.
+                if ((dis > dDist))
+                {
+                    tempEdge = new clsEdge(he.twinHE);
+                    tempEdge.edgeLength = dis;
+                    edgeSortStack.Add(tempEdge); //add first edge
+                }
+                firstHedge = false;
+                nextHedge3 = he.twinHE;
+                // This walks the boundary by turning around each end vertex until the next
+                // outside/inside half-edge is found. It stops when the walk returns to vertex hes.
+                while (!firstHedge)
+                {
+                    do
+                    {
+                        nextHedge3 = nextHedge3.twinHE.nextHE.nextHE;
+                    } while (!((nextHedge3.triangle.inDA == 0) && (nextHedge3.twinHE.triangle.inDA > 0)));
+                    
+                    if ((nextHedge3.v2 == hes)) { firstHedge = true; break; }
+                    dis = calculateLength(ref nextHedge3);
+                    if ((dis > dDist))
+                    {
+                            tempfEdgeSortStack = new clsEdge(nextHedge3.twinHE);
+                            tempfEdgeSortStack.edgeLength = dis;
+                        added = false;
+                        val = checked(edgeSortStack.Count - 1);
+                        // The list is kept in descending order of length. A new edge goes before
+                        // the first shorter one, so edges of equal length keep the order they
+                        // arrived in. For example, inserting 7 into [9, 7, 3] gives [9, 7, 7, 3].
+                        for (ijj = 0; ijj <= val; ijj++)
+                        {
+                            if (((tempfEdgeSortStack.edgeLength) > edgeSortStack[ijj].edgeLength))
+                            {
+                                edgeSortStack.Insert(ijj, tempfEdgeSortStack);
+                                added = true;
+                                break;
+                            }
+                        }
+                        if ((added == false))
+                        {
+                            edgeSortStack.Add(tempfEdgeSortStack);
+                        }
+                    }
+                    nextHedge3 = nextHedge3.twinHE;
+                }
+
+                // Cancel is checked only between the phases, not inside the loops.
+                if ((percentThere))
+                {
+                    if ((frmProg.cancelPressed))
+                    {
+                        tCommon.logDel tmpdel = tCommon.ET_WriteLogEntry;
+                        tmpmsg = ML_MA.messages.GetString("MA0248"); tmpcap = ML_MA.messages.GetString("MA0040"); tmpstart = false;
+                        bool cbastard = tmpdel(ref tmpmsg, ref tmpcap, ref tmpstart);
+                        retVal = 1000001;
+                        return retVal;
+                    }
+                    else
+                    {
+                        frmProg.updateProgress(ML_MA.messages.GetString("MA0179"), "", 2);
+                    }
+                }
+                // The longest queued edge is processed first. Its triangle is removed from the
+                // hull only if the vertex opposite the edge is still interior.
+                while ((edgeSortStack.Count > 0))
+                { //Starts with biggest hedge edge > tolerance
+                    nextHedge = edgeSortStack[0].hEdge;
+                    index = nextHedge.nextHE.v2;
+                    nextHedge1 = nextHedge.nextHE; //check vertex status of hedge
+
+                    boolMinCheck = false;
+                    boolQueue = false;
+                    // If any triangle around the opposite vertex is already outside, that vertex
+                    // already sits on the boundary. Removing this triangle would pinch the outline
+                    // there, so the edge is dropped instead.
+                    if (nextHedge1.triangle.inDA <= 0)
+                    {
+                        boolMinCheck = true;
+                        boolQueue = true;
+                    }
+                    while (!boolQueue)
+                    {
+                        nextHedge1 = nextHedge1.twinHE.nextHE.nextHE;
+                        if ((ReferenceEquals(nextHedge1, nextHedge.nextHE)))
+                        {
+                            boolQueue = true;
+                        }
+                        else if (nextHedge1.triangle.inDA <= 0)
+                        {
+                            boolMinCheck = true;
+                            boolQueue = true;
+                        }
+                    }
+                    if ((boolMinCheck == true))
+                    {
+                        edgeSortStack.RemoveAt(0);
+                    }
+                    else //It is a valid hedge and a outline edge...
+                    {
+                        edgeSortStack.RemoveAt(0);
+                        // Marking the triangle as outside moves the boundary inward onto its two
+                        // other edges.
+                        nextHedge.triangle.inDA = 0; //Used de to arrange polygon points
+                        // The two newly exposed edges are queued as twins, so each queued
+                        // half-edge lies in a kept triangle, as the test above expects.
+                        nextHedge1 = nextHedge.nextHE.twinHE; //New edge replaces v of the deleted hedge => c
+                        dis = calculateLength(ref nextHedge1);
+                        if ((dis > dDist))
+                        {
+                            tempEdge = new clsEdge(nextHedge1);
+                            tempEdge.edgeLength = dis;
+                            added = false;
+                            val = checked(edgeSortStack.Count - 1);
+                            for (ijk = 0; ijk <= val; ijk++)
+                            {
+                                if (((tempEdge.edgeLength) > edgeSortStack[ijk].edgeLength))
+                                {
+                                    edgeSortStack.Insert(ijk, tempEdge);
+                                    added = true;
+                                    break;
+                                }
+                            }
+                            if ((added == false))
+                            {
+                                edgeSortStack.Add(tempEdge);
+                            }
+                        }
+                        nextHedge2 = nextHedge.nextHE.nextHE.twinHE; //new edge replaces v of the current hedge ->b
+                        dis = calculateLength(ref nextHedge2);
+                        if ((dis > dDist))
+                        {
+                            tempEdge = new clsEdge(nextHedge2);
+                            tempEdge.edgeLength = dis;
+                            boolInserted = false;
+                            val = checked(edgeSortStack.Count - 1);
+                            for (ijl = 0; ijl <= val; ijl++)
+                            {
+                                if (((tempEdge.edgeLength) > edgeSortStack[ijl].edgeLength))
+                                {
+                                    edgeSortStack.Insert(ijl, tempEdge);
+                                    boolInserted = true;
+                                    break;
+                                }
+                            }
+                            if ((boolInserted == false))
+                            {
+                                edgeSortStack.Add(tempEdge);
+                            }
+                        }
+                    }
+                }//end while
+                if ((percentThere))
+                {
+                    if ((frmProg.cancelPressed))
+                    {
+                        tCommon.logDel tmpdel = tCommon.ET_WriteLogEntry;
+                        tmpcap = ML_MA.messages.GetString("MA0040");
+                        tmpmsg = ML_MA.messages.GetString("MA0248");
+                        tmpstart = false;
+                        bool cbastard = tmpdel(ref tmpmsg, ref tmpcap, ref tmpstart);
+                        retVal = 1000001;
+                        return retVal;
+                    }
+                    else
+                    {
+                        frmProg.updateProgress(ML_MA.messages.GetString("MA0180"), "", 3);
+                    }
+                }
+                //Now arrange edges to polygon points
+                v = _vList[checked((hes - 1))]; //New start point
+                he = v.he;
+                // If the vertex's own half-edge is not a boundary edge, the search turns around
+                // the vertex until it reaches one.
+                if (!(he.triangle.inDA == 0 && he.twinHE.triangle.inDA > 0))
+                {
+                    do
+                    {
+                        he = he.twinHE.nextHE.nextHE;
+                    } while (!(he.triangle.inDA == 0 && he.twinHE.triangle.inDA > 0));
+                }
+                // first boundary hedge found
+                boundaryHEdgeList.Add(he);
+                nextHedge3 = he.twinHE;
+                firstHedge = false;
+                // This collects the ordered boundary half-edges, one polygon vertex (its v2) per
+                // edge, until the walk returns to hes.
+                while (!firstHedge)
+                {
+                    do
+                    {
+                        nextHedge3 = nextHedge3.twinHE.nextHE.nextHE;
+                    } while (!(nextHedge3.triangle.inDA == 0 && nextHedge3.twinHE.triangle.inDA > 0));
+
+                    nextIndex = nextHedge3.v2;
+                    if ((nextIndex == hes))
+                    {
+                        firstHedge = true; break;
+                    }
+                    boundaryHEdgeList.Add(nextHedge3);
+                    nextHedge3 = nextHedge3.twinHE;
+                }
+
+                //SOrt out edges into polygon
+                BinaryWriter bw111 = new BinaryWriter(File.Open(outFileName, FileMode.Create));
+
+                // The header count is the number of points plus 2, to cover the four trailing
+                // _dZero doubles written after the coordinates.
+                bw111.Write(checked((boundaryHEdgeList.Count + 2)));
+                var val2 = checked((boundaryHEdgeList.Count - 1));
+                for (ijj = 0; ijj <= val2; ijj++)
+                {
+                    // Only x and y are written for each point. z is not stored in the hull file.
+                    bw111.Write((_vList[checked((boundaryHEdgeList[ijj].v2 - 1))].x));
+                    bw111.Write((_vList[checked((boundaryHEdgeList[ijj].v2 - 1))].y));
+                }
+                bw111.Write((this._dZero));
+                bw111.Write((this._dZero));
+                bw111.Write((this._dZero));
+                bw111.Write((this._dZero));
+                // A single polygon is produced, so the result is -1 on success.
+                cnt = checked(cnt + 1); //return polyline cnt
+                bw111.Close();
+                if ((percentThere))
+                    frmProg.Hide();
+                retVal = checked(0 - cnt);
+            }
+            catch (Exception ex4)
+            {
+                ex = ex4;
+                tCommon.logDel tmpddel = tCommon.ET_WriteLogEntry;
+                var tmpmsg2 = ML_MA.messages.GetString("MA0099") + ex.Message + (tCommon.ET_GetVerString());
+                var tmpcap2 = ML_MA.messages.GetString("MA0040"); var tmpstart2 = false;
+                bool creset = tmpddel(ref tmpmsg2, ref tmpcap2, ref tmpstart2);
+                retVal = 1000099;
+                Information.Err().Clear();
+            }
+            return retVal;
+        }
+    }
+}
