@@ -37,6 +37,15 @@ Module TempPathHelpers
             ET_GetTrueWinTemp = ""
         End Try
     End Function
+
+    ''' <summary>
+    ''' Reads one of the plug-in's stored settings by name; "" when it is absent.
+    ''' </summary>
+    Public Function GetReg(ByVal valueName As String) As String
+        Return CStr(My.Computer.Registry.GetValue(RegistryKey, valueName, ""))
+    End Function
+
+    Public Const RegistryKey As String = "HKEY_CURRENT_USER\Software\VelriVan"
 End Module
 
 End Namespace
