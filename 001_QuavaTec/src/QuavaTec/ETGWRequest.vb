@@ -124,7 +124,7 @@ Public NotInheritable Class ETGWRequest
                 Dim formHeight As Integer = fET.Height
                 ' Left and Top are applied only when a position is returned. Otherwise the form
                 ' keeps its default placement.
-                If ErrorReporter.GetDialogPosition(left, top, formWidth, formHeight) Then
+                If ErrorReporter.CalculateCenterForm(left, top, formWidth, formHeight) Then
                     fET.Left = left
                     fET.Top = top
                 End If

@@ -96,7 +96,7 @@ Public NotInheritable Class ETGWSettings
             Dim formHeight As Integer = fET.Height
             ' Left and Top change only when a position is returned. Otherwise the default
             ' placement stays.
-            If ErrorReporter.GetDialogPosition(left, top, formWidth, formHeight) Then
+            If ErrorReporter.CalculateCenterForm(left, top, formWidth, formHeight) Then
                 fET.Left = left
                 fET.Top = top
             End If

@@ -95,7 +95,7 @@ Public NotInheritable Class ETGWViewlog
         Dim formHeight As Integer = fET.Height
         If Not fET Is Nothing And Not (fET.IsDisposed) Then
             ' The position is applied only on True. Otherwise the form keeps its default location.
-            If ErrorReporter.GetDialogPosition(left, top, formWidth, formHeight) Then
+            If ErrorReporter.CalculateCenterForm(left, top, formWidth, formHeight) Then
                 fET.Left = left
                 fET.Top = top
             End If
