@@ -62,14 +62,14 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Interface IFeatureLayer
         Inherits ILayer
-        Property FeatureClass() As Object
+        Property FeatureClass() As ESRI.ArcGIS.Geodatabase.IFeatureClass
     End Interface
 
     Public Class FeatureLayer
         Implements IFeatureLayer
         Public Property Name() As String Implements ILayer.Name
         Public Property Visible() As Boolean = True Implements ILayer.Visible
-        Public Property FeatureClass() As Object Implements IFeatureLayer.FeatureClass
+        Public Property FeatureClass() As ESRI.ArcGIS.Geodatabase.IFeatureClass Implements IFeatureLayer.FeatureClass
 
         Public ReadOnly Property Valid() As Boolean Implements ILayer.Valid
             Get
