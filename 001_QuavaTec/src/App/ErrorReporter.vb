@@ -1,7 +1,7 @@
 Namespace App
 
 ''' <summary>Error and notice helpers shared by the commands, tools and wizards.</summary>
-Public Module ErrorReporter
+Partial Public Module ErrorReporter
     Public LastError As String = ""
 
     ''' <summary>The Validate prologue: clears the errors of earlier runs.</summary>

@@ -372,7 +372,7 @@ Namespace QuavaTec
                                 clayerdef.projectionType = g_oMsg.getMessage("shapeExportToShape13")
                             Else
                                 'need the transformation
-                                If Not ErrorReporter.CheckSameSpatialReference(pSpatialRef, m_WGS84CS) Then
+                                If Not ErrorReporter.AreSpatialReferencesEqual(pSpatialRef, m_WGS84CS) Then
                                     clayerdef.transParam = ErrorReporter.ReturnTransParam(pSpatialRef, m_WGS84CS, iTransDirection)
                                     clayerdef.projectionType = g_oMsg.getMessage("shapeExportToShape14")
                                     clayerdef.transDirection = iTransDirection

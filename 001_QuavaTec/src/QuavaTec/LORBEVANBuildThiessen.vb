@@ -192,16 +192,16 @@ Namespace QuavaTec
                             If m_GPUtilities.Exists(m_GPValue) Then
                                 vPointInputLayer = m_GPValue.GetAsText
                                 If vPointInputLayer.Contains("|") = True Then
-                                    vPointInputLayer = TextNormalizer.Normalize(vPointInputLayer)
+                                    vPointInputLayer = TextNormalizer.FromLayerObjectToStringPath(vPointInputLayer)
                                 End If
                             End If
                         ElseIf i = 1 Then
                             vOutputPolygons = m_GPValue.GetAsText
                             If vOutputPolygons.Contains("|") = True Then
-                                vOutputPolygons = TextNormalizer.Normalize(vOutputPolygons)
+                                vOutputPolygons = TextNormalizer.FromLayerObjectToStringPath(vOutputPolygons)
                             End If
 
-                            vGPBoolStatus = FieldHelper.GetOutputStatus(vOutputPolygons)
+                            vGPBoolStatus = FieldHelper.ValidateOutputFilePaths(vOutputPolygons)
 
                             ' The output schema is built only when GetOutputStatus returns a
                             ' non-empty string; otherwise the output value is left as the user

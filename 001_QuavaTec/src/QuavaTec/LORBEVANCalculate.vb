@@ -34,13 +34,13 @@ Public Class LORBEVANCalculate
 
     Private ReadOnly Property DisplayName As String Implements IGPFunction.DisplayName
         Get
-            Return StringTable.acg(9167)
+            Return StringTable.GetString(9167)
         End Get
     End Property
 
     Private ReadOnly Property IGPFunction_FullName As IName Implements IGPFunction.FullName
         Get
-            Return CType(NameFactory.cy(2), IName)
+            Return CType(NameFactory.CreateFunctionName(2), IName)
         End Get
     End Property
 
@@ -52,19 +52,19 @@ Public Class LORBEVANCalculate
 
     Private ReadOnly Property IGPFunction_HelpFile As String Implements IGPFunction.HelpFile
         Get
-            Return My.Application.Info.DirectoryPath & StringTable.acg(112642)
+            Return My.Application.Info.DirectoryPath & StringTable.GetString(112642)
         End Get
     End Property
 
     Private ReadOnly Property IGPFunction_MetadataFile As String Implements IGPFunction.MetadataFile
         Get
-            Return StringTable.acg(148780)
+            Return StringTable.GetString(148780)
         End Get
     End Property
 
     Private ReadOnly Property IGPFunction_Name As String Implements IGPFunction.Name
         Get
-            Return StringTable.acg(2109)
+            Return StringTable.GetString(2109)
         End Get
     End Property
 
@@ -104,8 +104,8 @@ Public Class LORBEVANCalculate
                 in_fc.Domain = wsFCDomain
                 in_fc.Value = New GPFeatureLayerClass
                 in_fc.Direction = esriGPParameterDirection.esriGPParameterDirectionInput
-                in_fc.DisplayName = StringTable.acg(138887)
-                in_fc.Name = StringTable.acg(138914)
+                in_fc.DisplayName = StringTable.GetString(138887)
+                in_fc.Name = StringTable.GetString(138914)
                 in_fc.Enabled = True
                 in_fc.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
                 params.Add(in_fc)
@@ -114,29 +114,29 @@ Public Class LORBEVANCalculate
                 in_fc.DataType = New GPStringTypeClass
                 in_fc.Value = New GPString
                 in_fc.Direction = esriGPParameterDirection.esriGPParameterDirectionInput
-                in_fc.DisplayName = StringTable.acg(148817)
+                in_fc.DisplayName = StringTable.GetString(148817)
                 in_fc.Enabled = True
-                in_fc.Name = StringTable.acg(148846)
+                in_fc.Name = StringTable.GetString(148846)
                 in_fc.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
                 ' Links this parameter to the input layer parameter by name. The string must stay
                 ' equal to the Name set on the first parameter.
-                in_fc.AddDependency(StringTable.acg(138914))
+                in_fc.AddDependency(StringTable.GetString(138914))
 
                 Dim wsCVDomain As IGPCodedValueDomain
                 wsCVDomain = New GPCodedValueDomainClass
                 ' Each entry uses the same string as both code and display name, so GetAsText
                 ' later returns exactly the key that Validate compares against. Ten keywords are
                 ' offered, but each shape type accepts only a subset of them.
-                wsCVDomain.AddStringCode(StringTable.acg(68985), StringTable.acg(68985))
-                wsCVDomain.AddStringCode(StringTable.acg(68940), StringTable.acg(68940))
-                wsCVDomain.AddStringCode(StringTable.acg(68914), StringTable.acg(68914))
-                wsCVDomain.AddStringCode(StringTable.acg(68929), StringTable.acg(68929))
-                wsCVDomain.AddStringCode(StringTable.acg(68897), StringTable.acg(68897))
-                wsCVDomain.AddStringCode(StringTable.acg(68953), StringTable.acg(68953))
-                wsCVDomain.AddStringCode(StringTable.acg(68970), StringTable.acg(68970))
-                wsCVDomain.AddStringCode(StringTable.acg(68686), StringTable.acg(68686))
-                wsCVDomain.AddStringCode(StringTable.acg(63510), StringTable.acg(63510))
-                wsCVDomain.AddStringCode(StringTable.acg(68815), StringTable.acg(68815))
+                wsCVDomain.AddStringCode(StringTable.GetString(68985), StringTable.GetString(68985))
+                wsCVDomain.AddStringCode(StringTable.GetString(68940), StringTable.GetString(68940))
+                wsCVDomain.AddStringCode(StringTable.GetString(68914), StringTable.GetString(68914))
+                wsCVDomain.AddStringCode(StringTable.GetString(68929), StringTable.GetString(68929))
+                wsCVDomain.AddStringCode(StringTable.GetString(68897), StringTable.GetString(68897))
+                wsCVDomain.AddStringCode(StringTable.GetString(68953), StringTable.GetString(68953))
+                wsCVDomain.AddStringCode(StringTable.GetString(68970), StringTable.GetString(68970))
+                wsCVDomain.AddStringCode(StringTable.GetString(68686), StringTable.GetString(68686))
+                wsCVDomain.AddStringCode(StringTable.GetString(63510), StringTable.GetString(63510))
+                wsCVDomain.AddStringCode(StringTable.GetString(68815), StringTable.GetString(68815))
                 in_fc.Domain = wsCVDomain
                 params.Add(in_fc)
 
@@ -146,9 +146,9 @@ Public Class LORBEVANCalculate
                 in_fc.DataType = New DEFeatureClassType
                 in_fc.Value = New DEFeatureClassClass
                 in_fc.Direction = esriGPParameterDirection.esriGPParameterDirectionOutput
-                in_fc.DisplayName = StringTable.acg(138941)
+                in_fc.DisplayName = StringTable.GetString(138941)
                 in_fc.Enabled = True
-                in_fc.Name = StringTable.acg(138982)
+                in_fc.Name = StringTable.GetString(138982)
                 in_fc.ParameterType = esriGPParameterType.esriGPParameterTypeDerived
                 params.Add(in_fc)
 
@@ -170,7 +170,7 @@ Public Class LORBEVANCalculate
         Dim msgs As IGPMessages = New GPMessagesClass
         Dim condworkspace As IFeatureClass = Nothing
         Try
-            ErrorReporter.ex()
+            ErrorReporter.ClearErrors()
             Dim ica, cin As IGPParameter
             Dim sela As String
             Dim icat As IGPMessage
@@ -207,27 +207,27 @@ Public Class LORBEVANCalculate
                         ' message.
                         If CType(m_cGP, IGPUtilities3).Exists(input_fc_input) Then
                             sela = input_fc_input.GetAsText()
-                            If sela.Contains(StringTable.acg(51533)) Then
-                                sela = TextNormalizer.ant(sela)
+                            If sela.Contains(StringTable.GetString(51533)) Then
+                                sela = TextNormalizer.FromLayerObjectToStringPath(sela)
                             End If
                             CType(m_cGP, IGPUtilities3).DecodeFeatureLayer(input_fc_input, condworkspace, Nothing)
                             ' Any shape type other than these three leaves intemp unchanged.
                             If condworkspace.ShapeType = esriGeometryType.esriGeometryPolyline Then
-                                intemp = StringTable.acg(8981)
+                                intemp = StringTable.GetString(8981)
                             ElseIf condworkspace.ShapeType = esriGeometryType.esriGeometryPolygon Then
-                                intemp = StringTable.acg(8814)
+                                intemp = StringTable.GetString(8814)
                             ElseIf condworkspace.ShapeType = esriGeometryType.esriGeometryPoint Then
-                                intemp = StringTable.acg(16102)
+                                intemp = StringTable.GetString(16102)
                             End If
                         Else
                             Dim inputFeatureClass As IDEFeatureClass = input_fc_input
 
                             If inputFeatureClass.ShapeType = esriGeometryType.esriGeometryPolyline Then
-                                intemp = StringTable.acg(8981)
+                                intemp = StringTable.GetString(8981)
                             ElseIf inputFeatureClass.ShapeType = esriGeometryType.esriGeometryPolygon Then
-                                intemp = StringTable.acg(8814)
+                                intemp = StringTable.GetString(8814)
                             ElseIf inputFeatureClass.ShapeType = esriGeometryType.esriGeometryPoint Then
-                                intemp = StringTable.acg(16102)
+                                intemp = StringTable.GetString(16102)
                             End If
                         End If
                     ElseIf inn = 1 Then
@@ -237,26 +237,26 @@ Public Class LORBEVANCalculate
                         ' polyline keywords plus three more. The point keywords appear in neither
                         ' of the other lists.
                         Select Case intemp
-                            Case StringTable.acg(16102)
+                            Case StringTable.GetString(16102)
                                 Select Case sela
-                                    Case StringTable.acg(68686), StringTable.acg(63510), StringTable.acg(68815)
+                                    Case StringTable.GetString(68686), StringTable.GetString(63510), StringTable.GetString(68815)
                                         'NoError
                                     Case Else
-                                        msgs.ReplaceError(inn, 2, ica.Name & StringTable.acg(148865))
+                                        msgs.ReplaceError(inn, 2, ica.Name & StringTable.GetString(148865))
                                 End Select
-                            Case StringTable.acg(8981)
+                            Case StringTable.GetString(8981)
                                 Select Case sela
-                                    Case StringTable.acg(68914), StringTable.acg(68929), StringTable.acg(68897), StringTable.acg(68940)
+                                    Case StringTable.GetString(68914), StringTable.GetString(68929), StringTable.GetString(68897), StringTable.GetString(68940)
                                         'NoError
                                     Case Else
-                                        msgs.ReplaceError(inn, 2, ica.Name & StringTable.acg(148865))
+                                        msgs.ReplaceError(inn, 2, ica.Name & StringTable.GetString(148865))
                                 End Select
-                            Case StringTable.acg(8814)
+                            Case StringTable.GetString(8814)
                                 Select Case sela
-                                    Case StringTable.acg(68914), StringTable.acg(68929), StringTable.acg(68897), StringTable.acg(68953), StringTable.acg(68970), StringTable.acg(68940), StringTable.acg(68985)
+                                    Case StringTable.GetString(68914), StringTable.GetString(68929), StringTable.GetString(68897), StringTable.GetString(68953), StringTable.GetString(68970), StringTable.GetString(68940), StringTable.GetString(68985)
                                         'NoError
                                     Case Else
-                                        msgs.ReplaceError(inn, 2, ica.Name & StringTable.acg(148865))
+                                        msgs.ReplaceError(inn, 2, ica.Name & StringTable.GetString(148865))
                                 End Select
                         End Select
 
@@ -270,129 +270,129 @@ Public Class LORBEVANCalculate
                             ficfds = lyr.Fields
                             If Not lyr Is Nothing Then
                                 Select Case sela
-                                    Case StringTable.acg(68897)
+                                    Case StringTable.GetString(68897)
                                         ' FindField returns -1 when a field is absent. Fields are
                                         ' added only in that case, so repeated Validate calls, or
                                         ' a layer that already has the fields, never produce
                                         ' duplicates. Each keyword adds one or two Double fields.
-                                        Dim fldlen As Long = ficfds.FindField(StringTable.acg(69493))
+                                        Dim fldlen As Long = ficfds.FindField(StringTable.GetString(69493))
                                         If fldlen = -1 Then
                                             Dim pField As IFieldEdit = New FieldClass
-                                            pField.Name_2 = StringTable.acg(69493)
+                                            pField.Name_2 = StringTable.GetString(69493)
                                             pField.Type_2 = esriFieldType.esriFieldTypeDouble
                                             ficfds.AddField(pField)
                                         End If
-                                        fldlen = ficfds.FindField(StringTable.acg(69514))
+                                        fldlen = ficfds.FindField(StringTable.GetString(69514))
                                         If fldlen = -1 Then
                                             Dim pField As IFieldEdit = New FieldClass
-                                            pField.Name_2 = StringTable.acg(69514)
+                                            pField.Name_2 = StringTable.GetString(69514)
                                             pField.Type_2 = esriFieldType.esriFieldTypeDouble
                                             ficfds.AddField(pField)
                                         End If
-                                    Case StringTable.acg(68914)
-                                        Dim fldlen As Long = ficfds.FindField(StringTable.acg(69535))
+                                    Case StringTable.GetString(68914)
+                                        Dim fldlen As Long = ficfds.FindField(StringTable.GetString(69535))
                                         If fldlen = -1 Then
                                             Dim pField As IFieldEdit = New FieldClass
-                                            pField.Name_2 = StringTable.acg(69535)
+                                            pField.Name_2 = StringTable.GetString(69535)
                                             pField.Type_2 = esriFieldType.esriFieldTypeDouble
                                             ficfds.AddField(pField)
                                         End If
-                                        fldlen = ficfds.FindField(StringTable.acg(69554))
+                                        fldlen = ficfds.FindField(StringTable.GetString(69554))
                                         If fldlen = -1 Then
                                             Dim pField As IFieldEdit = New FieldClass
-                                            pField.Name_2 = StringTable.acg(69554)
+                                            pField.Name_2 = StringTable.GetString(69554)
                                             pField.Type_2 = esriFieldType.esriFieldTypeDouble
                                             ficfds.AddField(pField)
                                         End If
-                                    Case StringTable.acg(68929)
-                                        Dim fldlen As Long = ficfds.FindField(StringTable.acg(69573))
+                                    Case StringTable.GetString(68929)
+                                        Dim fldlen As Long = ficfds.FindField(StringTable.GetString(69573))
                                         If fldlen = -1 Then
                                             Dim pField As IFieldEdit = New FieldClass
-                                            pField.Name_2 = StringTable.acg(69573)
+                                            pField.Name_2 = StringTable.GetString(69573)
                                             pField.Type_2 = esriFieldType.esriFieldTypeDouble
                                             ficfds.AddField(pField)
                                         End If
-                                        fldlen = ficfds.FindField(StringTable.acg(69588))
+                                        fldlen = ficfds.FindField(StringTable.GetString(69588))
                                         If fldlen = -1 Then
                                             Dim pField As IFieldEdit = New FieldClass
-                                            pField.Name_2 = StringTable.acg(69588)
+                                            pField.Name_2 = StringTable.GetString(69588)
                                             pField.Type_2 = esriFieldType.esriFieldTypeDouble
                                             ficfds.AddField(pField)
                                         End If
-                                    Case StringTable.acg(68940)
-                                        Dim fldlen As Long = ficfds.FindField(StringTable.acg(69603))
+                                    Case StringTable.GetString(68940)
+                                        Dim fldlen As Long = ficfds.FindField(StringTable.GetString(69603))
                                         If fldlen = -1 Then
                                             Dim pField As IFieldEdit = New FieldClass
-                                            pField.Name_2 = StringTable.acg(69603)
+                                            pField.Name_2 = StringTable.GetString(69603)
                                             pField.Type_2 = esriFieldType.esriFieldTypeDouble
                                             ficfds.AddField(pField)
                                         End If
-                                    Case StringTable.acg(68953)
-                                        Dim fldlen As Long = ficfds.FindField(StringTable.acg(69663))
+                                    Case StringTable.GetString(68953)
+                                        Dim fldlen As Long = ficfds.FindField(StringTable.GetString(69663))
                                         If fldlen = -1 Then
                                             Dim pField As IFieldEdit = New FieldClass
-                                            pField.Name_2 = StringTable.acg(69663)
+                                            pField.Name_2 = StringTable.GetString(69663)
                                             pField.Type_2 = esriFieldType.esriFieldTypeDouble
                                             ficfds.AddField(pField)
                                         End If
-                                        fldlen = ficfds.FindField(StringTable.acg(69684))
+                                        fldlen = ficfds.FindField(StringTable.GetString(69684))
                                         If fldlen = -1 Then
                                             Dim pField As IFieldEdit = New FieldClass
-                                            pField.Name_2 = StringTable.acg(69684)
+                                            pField.Name_2 = StringTable.GetString(69684)
                                             pField.Type_2 = esriFieldType.esriFieldTypeDouble
                                             ficfds.AddField(pField)
                                         End If
-                                    Case StringTable.acg(68970)
-                                        Dim fldlen As Long = ficfds.FindField(StringTable.acg(69705))
+                                    Case StringTable.GetString(68970)
+                                        Dim fldlen As Long = ficfds.FindField(StringTable.GetString(69705))
                                         If fldlen = -1 Then
                                             Dim pField As IFieldEdit = New FieldClass
-                                            pField.Name_2 = StringTable.acg(69705)
+                                            pField.Name_2 = StringTable.GetString(69705)
                                             pField.Type_2 = esriFieldType.esriFieldTypeDouble
                                             ficfds.AddField(pField)
                                         End If
-                                        fldlen = ficfds.FindField(StringTable.acg(69724))
+                                        fldlen = ficfds.FindField(StringTable.GetString(69724))
                                         If fldlen = -1 Then
                                             Dim pField As IFieldEdit = New FieldClass
-                                            pField.Name_2 = StringTable.acg(69724)
+                                            pField.Name_2 = StringTable.GetString(69724)
                                             pField.Type_2 = esriFieldType.esriFieldTypeDouble
                                             ficfds.AddField(pField)
                                         End If
-                                    Case StringTable.acg(68985)
-                                        Dim fldlen As Long = ficfds.FindField(StringTable.acg(69743))
+                                    Case StringTable.GetString(68985)
+                                        Dim fldlen As Long = ficfds.FindField(StringTable.GetString(69743))
                                         If fldlen = -1 Then
                                             Dim pField As IFieldEdit = New FieldClass
-                                            pField.Name_2 = StringTable.acg(69743)
+                                            pField.Name_2 = StringTable.GetString(69743)
                                             pField.Type_2 = esriFieldType.esriFieldTypeDouble
                                             ficfds.AddField(pField)
                                         End If
-                                    Case StringTable.acg(68686)
-                                        Dim fldlen As Long = ficfds.FindField(StringTable.acg(7774))
+                                    Case StringTable.GetString(68686)
+                                        Dim fldlen As Long = ficfds.FindField(StringTable.GetString(7774))
                                         If fldlen = -1 Then
                                             Dim pField As IFieldEdit = New FieldClass
-                                            pField.Name_2 = StringTable.acg(7774)
+                                            pField.Name_2 = StringTable.GetString(7774)
                                             pField.Type_2 = esriFieldType.esriFieldTypeDouble
                                             ficfds.AddField(pField)
                                         End If
-                                        fldlen = ficfds.FindField(StringTable.acg(7783))
+                                        fldlen = ficfds.FindField(StringTable.GetString(7783))
                                         If fldlen = -1 Then
                                             Dim pField As IFieldEdit = New FieldClass
-                                            pField.Name_2 = StringTable.acg(7783)
+                                            pField.Name_2 = StringTable.GetString(7783)
                                             pField.Type_2 = esriFieldType.esriFieldTypeDouble
                                             ficfds.AddField(pField)
                                         End If
-                                    Case StringTable.acg(63510)
-                                        Dim fldlen As Long = ficfds.FindField(StringTable.acg(69797))
+                                    Case StringTable.GetString(63510)
+                                        Dim fldlen As Long = ficfds.FindField(StringTable.GetString(69797))
                                         If fldlen = -1 Then
                                             Dim pField As IFieldEdit = New FieldClass
-                                            pField.Name_2 = StringTable.acg(69797)
+                                            pField.Name_2 = StringTable.GetString(69797)
                                             pField.Type_2 = esriFieldType.esriFieldTypeDouble
                                             ficfds.AddField(pField)
                                         End If
-                                    Case StringTable.acg(68815)
-                                        Dim fldlen As Long = ficfds.FindField(StringTable.acg(69806))
+                                    Case StringTable.GetString(68815)
+                                        Dim fldlen As Long = ficfds.FindField(StringTable.GetString(69806))
                                         If fldlen = -1 Then
                                             Dim pField As IFieldEdit = New FieldClass
-                                            pField.Name_2 = StringTable.acg(69806)
+                                            pField.Name_2 = StringTable.GetString(69806)
                                             pField.Type_2 = esriFieldType.esriFieldTypeDouble
                                             ficfds.AddField(pField)
                                         End If
@@ -418,7 +418,7 @@ Public Class LORBEVANCalculate
         Catch ex As Exception
             ' Any exception in the checks becomes one error carrying Err.Description. Messages
             ' that InternalValidate already placed in msgs are kept.
-            msgs.AddError(2, StringTable.acg(138329) & Err.Description & StringTable.acg(138336))
+            msgs.AddError(2, StringTable.GetString(138329) & Err.Description & StringTable.GetString(138336))
             IGPFunction_Validate = msgs
         End Try
     End Function
@@ -465,31 +465,31 @@ Public Class LORBEVANCalculate
             ensys = Not (2 * ToolConfig.ShapeCodes(5) + ToolConfig.ShapeCodes(2) + ToolConfig.ShapeCodes(9) = 10)
 
             If ensys Then
-                ErrorReporter.ew(StringTable.acg(148))
+                ErrorReporter.ShowError(StringTable.GetString(148))
                 Exit Sub
             End If
 
             'check if feature class can be modifed
-            featureName = StringTable.acg(139729)
+            featureName = StringTable.GetString(139729)
             Dim dispName As String = DisplayName
-            MessageHelper.asj(StringTable.acg(139784), dispName, True)
+            MessageHelper.LogAction(StringTable.GetString(139784), dispName, True)
 
             ' When gk returns False, an error is added, the failure message is shown, and the
             ' closing message is still sent before exiting. Both paths end with the same closing
             ' message.
             If FeatureValidator.gk(CondWorkspace, confc1) = False Then
-                message.AddError(2, StringTable.acg(138649) & dispName & featureName)
-                MessageHelper.asj(StringTable.acg(138684), dispName, True)
-                MessageHelper.asj(StringTable.acg(138699), "", False)
+                message.AddError(2, StringTable.GetString(138649) & dispName & featureName)
+                MessageHelper.LogAction(StringTable.GetString(138684), dispName, True)
+                MessageHelper.LogAction(StringTable.GetString(138699), "", False)
                 Exit Sub
             End If
 
-            MessageHelper.asj(StringTable.acg(138790), dispName, True)
-            MessageHelper.asj(StringTable.acg(138699), "", False)
+            MessageHelper.LogAction(StringTable.GetString(138790), dispName, True)
+            MessageHelper.LogAction(StringTable.GetString(138699), "", False)
         Catch
             ' Every exception is turned into an error message, so Execute never rethrows to its
             ' caller.
-            message.AddError(2, StringTable.acg(148946) & Err.Description)
+            message.AddError(2, StringTable.GetString(148946) & Err.Description)
         End Try
     End Sub
 

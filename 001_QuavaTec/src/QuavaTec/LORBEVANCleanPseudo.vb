@@ -29,7 +29,7 @@ Namespace QuavaTec
         Private ReadOnly Property FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
             Get
                 Dim intTIH As Integer = 10
-                Return NameFactory.GetName(intTIH)
+                Return NameFactory.CreateFunctionName(intTIH)
             End Get
         End Property
 
@@ -279,17 +279,17 @@ Namespace QuavaTec
                             If m_gpUtilities.Exists(ipTOCLayerParameter) Then
                                 cleanstr = ipTOCLayerParameter.GetAsText()
                                 If cleanstr.Contains(StringTable.GetString(51533)) Then
-                                    cleanstr = TextNormalizer.CleanDirectoryString(cleanstr)
+                                    cleanstr = TextNormalizer.FromLayerObjectToStringPath(cleanstr)
                                 End If
                             End If
                         ElseIf xyj = 1 Then
                             cleanstr = ipTOCLayerParameter.GetAsText()
                             If cleanstr.Contains(StringTable.GetString(51533)) Then
-                                cleanstr = TextNormalizer.CleanDirectoryString(cleanstr)
+                                cleanstr = TextNormalizer.FromLayerObjectToStringPath(cleanstr)
 
                             End If
 
-                            cleanlst = FieldHelper.GetDatabases(cleanstr)
+                            cleanlst = FieldHelper.ValidateOutputFilePaths(cleanstr)
 
 
                             ' The parent of the output path is checked, which is the workspace or
@@ -337,7 +337,7 @@ Namespace QuavaTec
                                 ' CreatePolygon, and any other location is rejected with an error.
                                 If cleanlst = StringTable.GetString(53541) Then
                                     pFieldsEdit3 = newFieldsEdit
-                                    pFieldsEdit2 = FieldHelper.CreatePoint(pFieldsEdit3, Nothing)
+                                    pFieldsEdit2 = FieldHelper.GetFeatureClassFields(pFieldsEdit3, Nothing)
 
                                 ElseIf cleanlst = StringTable.GetString(53651) _
                                 Or cleanlst = StringTable.GetString(53743) Then
@@ -345,7 +345,7 @@ Namespace QuavaTec
                                     ' DatasetExists returns whether the target dataset was found
                                     ' and sets bdd by reference. Only a dataset that exists with
                                     ' bdd False is an error.
-                                    Dim bcl As Boolean = FieldHelper.DatasetExists(cleanstr, bdd)
+                                    Dim bcl As Boolean = FieldHelper.IsFileGeodatabaseFeatureClass(cleanstr, bdd)
 
                                     If bcl Then
                                         If Not bdd Then
@@ -356,7 +356,7 @@ Namespace QuavaTec
 
                                     End If
                                     pFieldsEdit3 = newFieldsEdit
-                                    pFieldsEdit2 = FieldHelper.CreatePolygon(pFieldsEdit3)
+                                    pFieldsEdit2 = FieldHelper.PrepareFields(pFieldsEdit3)
                                 Else
                                     iMsg.ReplaceError(xyj, 2, pParam.DisplayName & StringTable.GetString(139670))
                                     Exit For
@@ -403,10 +403,10 @@ Namespace QuavaTec
                             cleanstr = pgv2.GetAsText()
 
                             If cleanstr.Contains(StringTable.GetString(51533)) Then
-                                cleanstr = TextNormalizer.CleanDirectoryString(cleanstr)
+                                cleanstr = TextNormalizer.FromLayerObjectToStringPath(cleanstr)
                             End If
 
-                            cleanlst = FieldHelper.GetDatabases(cleanstr)
+                            cleanlst = FieldHelper.ValidateOutputFilePaths(cleanstr)
 
                             DETable = m_gpUtilities.DecodeDETable(pgv)
 
@@ -478,11 +478,11 @@ Namespace QuavaTec
                             cleanstr = pgv2.GetAsText()
 
                             If cleanstr.Contains(StringTable.GetString(51533)) Then
-                                cleanstr = TextNormalizer.CleanDirectoryString(cleanstr)
+                                cleanstr = TextNormalizer.FromLayerObjectToStringPath(cleanstr)
 
                             End If
 
-                            cleanlst = FieldHelper.GetDatabases(cleanstr)
+                            cleanlst = FieldHelper.ValidateOutputFilePaths(cleanstr)
 
                             DETable = m_gpUtilities.DecodeDETable(pgv)
 

@@ -46,7 +46,7 @@ Namespace QuavaTec
 
         ReadOnly Property FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
             Get
-                Return CType(NameFactory.getFullName(136), ESRI.ArcGIS.esriSystem.IName)
+                Return CType(NameFactory.CreateFunctionName(136), ESRI.ArcGIS.esriSystem.IName)
             End Get
         End Property
 
@@ -297,16 +297,16 @@ Namespace QuavaTec
                             If gp.Exists(m_inputClass) Then
                                 Dim fileName As String = m_inputClass.GetAsText
                                 If fileName.Contains(My.Resources.vbSemiColon) Then
-                                    fileName = TextNormalizer.NormalizePath(fileName)
+                                    fileName = TextNormalizer.FromLayerObjectToStringPath(fileName)
                                 End If
                             End If
                         ElseIf i = 1 Then
                             'Output Feature Class path must exist and be editable
                             Dim fileName As String = m_inputClass.GetAsText
                             If fileName.Contains(My.Resources.vbSemiColon) Then
-                                fileName = TextNormalizer.NormalizePath(fileName)
+                                fileName = TextNormalizer.FromLayerObjectToStringPath(fileName)
                             End If
-                            [error] = FieldHelper.GetExtension(fileName)
+                            [error] = FieldHelper.ValidateOutputFilePaths(fileName)
                             ' The output's parent directory must exist and must not carry the
                             ' ReadOnly attribute. Either failure sets an error and leaves the
                             ' loop, so the dissolve-field and statistics rows are not checked in
@@ -342,20 +342,20 @@ Namespace QuavaTec
                                 ' extension is reported as a wrong output type, and validation
                                 ' stops.
                                 If [error] = My.Resources.PointsExt Then
-                                    outFields2 = FieldHelper.setANGLEfields(outFields1, Nothing)
+                                    outFields2 = FieldHelper.GetFeatureClassFields(outFields1, Nothing)
                                 ElseIf [error] = My.Resources.PolgonsExt Or [error] = My.Resources.LinesExt Then
                                     Dim nextbool As Boolean = True
 
                                     ' The helper sets nextbool by reference. An error is raised
                                     ' only when the helper returns True and leaves nextbool False.
-                                    Dim nextboolVariable As Boolean = FieldHelper.IsGeometryField(fileName, nextbool)
+                                    Dim nextboolVariable As Boolean = FieldHelper.IsFileGeodatabaseFeatureClass(fileName, nextbool)
                                     If nextboolVariable Then
                                         If nextbool = False Then
                                             message.ReplaceError(i, 2, inParam.DisplayName + My.Resources.OutputIsNotCorrectETRCBCad)
                                             Exit For
                                         End If
                                     End If
-                                    outFields2 = FieldHelper.setBearingDistanceFields(outFields1)
+                                    outFields2 = FieldHelper.PrepareFields(outFields1)
                                 Else
                                     message.ReplaceError(i, 2, inParam.DisplayName + My.Resources.GPOutputFileTypeError)
                                     Exit For
@@ -398,8 +398,8 @@ Namespace QuavaTec
                             InFeatureClass = gp.UnpackGPValue(paramvar)
                             inGPValue = gp.UnpackGPValue(inParam1)
                             fieldErrorDesc = inGPValue.GetAsText
-                            If fieldErrorDesc.Contains(My.Resources.vbSemiColon) Then fieldErrorDesc = TextNormalizer.NormalizePath(fieldErrorDesc)
-                            dirErrmsg = FieldHelper.GetExtension(fieldErrorDesc)
+                            If fieldErrorDesc.Contains(My.Resources.vbSemiColon) Then fieldErrorDesc = TextNormalizer.FromLayerObjectToStringPath(fieldErrorDesc)
+                            dirErrmsg = FieldHelper.ValidateOutputFilePaths(fieldErrorDesc)
 
                             inputFC = gp.DecodeDETable(InFeatureClass)
                             If inputFC Is Nothing Then Exit For
@@ -442,8 +442,8 @@ Namespace QuavaTec
                             InFeatureClass = gp.UnpackGPValue(paramvar)
                             inGPValue = gp.UnpackGPValue(inParam1)
                             fieldErrorDesc = inGPValue.GetAsText
-                            If fieldErrorDesc.Contains(My.Resources.vbSemiColon) Then fieldErrorDesc = TextNormalizer.NormalizePath(fieldErrorDesc)
-                            dirErrmsg = FieldHelper.GetExtension(fieldErrorDesc)
+                            If fieldErrorDesc.Contains(My.Resources.vbSemiColon) Then fieldErrorDesc = TextNormalizer.FromLayerObjectToStringPath(fieldErrorDesc)
+                            dirErrmsg = FieldHelper.ValidateOutputFilePaths(fieldErrorDesc)
 
                             inputFC = gp.DecodeDETable(InFeatureClass)
 

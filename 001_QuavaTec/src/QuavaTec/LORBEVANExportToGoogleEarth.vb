@@ -45,7 +45,7 @@ Public Class LORBEVANExportToGoogleEarth
 
     Private ReadOnly Property FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Return NameFactory.GetFullName(84)
+            Return NameFactory.CreateFunctionName(84)
         End Get
     End Property
 
@@ -478,7 +478,7 @@ Public Class LORBEVANExportToGoogleEarth
                             outputLayerPath = TextNormalizer.FromLayerObjectToStringPath(outputLayerPath)
                         End If
 
-                        Dim KMLFileInfo As String = FieldHelper.FromFilePath(outputLayerPath)
+                        Dim KMLFileInfo As String = FieldHelper.ValidateOutputFilePaths(outputLayerPath)
                         ' GetDirectoryInfo on the file path followed by Parent gives the folder
                         ' that will hold the file. For example, C:\out\a.kml gives C:\out.
                         Dim directoryInfo As IO.DirectoryInfo = My.Computer.FileSystem.GetDirectoryInfo(outputLayerPath)
@@ -862,7 +862,7 @@ Public Class LORBEVANExportToGoogleEarth
             If pSpatRef.FactoryCode = _GeoCoordSysWGS84.FactoryCode Then
                 stylePopupArray.transParam = Nothing
                 stylePopupArray.projectionType = StringTable.GetString(63295)
-            ElseIf ErrorReporter.CompareCoordinateSystems(pSpatRef, _GeoCoordSysWGS84) = False Then
+            ElseIf ErrorReporter.AreSpatialReferencesEqual(pSpatRef, _GeoCoordSysWGS84) = False Then
                 ' directionTransParam is only read after this call. In the other two branches
                 ' transDirection is left unset.
                 stylePopupArray.transParam = ErrorReporter.GetTransformation(pSpatRef, _GeoCoordSysWGS84, directionTransParam)

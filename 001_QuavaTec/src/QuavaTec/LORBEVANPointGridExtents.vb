@@ -244,12 +244,12 @@ Public Class LORBEVANPointGridExtents
                         Dim strTemp As String = ptParam.GetAsText
 
                         If strTemp.Contains(StringTable.GetString(51533)) Then
-                            strTemp = TextNormalizer.CleanPath(strTemp)
+                            strTemp = TextNormalizer.FromLayerObjectToStringPath(strTemp)
                         End If
 
                         ' An empty workspace path leaves the output parameter untouched, with no
                         ' schema attached.
-                        Dim pathOwsProj As String = FieldHelper.GetWorkspacePath(strTemp)
+                        Dim pathOwsProj As String = FieldHelper.ValidateOutputFilePaths(strTemp)
 
                         If pathOwsProj <> String.Empty Then
 

@@ -35,7 +35,7 @@ Public Class LORBEVANPointToPolyline
 
     Private ReadOnly Property IGPFunction_FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Return CType(NameFactory.Create(3), IName)
+            Return CType(NameFactory.CreateFunctionName(3), IName)
         End Get
     End Property
 
@@ -276,19 +276,19 @@ Public Class LORBEVANPointToPolyline
                             ' Text containing the 51533 marker is a layer reference and is
                             ' resolved to its feature class name first.
                             If sDatasetName.Contains(StringTable.Trans(51533)) Then
-                                sDatasetName = TextNormalizer.GetFeatureClassNameFromLayer(sDatasetName)
+                                sDatasetName = TextNormalizer.FromLayerObjectToStringPath(sDatasetName)
                             End If
                         End If
                     End If
                     If i = 1 Then
                         Dim fc As String = gpValue.GetAsText
                         If fc.Contains(StringTable.Trans(51533)) Then
-                            fc = TextNormalizer.GetFeatureClassNameFromLayer(fc)
+                            fc = TextNormalizer.FromLayerObjectToStringPath(fc)
 
                         End If
                         ' An empty result means the output location is not recognised, and the
                         ' schema is left unchanged.
-                        Dim sName As String = FieldHelper.GetFcAndFdName(fc)
+                        Dim sName As String = FieldHelper.ValidateOutputFilePaths(fc)
                         If Not sName = String.Empty Then
 
 
@@ -323,7 +323,7 @@ Public Class LORBEVANPointToPolyline
                                         Exit For
                                     End If
                                 End If
-                                gpFields = FieldHelper.GetShapefileFields(newFields)
+                                gpFields = FieldHelper.PrepareFields(newFields)
                             Else
                                 gpMessages.ReplaceError(i, 2, gpParamInfo.DisplayName & StringTable.Trans(139670))
                                 Exit For

@@ -37,7 +37,7 @@ Public Class LORBEVANPointsToPolygons
       Implements IGPFunction.FullName
         Get
             ' Must stay in step with Name below.
-            Return CType(NameFactory.GetByNumber(17), IName)
+            Return CType(NameFactory.CreateFunctionName(17), IName)
         End Get
     End Property
 
@@ -299,7 +299,7 @@ Public Class LORBEVANPointsToPolygons
                             Dim outFeaturename As String = v_Value.GetAsText
 
                             If (outFeaturename.Contains("\")) Then  'replace path delimeter
-                                outFeaturename = TextNormalizer.GetPathName(outFeaturename)
+                                outFeaturename = TextNormalizer.FromLayerObjectToStringPath(outFeaturename)
                             End If
 
                         End If
@@ -307,11 +307,11 @@ Public Class LORBEVANPointsToPolygons
                         Dim outFeaturename As String = v_Value.GetAsText
 
                         If (outFeaturename.Contains("\")) Then  'replace path delimeter
-                            outFeaturename = TextNormalizer.GetPathName(outFeaturename)
+                            outFeaturename = TextNormalizer.FromLayerObjectToStringPath(outFeaturename)
                         End If
                         ' A non-empty result names the output geometry type. Schema shaping only
                         ' happens in that case.
-                        strOutFeatureClassType = FieldHelper.DoesItExistInGDB8(outFeaturename)
+                        strOutFeatureClassType = FieldHelper.ValidateOutputFilePaths(outFeaturename)
 
                         If Not strOutFeatureClassType = String.Empty Then
                             Dim pPGPValue As IGPValue = Nothing
@@ -339,10 +339,10 @@ Public Class LORBEVANPointsToPolygons
                             Dim vGeoB As IClone
                             Dim newFields As IFields = Nothing
                             If strOutFeatureClassType = "PolyLine" Then
-                                newFields = FieldHelper.CreateLineFCFields(pNewFieldsEdit, Nothing)
+                                newFields = FieldHelper.GetFeatureClassFields(pNewFieldsEdit, Nothing)
                             ElseIf strOutFeatureClassType = "Polygon" Or strOutFeatureClassType = "MultiPatch" Then
                                 Dim bIsValid As Boolean = True
-                                If FieldHelper.CheckGeometryType(outFeaturename, bIsValid) Then
+                                If FieldHelper.IsFileGeodatabaseFeatureClass(outFeaturename, bIsValid) Then
                                     If Not bIsValid Then
                                         ' The error replaces the output parameter's message and
                                         ' stops the loop, so later parameters are not checked.
@@ -351,7 +351,7 @@ Public Class LORBEVANPointsToPolygons
                                     End If
                                 End If
                                 ' Polygon and MultiPatch outputs both get polygon fields.
-                                newFields = FieldHelper.CreatePolygonFCFields(pNewFieldsEdit)
+                                newFields = FieldHelper.PrepareFields(pNewFieldsEdit)
                             Else
                                 ' Any other reported type is rejected as an output.
                                 pMessages.ReplaceError(ikj, 2, pParam.DisplayName & StringTable.GetString(139670))

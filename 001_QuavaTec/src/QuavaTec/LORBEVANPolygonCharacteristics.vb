@@ -27,7 +27,7 @@ Public Class LORBEVANPolygonCharacteristics
     Private ReadOnly Property FullName() As IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
             Dim ID As Integer = 89
-            Dim nameObject As IName = CType(NameFactory.CreateName(ID), IName)
+            Dim nameObject As IName = CType(NameFactory.CreateFunctionName(ID), IName)
             Return nameObject
         End Get
     End Property
@@ -180,7 +180,7 @@ Public Class LORBEVANPolygonCharacteristics
                             Dim propertyString As String = m_inPolygonFC.GetAsText()
 
                             If propertyString.Contains(StringTable.GetString(51533)) Then
-                                propertyString = TextNormalizer.Normalize(propertyString)
+                                propertyString = TextNormalizer.FromLayerObjectToStringPath(propertyString)
                             End If
                             'Check input feature class
                             m_GPUtilities.DecodeFeatureLayer(CType(m_inPolygonFC, IGPValue), inFL, Nothing)

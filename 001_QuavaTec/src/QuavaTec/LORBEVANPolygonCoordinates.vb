@@ -38,7 +38,7 @@ Public Class LORBEVANPolygonCoordinates
 
     Public ReadOnly Property FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Return CType(NameFactory.GetFunctionName(43), ESRI.ArcGIS.esriSystem.IName)
+            Return CType(NameFactory.CreateFunctionName(43), ESRI.ArcGIS.esriSystem.IName)
         End Get
     End Property
 
@@ -197,7 +197,7 @@ Public Class LORBEVANPolygonCoordinates
         Dim clone As IClone = Nothing
         Dim argWrkValue As IGPValue = Nothing
         Try
-            ErrorReporter.Initialize()
+            ErrorReporter.ClearErrors()
 
             ' The parameter definitions are built once and reused on later validations.
             If paramInfo Is Nothing Then paramInfo = ParameterInfo
@@ -222,7 +222,7 @@ Public Class LORBEVANPolygonCoordinates
                         If gpUtil.Exists(argValue) = True Then
                             If gpUtil.Exists(argValue) = True Then
                                 Dim layerName As String = argValue.GetAsText()
-                                If layerName.Contains("\") = True Then layerName = TextNormalizer.StripWorkspaceName(layerName)
+                                If layerName.Contains("\") = True Then layerName = TextNormalizer.FromLayerObjectToStringPath(layerName)
                                 argOutValue = argValue
                             End If
                         End If
@@ -398,7 +398,7 @@ Public Class LORBEVANPolygonCoordinates
             ' writing and without adding a message to the tool's list.
             If Not (2 * ToolConfig.ShapeCodes(5) + ToolConfig.ShapeCodes(2) + ToolConfig.ShapeCodes(9) = 10) Then
                 'Pas la bonne extension
-                Dim CheckExtension As Boolean = ErrorReporter.SendErrorReport("111")
+                Dim CheckExtension As Boolean = ErrorReporter.ShowError("111")
                 Exit Sub
             End If
 

@@ -26,7 +26,7 @@ Public Class LORBEVANPolylineCoordinates
 
     Public ReadOnly Property FullName() As IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Return CType(NameFactory.ETP(44), IName)
+            Return CType(NameFactory.CreateFunctionName(44), IName)
         End Get
     End Property
 
@@ -206,7 +206,7 @@ Public Class LORBEVANPolylineCoordinates
 
         Try
 
-            ErrorReporter.ET_47()
+            ErrorReporter.ClearErrors()
 
             ' The tool's own parameter definitions are built once and kept, so InternalValidate
             ' can compare them with the user's values on every call.
@@ -253,9 +253,8 @@ Public Class LORBEVANPolylineCoordinates
                                 strZ = String.Empty
                             Else
                                 ' The interval is rounded with Math.Round, which rounds halves to
-                                ' even. So 0.6 gives the tag " (CTRCL_ST_INTERVAL) 1", while 0.5
-                                ' gives " (CTRCL_ST_INTERVAL) 0".
-                                strZ = " (CTRCL_ST_INTERVAL) " & CStr(Math.Round(CDbl(m_value.GetAsText)))
+                                ' even, into a prefix the writer gives the same fields.
+                                strZ = CoordinateWriter.IntervalFieldPrefix(CDbl(m_value.GetAsText))
                             End If
                         End If
 
@@ -281,9 +280,7 @@ Public Class LORBEVANPolylineCoordinates
                             Dim pField As IFieldEdit
 
                             Select Case strUnit
-                                ' An empty unit gets the same azimuth and distance fields as
-                                ' ET_Angles.
-                                Case ET_Angles, String.Empty
+                                Case ET_Angles
                                     ' Each field is added only if absent, so repeated validation
                                     ' passes do not create duplicate fields.
                                     fldIdx = pFieldsEdit.FindField(strZ & "_AZTH")
@@ -302,7 +299,8 @@ Public Class LORBEVANPolylineCoordinates
                                         pFieldsEdit.AddField(CType(pField, IField))
                                     End If
 
-                                Case ET_DD
+                                ' An empty unit runs as ET_DD, so it gets the same X and Y fields.
+                                Case ET_DD, String.Empty
                                     fldIdx = pFieldsEdit.FindField(strZ & "_X")
                                     If fldIdx = -1 Then
                                         pField = New Field
@@ -433,7 +431,7 @@ Public Class LORBEVANPolylineCoordinates
 
                 ' The run stops here before CoordinateWriter is called, so no features are
                 ' changed. The notice goes through ErrorReporter and is not added to message.
-                Dim blnShown As Boolean = ErrorReporter.ET_4B("This tool requires a valid license.") : Exit Sub
+                Dim blnShown As Boolean = ErrorReporter.ShowError("This tool requires a valid license.") : Exit Sub
 
             End If
 

@@ -46,7 +46,7 @@ Public Class LORBEVANRedefineFields
 
     Private ReadOnly Property IGPFunction_FullName() As IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Return CType(NameFactory.cy(131), IName)
+            Return CType(NameFactory.CreateFunctionName(131), IName)
         End Get
     End Property
 
@@ -254,7 +254,7 @@ Public Class LORBEVANRedefineFields
                     If i = 0 Then
                         If gpUtils.Exists(RGS) Then
                             Dim tempPath As String = RGS.GetAsText
-                            If tempPath.Contains(StringTable.acg(51533)) Then tempPath = TextNormalizer.ant(tempPath)
+                            If tempPath.Contains(StringTable.acg(51533)) Then tempPath = TextNormalizer.FromLayerObjectToStringPath(tempPath)
                         End If
                     Else
                         If i = 1 Then
@@ -262,13 +262,13 @@ Public Class LORBEVANRedefineFields
 
                             Dim OutFieldName As String = RGS.GetAsText()
                             If OutFieldName.Contains(StringTable.acg(51533)) Then
-                                OutFieldName = TextNormalizer.ant(OutFieldName)
+                                OutFieldName = TextNormalizer.FromLayerObjectToStringPath(OutFieldName)
                             End If
 
                             ' avo sorts the output path into a kind. An empty result skips the
                             ' schema update, and an unknown kind raises an error on the output
                             ' parameter.
-                            Dim FieldNamePath As String = FieldHelper.avo(OutFieldName)
+                            Dim FieldNamePath As String = FieldHelper.ValidateOutputFilePaths(OutFieldName)
 
                             If FieldNamePath <> String.Empty Then
                                 Dim inputParam As IGPParameter = paramvalues.Element(0)
@@ -288,13 +288,13 @@ Public Class LORBEVANRedefineFields
                                 Dim tmpAllFields As IFields = Nothing
 
                                 If FieldNamePath = StringTable.acg(53541) Then
-                                    tmpAllFields = FieldHelper.avd(CType(outFieldsEdit, IFields), Nothing)
+                                    tmpAllFields = FieldHelper.GetFeatureClassFields(CType(outFieldsEdit, IFields), Nothing)
                                 Else
                                     If FieldNamePath = StringTable.acg(53651) Or FieldNamePath = StringTable.acg(53743) Then
                                         Dim addtionalField As Boolean = True
                                         ' The error is raised only when axp returns True and
                                         ' clears addtionalField.
-                                        If FieldHelper.axp(OutFieldName, addtionalField) Then
+                                        If FieldHelper.IsFileGeodatabaseFeatureClass(OutFieldName, addtionalField) Then
                                             If Not addtionalField Then
                                                 'did not validate. Exit
                                                 messages.ReplaceError(i, 2, myParameter.DisplayName & StringTable.acg(139518))
@@ -302,7 +302,7 @@ Public Class LORBEVANRedefineFields
                                             End If
                                         End If
 
-                                        tmpAllFields = FieldHelper.avc(CType(outFieldsEdit, IFields))
+                                        tmpAllFields = FieldHelper.PrepareFields(CType(outFieldsEdit, IFields))
                                     Else
                                         messages.ReplaceError(i, 2, myParameter.DisplayName & StringTable.acg(139670))
                                         Exit For
@@ -359,10 +359,10 @@ Public Class LORBEVANRedefineFields
                                 ' OutFieldName holds the output path here, not a field name.
                                 Dim OutFieldName As String = tableValue.GetAsText()
                                 If OutFieldName.Contains(StringTable.acg(51533)) Then
-                                    OutFieldName = TextNormalizer.ant(OutFieldName)
+                                    OutFieldName = TextNormalizer.FromLayerObjectToStringPath(OutFieldName)
                                 End If
 
-                                Dim FieldNamePath As String = FieldHelper.avo(OutFieldName)
+                                Dim FieldNamePath As String = FieldHelper.ValidateOutputFilePaths(OutFieldName)
 
                                 Dim FCLayer As IDETable = gpUtils.DecodeDETable(inputValue)
                                 If FCLayer Is Nothing Then Exit For

@@ -28,7 +28,7 @@ Public Class LORBEVANSnapPolylines
     End Property
     Private ReadOnly Property FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Return CType(NameFactory.CreateName(59), ESRI.ArcGIS.esriSystem.IName)
+            Return CType(NameFactory.CreateFunctionName(59), ESRI.ArcGIS.esriSystem.IName)
         End Get
     End Property
     Private ReadOnly Property HelpContext() As Integer Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.HelpContext
@@ -214,7 +214,7 @@ Public Class LORBEVANSnapPolylines
                         If m_GPUtilities1.Exists(m_gpValue) Then
                             Dim wsName As String = m_gpValue.GetAsText
                             If wsName.Contains(StringTable.GetString(51533)) Then
-                                wsName = TextNormalizer.ParsePath(wsName)
+                                wsName = TextNormalizer.FromLayerObjectToStringPath(wsName)
                             End If
 
                             m_GPUtilities1.DecodeFeatureLayer(m_gpValue, pInputPolylines, Nothing)
@@ -223,7 +223,7 @@ Public Class LORBEVANSnapPolylines
                         If m_GPUtilities1.Exists(m_gpValue) Then
                             Dim wsName As String = m_gpValue.GetAsText
                             If wsName.Contains(StringTable.GetString(51533)) Then
-                                wsName = TextNormalizer.ParsePath(wsName)
+                                wsName = TextNormalizer.FromLayerObjectToStringPath(wsName)
                             End If
                             m_GPUtilities1.DecodeFeatureLayer(m_gpValue, pSnapFC, Nothing)
                             ' If the input layer could not be decoded this pass, the spatial
@@ -233,7 +233,7 @@ Public Class LORBEVANSnapPolylines
                                 Dim pSRef1 As ESRI.ArcGIS.Geometry.ISpatialReference = pGeoData.SpatialReference
                                 pGeoData = pSnapFC
                                 Dim pSRef2 As ESRI.ArcGIS.Geometry.ISpatialReference = pGeoData.SpatialReference
-                                If Not ErrorReporter.SpatialReferenceMatch(pSRef1, pSRef2) Then
+                                If Not ErrorReporter.AreSpatialReferencesEqual(pSRef1, pSRef2) Then
                                     pMessages.ReplaceError(i, 2, StringTable.GetString(138090))
                                 End If
                             End If
@@ -241,7 +241,7 @@ Public Class LORBEVANSnapPolylines
                     ElseIf i = 2 Then 'Output Polylines
                         Dim outputNames As String = m_gpValue.GetAsText
                         If outputNames.Contains(StringTable.GetString(51533)) Then
-                            outputNames = TextNormalizer.ParsePath(outputNames)
+                            outputNames = TextNormalizer.FromLayerObjectToStringPath(outputNames)
                         End If
                         ' An empty result skips output schema derivation entirely. The returned
                         ' text also chooses which field builder is used below.
@@ -263,10 +263,10 @@ Public Class LORBEVANSnapPolylines
                             Dim pOutputFields As ESRI.ArcGIS.Geodatabase.IFields = Nothing
 
                             If outputDirectory = StringTable.GetString(53541) Then
-                                pOutputFields = FieldHelper.CreateSnapPolylineFields(CType(pOutputDEFields, ESRI.ArcGIS.Geodatabase.IFields), Nothing)
+                                pOutputFields = FieldHelper.GetFeatureClassFields(CType(pOutputDEFields, ESRI.ArcGIS.Geodatabase.IFields), Nothing)
                             ElseIf outputDirectory = StringTable.GetString(53651) Or outputDirectory = StringTable.GetString(53743) Then
                                 Dim bAddFields As Boolean = True
-                                If FieldHelper.CheckForFixedInputFields(outputNames, bAddFields) Then
+                                If FieldHelper.IsFileGeodatabaseFeatureClass(outputNames, bAddFields) Then
                                     ' When the output format cannot take added fields, the error
                                     ' is reported and validation stops without checking later
                                     ' parameters.
@@ -275,7 +275,7 @@ Public Class LORBEVANSnapPolylines
                                         Return pMessages
                                     End If
                                 End If
-                                pOutputFields = FieldHelper.CreateSnapFinalFields(CType(pOutputDEFields, ESRI.ArcGIS.Geodatabase.IFields))
+                                pOutputFields = FieldHelper.PrepareFields(CType(pOutputDEFields, ESRI.ArcGIS.Geodatabase.IFields))
                             Else
                                 ' For any other output kind the error is set, but execution
                                 ' continues with the plain cloned input fields as the schema.

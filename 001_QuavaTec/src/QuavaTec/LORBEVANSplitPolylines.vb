@@ -22,7 +22,7 @@ Namespace QuavaTec
     End Property
     Private ReadOnly Property IGPFunction_FullName() As IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
       Get
-        Return CType(NameFactory.CreateFullName(94), ESRI.ArcGIS.esriSystem.IName)
+        Return CType(NameFactory.CreateFunctionName(94), ESRI.ArcGIS.esriSystem.IName)
       End Get
     End Property
     Private ReadOnly Property IGPFunction_HelpContext() As Integer Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.HelpContext
@@ -246,7 +246,7 @@ Namespace QuavaTec
                 If m_GPUtilities.Exists(m_value) Then
                   Dim sInValue As String
                   sInValue = m_value.GetAsText
-                  If sInValue.Contains(StringTable.GetTranslatedString(51533)) Then sInValue = TextNormalizer.GetLayerNameString(sInValue)
+                  If sInValue.Contains(StringTable.GetTranslatedString(51533)) Then sInValue = TextNormalizer.FromLayerObjectToStringPath(sInValue)
                 End If
 
               Case 1
@@ -255,8 +255,8 @@ Namespace QuavaTec
                 Dim pClone As IClone, pCloneFields As IFieldsEdit
                 Dim sOutline As String
                 sOutline = m_value.GetAsText
-                If sOutline.Contains(StringTable.GetTranslatedString(51533)) Then sOutline = TextNormalizer.GetLayerNameString(sOutline)
-                Dim sPath As String = FieldHelper.GetPath(sOutline)
+                If sOutline.Contains(StringTable.GetTranslatedString(51533)) Then sOutline = TextNormalizer.FromLayerObjectToStringPath(sOutline)
+                Dim sPath As String = FieldHelper.ValidateOutputFilePaths(sOutline)
                 If sPath <> String.Empty Then
                   Dim pValueIn As IGPValue, GPvaluein As IGPParameter
                   GPvaluein = paramvalues.Element(0)
@@ -275,18 +275,18 @@ Namespace QuavaTec
                   ' The path kind decides how the fields are prepared. A kind other than these
                   ' three ends validation with an error.
                   If sPath = StringTable.GetTranslatedString(53541) Then
-                    pResultFields = FieldHelper.ET_AddNewFields(pCloneFields, Nothing)
+                    pResultFields = FieldHelper.GetFeatureClassFields(pCloneFields, Nothing)
                   ElseIf sPath = StringTable.GetTranslatedString(53651) Or sPath = StringTable.GetTranslatedString(53743) Then
                     Dim bIsValid As Boolean = True
                     ' The workspace check may succeed yet set bIsValid to False. That case is
                     ' reported as an invalid output.
-                    If FieldHelper.ET_CheckWorkspace(sOutline, bIsValid) Then
+                    If FieldHelper.IsFileGeodatabaseFeatureClass(sOutline, bIsValid) Then
                       If bIsValid = False Then
                         pOutMsgs.ReplaceError(i, 2, pParam.DisplayName & StringTable.GetTranslatedString(139518))
                         Exit For
                       End If
                     End If
-                    pResultFields = FieldHelper.ET_AddFields(pCloneFields)
+                    pResultFields = FieldHelper.PrepareFields(pCloneFields)
                   Else
                     pOutMsgs.ReplaceError(i, 2, pParam.DisplayName & StringTable.GetTranslatedString(139670))
                     Exit For
@@ -350,8 +350,8 @@ Namespace QuavaTec
                 ' The path is taken from the output parameter (index 1), even though the variable
                 ' is named inName.
                 inName = outGPValue.GetAsText
-                If inName.Contains(StringTable.GetTranslatedString(51533)) Then inName = TextNormalizer.GetLayerNameString(inName)
-                Dim sPath As String = FieldHelper.GetPath(inName)
+                If inName.Contains(StringTable.GetTranslatedString(51533)) Then inName = TextNormalizer.FromLayerObjectToStringPath(inName)
+                Dim sPath As String = FieldHelper.ValidateOutputFilePaths(inName)
 
                 Dim pDETable As IDETable, pDEInFeatClass As IDEFeatureClass = Nothing
                 Dim pInFields As IFieldsEdit, pInClone As IClone, pCopyInFields As IFieldsEdit

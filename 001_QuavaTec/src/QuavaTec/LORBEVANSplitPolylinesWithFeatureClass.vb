@@ -20,7 +20,7 @@ Namespace QuavaTec
 
         Private ReadOnly Property FullName As IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
             Get
-                Return NameFactory.CreateName(45)
+                Return NameFactory.CreateFunctionName(45)
             End Get
         End Property
 
@@ -258,7 +258,7 @@ Namespace QuavaTec
                                 If m_GPUtil.Exists(m_inputValue) = True Then
                                     pFCName = m_inputValue.GetAsText()
                                     If (pFCName.Contains(StringTable.GetString(51533))) Then
-                                        pFCName = TextNormalizer.Normalize(pFCName)
+                                        pFCName = TextNormalizer.FromLayerObjectToStringPath(pFCName)
                                     End If
                                     pQueryFilter = Nothing
                                     Call m_GPUtil.DecodeFeatureLayer(m_inputValue, pInputFclass, pQueryFilter)
@@ -269,7 +269,7 @@ Namespace QuavaTec
                                 If m_GPUtil.Exists(m_inputValue) = True Then
                                     pFCName = m_inputValue.GetAsText()
                                     If (pFCName.Contains(StringTable.GetString(51533))) Then
-                                        pFCName = TextNormalizer.Normalize(pFCName)
+                                        pFCName = TextNormalizer.FromLayerObjectToStringPath(pFCName)
                                     End If
 
                                     pQueryFilter = Nothing
@@ -305,9 +305,9 @@ Namespace QuavaTec
 
                             Case 2
                                 pFCName = m_inputValue.GetAsText()
-                                If (pFCName.Contains(StringTable.GetString(51533))) Then pFCName = TextNormalizer.Normalize(pFCName)
+                                If (pFCName.Contains(StringTable.GetString(51533))) Then pFCName = TextNormalizer.FromLayerObjectToStringPath(pFCName)
 
-                                pFieldMod = FieldHelper.GetFieldNameOfShortPath(pFCName)
+                                pFieldMod = FieldHelper.ValidateOutputFilePaths(pFCName)
                                 If pFieldMod <> String.Empty Then
                                     Dim pGPVal As IGPParameter
                                     pGPVal = paramvalues.Element(0)
@@ -331,14 +331,14 @@ Namespace QuavaTec
                                     ' 53541, 53651 and 53743 are accepted; any other value is an
                                     ' error on this parameter.
                                     If pFieldMod = StringTable.GetString(53541) Then
-                                        pNewFields = FieldHelper.CopyFields(pOutputFields, Nothing)
+                                        pNewFields = FieldHelper.GetFeatureClassFields(pOutputFields, Nothing)
                                     ElseIf pFieldMod = StringTable.GetString(53651) Or pFieldMod = StringTable.GetString(53743) Then
                                         Dim pFieldExists As Boolean = True
                                         ' For 53651 and 53743 the field check runs first. If
                                         ' GEOFieldExists succeeds and reports that the field is
                                         ' missing, the parameter gets an error and no schema is
                                         ' packed.
-                                        If FieldHelper.GEOFieldExists(pFCName, pFieldExists) = True Then
+                                        If FieldHelper.IsFileGeodatabaseFeatureClass(pFCName, pFieldExists) = True Then
                                             If pFieldExists = False Then
                                                 pGPMessages.ReplaceError(pIdxSplitFields, 2, pParam.DisplayName & StringTable.GetString(139518))
                                                 Exit For
@@ -398,9 +398,9 @@ Namespace QuavaTec
                                 Dim pTargetValue As IGPValue
                                 pTargetValue = m_GPUtil.UnpackGPValue(pGPTargetValuesParam)
                                 pFCName = pTargetValue.GetAsText()
-                                If (pFCName.Contains(StringTable.GetString(51533))) Then pFCName = TextNormalizer.Normalize(pFCName)
+                                If (pFCName.Contains(StringTable.GetString(51533))) Then pFCName = TextNormalizer.FromLayerObjectToStringPath(pFCName)
 
-                                pFieldMod = FieldHelper.GetFieldNameOfShortPath(pFCName)
+                                pFieldMod = FieldHelper.ValidateOutputFilePaths(pFCName)
 
                                 Dim pTable As IDETable = m_GPUtil.DecodeDETable(pSourceValue)
 

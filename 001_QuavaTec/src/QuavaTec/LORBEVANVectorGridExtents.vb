@@ -30,7 +30,7 @@ Public Class LORBEVANVectorGridExtents : Implements IGPFunction
     End Property
     Public ReadOnly Property FullName() As IName Implements IGPFunction.FullName
         Get
-            Return CType(NameFactory.cy(64), IName)
+            Return CType(NameFactory.CreateFunctionName(64), IName)
         End Get
     End Property
     Public ReadOnly Property HelpContext() As Integer Implements IGPFunction.HelpContext
@@ -200,9 +200,9 @@ Public Class LORBEVANVectorGridExtents : Implements IGPFunction
                         ' Paths are normalised before FieldHelper.avo. If it returns an empty
                         ' string, the output schema is left unset.
                         If strName.Contains("\") Then
-                            strName = TextNormalizer.ant(strName)
+                            strName = TextNormalizer.FromLayerObjectToStringPath(strName)
                         End If
-                        Dim strFdName As String = FieldHelper.avo(strName)
+                        Dim strFdName As String = FieldHelper.ValidateOutputFilePaths(strName)
                         If Not strFdName = String.Empty Then
                             ' pFields starts empty, so each of Value, Label and area is added in
                             ' this order.
