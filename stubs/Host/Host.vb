@@ -66,6 +66,18 @@ Module Host
         Console.WriteLine("Enabled: {0}", cmd.Enabled)
         Console.WriteLine("Caption: {0}", cmd.Caption)
         cmd.OnClick()
+        If TypeOf cmd Is ESRI.ArcGIS.SystemUI.IToolControl Then ShowOnToolbar(CType(cmd, ESRI.ArcGIS.SystemUI.IToolControl))
         Return 0
     End Function
+
+    ''' <summary>Drops a tool control on a toolbar and shows the window it hands over in it.</summary>
+    Sub ShowOnToolbar(ByVal tool As ESRI.ArcGIS.SystemUI.IToolControl)
+        Console.WriteLine("OnDrop(toolbar): {0}", tool.OnDrop(ESRI.ArcGIS.SystemUI.esriCmdBarType.esriCmdBarTypeToolbar))
+        Dim window = System.Windows.Forms.Control.FromHandle(New IntPtr(tool.hWnd))
+        Console.WriteLine("Window: {0}", If(window Is Nothing, "none", window.Name))
+        If window Is Nothing Then Return
+        Dim bar As New System.Windows.Forms.Form With {.Text = "Toolbar", .ClientSize = window.Size}
+        bar.Controls.Add(window)
+        bar.ShowDialog()
+    End Sub
 End Module

@@ -215,13 +215,13 @@ Namespace QuavaTec
                 ' collection.
                 bSuccess = exportOutput(sdocName, sDocDesc, sDocFolder, spatialRel, nGraphicSize, Me.LayersTable, m_layerList)
                 If bSuccess Then
-                    mycB.laDisc.Text = g_oMsg.getMessage("completeExp")
+                    mycB.lblText.Text = g_oMsg.getMessage("completeExp")
                     sUserName = g_oMsg.getMessage("completeMessage")
                     bRet = MessageHelper.SetUserData(sUserName, sDlgTitle, True)
                     sUserName = g_oMsg.getMessage("doneExp")
                     bRet = MessageHelper.SetUserData(sUserName, "", False)
                 Else
-                    mycB.laDisc.Text = g_oMsg.getMessage("incompExp")
+                    mycB.lblText.Text = g_oMsg.getMessage("incompExp")
                     sUserName = g_oMsg.getMessage("incompMessage")
                     bRet = MessageHelper.SetUserData(sUserName, sDlgTitle, True)
                     sUserName = g_oMsg.getMessage("doneExp")

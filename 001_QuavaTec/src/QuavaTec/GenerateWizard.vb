@@ -158,7 +158,7 @@ Public Class GenerateWizard
             Dim pFc As ESRI.ArcGIS.Geodatabase.IFeatureClass = FeatureClassBuilder2.FC_CreateAndReplaceCheckExists2(pLayerPath, pLayerName, pShpType, pClose, pHasAtt, pAttDic, pDS, m_pOutputSpRef)
             If Not (pFc Is Nothing) Then
                 LayerLookup.FC_AddLayerToMap(pFc, pMap)
-                x.labCommon.Text = StringTable.GetString(122590)
+                x.lblText.Text = StringTable.GetString(122590)
                 Dim pStr As String = StringTable.GetString(138790)
                 Dim pBreak1 As Boolean = True
                 Dim pRes1 As Boolean = MessageHelper.EcMsg(pStr, pForm, pBreak1)
@@ -168,9 +168,9 @@ Public Class GenerateWizard
                 pRes1 = MessageHelper.EcMsg(pStr, pCaption1, pBreak1)
             Else
                 If pLengthValidType = String.Empty Then
-                    x.labCommon.Text = StringTable.GetString(180998)
+                    x.lblText.Text = StringTable.GetString(180998)
                 Else
-                    x.labCommon.Text = pLengthValidType
+                    x.lblText.Text = pLengthValidType
                 End If
                 Dim pStr As String = StringTable.GetString(138684)
                 Dim pBreak1 As Boolean = True

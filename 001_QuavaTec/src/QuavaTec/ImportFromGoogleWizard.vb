@@ -135,7 +135,7 @@ Public Class ImportFromGoogleWizard
     ''' </summary>
     Private Sub con_FinishClick() Handles WizardControl.FinishClick
         'finish
-        Dim pApp As IApplication = ApplicationHost.GeoApplication
+        Dim pApp As IApplication = ApplicationHost.ArcApplication
         Dim pMap As IMap
         Dim pDoc As IMxDocument = pApp.Document
         pMap = pDoc.FocusMap
@@ -166,11 +166,11 @@ Public Class ImportFromGoogleWizard
                               bLoad,
                               pMap) Then
                 '
-                f1.lisHist.Text = StringTable.GetString(122590)
+                f1.lblText.Text = StringTable.GetString(122590)
                 Call MessageHelper.ReportUserEx(StringTable.GetString(138790), winCap, True)
                 Call MessageHelper.ReportUserEx(StringTable.GetString(138699), "", False)
             Else
-                f1.lisHist.Text = StringTable.GetString(180998)
+                f1.lblText.Text = StringTable.GetString(180998)
                 Call MessageHelper.ReportUserEx(StringTable.GetString(138684), winCap, True)
                 Call MessageHelper.ReportUserEx(StringTable.GetString(138699), "", False)
             End If
