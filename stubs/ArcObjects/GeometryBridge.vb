@@ -50,7 +50,7 @@ Namespace ESRI.ArcGIS.Geometry
             Dim sorted = rings.OrderByDescending(Function(r) Factory.CreatePolygon(r).Area).ToList()
             Dim shells As New List(Of Nts.LinearRing), holes As New Dictionary(Of Nts.LinearRing, List(Of Nts.LinearRing))
             For i As Integer = 0 To sorted.Count - 1
-                Dim probe = Factory.CreatePoint(sorted(i).Coordinates(0))
+                Dim probe = Factory.CreatePolygon(sorted(i)).InteriorPoint
                 Dim around = sorted.Take(i).Where(Function(r) Factory.CreatePolygon(r).Covers(probe)).ToList()
                 If around.Count Mod 2 = 0 Then
                     shells.Add(sorted(i))
