@@ -12,6 +12,8 @@ Public Class FunctionFactory
     ''' </summary>
     Private Shared ReadOnly Tools As New SortedDictionary(Of Integer, Func(Of ESRI.ArcGIS.Geoprocessing.IGPFunction)) From {
         {2, Function() New LORBEVANCalculate},
+        {3, Function() New LORBEVANPointToPolyline},
+        {17, Function() New LORBEVANPointsToPolygons},
         {43, Function() New LORBEVANPolygonCoordinates},
         {44, Function() New LORBEVANPolylineCoordinates}}
 

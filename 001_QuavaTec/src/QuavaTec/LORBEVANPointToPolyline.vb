@@ -29,7 +29,7 @@ Public Class LORBEVANPointToPolyline
 
     Private ReadOnly Property DisplayName() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.DisplayName
         Get
-            Return StringTable.Trans(9280)
+            Return StringTable.GetString(9280)
         End Get
     End Property
 
@@ -47,19 +47,19 @@ Public Class LORBEVANPointToPolyline
 
     Private ReadOnly Property IGPFunction_HelpFile() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.HelpFile
         Get
-            Return My.Application.Info.DirectoryPath & StringTable.Trans(112642)
+            Return My.Application.Info.DirectoryPath & StringTable.GetString(112642)
         End Get
     End Property
 
     Private ReadOnly Property IGPFunction_MetadataFile() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.MetadataFile
         Get
-            Return StringTable.Trans(146777)
+            Return StringTable.GetString(146777)
         End Get
     End Property
 
     Private ReadOnly Property IGPFunction_Name() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Name
         Get
-            Return StringTable.Trans(2138)
+            Return StringTable.GetString(2138)
         End Get
     End Property
 
@@ -91,7 +91,7 @@ Public Class LORBEVANPointToPolyline
             Try
                 Dim gpFC As ESRI.ArcGIS.Geoprocessing.IGPFeatureClassDomain
 
-                uid_field.Value = StringTable.Trans(137257)
+                uid_field.Value = StringTable.GetString(137257)
                 Dim oGPFieldDomain As IGPFieldDomain
                 Dim Params As IArray = New ESRI.ArcGIS.esriSystem.Array
 
@@ -104,8 +104,8 @@ Public Class LORBEVANPointToPolyline
                 Param.Domain = gpFC
                 Param.Value = New GPFeatureLayerClass
                 Param.Direction = esriGPParameterDirection.esriGPParameterDirectionInput
-                Param.DisplayName = StringTable.Trans(138887)
-                Param.Name = StringTable.Trans(138914)
+                Param.DisplayName = StringTable.GetString(138887)
+                Param.Name = StringTable.GetString(138914)
                 Param.Enabled = True
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
 
@@ -116,9 +116,9 @@ Public Class LORBEVANPointToPolyline
                 Param.DataType = New ESRI.ArcGIS.Geodatabase.DEFeatureClassType
                 Param.Value = New ESRI.ArcGIS.Geodatabase.DEFeatureClassClass
                 Param.Direction = esriGPParameterDirection.esriGPParameterDirectionOutput
-                Param.DisplayName = StringTable.Trans(138941)
+                Param.DisplayName = StringTable.GetString(138941)
                 Param.Enabled = True
-                Param.Name = StringTable.Trans(138982)
+                Param.Name = StringTable.GetString(138982)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
 
                 Params.Add(CType(Param, IGPParameter))
@@ -135,12 +135,12 @@ Public Class LORBEVANPointToPolyline
                 Param.Domain = oGPFieldDomain
                 Param.Value = New ESRI.ArcGIS.Geodatabase.FieldClass
                 Param.Direction = esriGPParameterDirection.esriGPParameterDirectionInput
-                Param.DisplayName = StringTable.Trans(146826)
+                Param.DisplayName = StringTable.GetString(146826)
                 Param.Enabled = True
                 ' The dependency name must equal the input parameter's Name (138914), so the field
                 ' list is filled from the chosen input layer.
-                Param.AddDependency(StringTable.Trans(138914))
-                Param.Name = StringTable.Trans(146861)
+                Param.AddDependency(StringTable.GetString(138914))
+                Param.Name = StringTable.GetString(146861)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
                 Param.ControlCLSID = uid_field
                 Params.Add(CType(Param, IGPParameter))
@@ -158,10 +158,10 @@ Public Class LORBEVANPointToPolyline
                 Param.Domain = oGPFieldDomain
                 Param.Value = New ESRI.ArcGIS.Geodatabase.FieldClass
                 Param.Direction = esriGPParameterDirection.esriGPParameterDirectionInput
-                Param.DisplayName = StringTable.Trans(145984)
+                Param.DisplayName = StringTable.GetString(145984)
                 Param.Enabled = True
-                Param.AddDependency(StringTable.Trans(138914))
-                Param.Name = StringTable.Trans(146116)
+                Param.AddDependency(StringTable.GetString(138914))
+                Param.Name = StringTable.GetString(146116)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeOptional
                 Param.ControlCLSID = uid_field
                 Params.Add(CType(Param, IGPParameter))
@@ -177,10 +177,10 @@ Public Class LORBEVANPointToPolyline
                 Param.Domain = oGPFieldDomain
                 Param.Value = New ESRI.ArcGIS.Geodatabase.FieldClass
                 Param.Direction = esriGPParameterDirection.esriGPParameterDirectionInput
-                Param.DisplayName = StringTable.Trans(146143)
+                Param.DisplayName = StringTable.GetString(146143)
                 Param.Enabled = True
-                Param.AddDependency(StringTable.Trans(138914))
-                Param.Name = StringTable.Trans(146275)
+                Param.AddDependency(StringTable.GetString(138914))
+                Param.Name = StringTable.GetString(146275)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeOptional
                 Param.ControlCLSID = uid_field
                 Params.Add(CType(Param, IGPParameter))
@@ -196,10 +196,10 @@ Public Class LORBEVANPointToPolyline
                 Param.Domain = oGPFieldDomain
                 Param.Value = New ESRI.ArcGIS.Geodatabase.FieldClass
                 Param.Direction = esriGPParameterDirection.esriGPParameterDirectionInput
-                Param.DisplayName = StringTable.Trans(146302)
+                Param.DisplayName = StringTable.GetString(146302)
                 Param.Enabled = True
-                Param.AddDependency(StringTable.Trans(138914))
-                Param.Name = StringTable.Trans(146325)
+                Param.AddDependency(StringTable.GetString(138914))
+                Param.Name = StringTable.GetString(146325)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeOptional
                 Param.ControlCLSID = uid_field
                 Params.Add(CType(Param, IGPParameter))
@@ -216,10 +216,10 @@ Public Class LORBEVANPointToPolyline
                 Param.Domain = oGPFieldDomain
                 Param.Value = New ESRI.ArcGIS.Geodatabase.FieldClass
                 Param.Direction = esriGPParameterDirection.esriGPParameterDirectionInput
-                Param.DisplayName = StringTable.Trans(146348)
+                Param.DisplayName = StringTable.GetString(146348)
                 Param.Enabled = True
-                Param.AddDependency(StringTable.Trans(138914))
-                Param.Name = StringTable.Trans(146369)
+                Param.AddDependency(StringTable.GetString(138914))
+                Param.Name = StringTable.GetString(146369)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeOptional
                 Param.ControlCLSID = uid_field
                 Params.Add(CType(Param, IGPParameter))
@@ -252,8 +252,8 @@ Public Class LORBEVANPointToPolyline
 
             ' Access parameters
             Dim gpParam_I_AddSortField As IGPParameter = CType(paramvalues.Element(3), IGPParameter)
-            ' Elements 3 and 4 are read by position. Their field names later decide HasM (element
-            ' 3) and HasZ (element 4) of the output.
+            ' Elements 3 and 4 are read by position. Their field names later decide HasZ (element
+            ' 3) and HasM (element 4) of the output, as Execute passes them as Z and M sources.
             Dim gpValue_I_AddSortField As IGPValue = gpUtils.UnpackGPValue(gpParam_I_AddSortField)
             Dim param_I_AddSortField As String = gpValue_I_AddSortField.GetAsText()
             Dim gpParam_I_AddLineIDField As IGPParameter = CType(paramvalues.Element(4), IGPParameter)
@@ -275,14 +275,14 @@ Public Class LORBEVANPointToPolyline
                             Dim sDatasetName As String = gpValue.GetAsText
                             ' Text containing the 51533 marker is a layer reference and is
                             ' resolved to its feature class name first.
-                            If sDatasetName.Contains(StringTable.Trans(51533)) Then
+                            If sDatasetName.Contains(StringTable.GetString(51533)) Then
                                 sDatasetName = TextNormalizer.FromLayerObjectToStringPath(sDatasetName)
                             End If
                         End If
                     End If
                     If i = 1 Then
                         Dim fc As String = gpValue.GetAsText
-                        If fc.Contains(StringTable.Trans(51533)) Then
+                        If fc.Contains(StringTable.GetString(51533)) Then
                             fc = TextNormalizer.FromLayerObjectToStringPath(fc)
 
                         End If
@@ -305,27 +305,27 @@ Public Class LORBEVANPointToPolyline
                             Dim newFields As IFieldsEdit = clone.Clone
                             ' FindField returns -1 when the name is absent, including when the
                             ' parameter is empty.
-                            Dim fldIndex As Integer = newFields.FindField(param_I_AddLineIDField)
-                            Dim fldIndex2 As Integer = newFields.FindField(param_I_AddSortField)
+                            Dim fldIndex As Integer = newFields.FindField(param_I_AddSortField)
+                            Dim fldIndex2 As Integer = newFields.FindField(param_I_AddLineIDField)
 
                             Dim gpFields As IFields = Nothing
                             ' Picks the field rules by workspace kind. Any other kind is reported
                             ' as an error on the output parameter.
-                            If sName = StringTable.Trans(53541) Then
+                            If sName = StringTable.GetString(53541) Then
                                 gpFields = FieldHelper.GetFeatureClassFields(newFields, Nothing)
-                            ElseIf sName = StringTable.Trans(53651) Or sName = StringTable.Trans(53743) Then
+                            ElseIf sName = StringTable.GetString(53651) Or sName = StringTable.GetString(53743) Then
                                 Dim bool_output As Boolean = True
                                 ' bool_output is set by the helper. False marks the output as an
                                 ' error and stops validation of later parameters.
                                 If FieldHelper.IsFileGeodatabaseFeatureClass(fc, bool_output) Then
                                     If Not bool_output Then
-                                        gpMessages.ReplaceError(i, 2, gpParamInfo.DisplayName & StringTable.Trans(139518))
+                                        gpMessages.ReplaceError(i, 2, gpParamInfo.DisplayName & StringTable.GetString(139518))
                                         Exit For
                                     End If
                                 End If
                                 gpFields = FieldHelper.PrepareFields(newFields)
                             Else
-                                gpMessages.ReplaceError(i, 2, gpParamInfo.DisplayName & StringTable.Trans(139670))
+                                gpMessages.ReplaceError(i, 2, gpParamInfo.DisplayName & StringTable.GetString(139670))
                                 Exit For
 
                             End If
@@ -351,13 +351,13 @@ Public Class LORBEVANPointToPolyline
                             Dim cloneGPvalue As IGPValue = clone.Clone
                             Dim t As IDEFeatureClass = cloneGPvalue
                             t.ShapeType = esriGeometryType.esriGeometryPolyline
-                            ' Z is enabled only when the element 4 field exists in the input.
+                            ' Z is enabled only when the element 3 field exists in the input.
                             If Not fldIndex = -1 Then
                                 t.HasZ = True
                             Else
                                 t.HasZ = False
                             End If
-                            ' M is enabled only when the element 3 field exists in the input.
+                            ' M is enabled only when the element 4 field exists in the input.
                             If Not fldIndex2 = -1 Then
                                 t.HasM = True
                             Else
@@ -380,7 +380,7 @@ Public Class LORBEVANPointToPolyline
         Catch
             ' Any exception becomes one error appended to the messages already produced by
             ' InternalValidate.
-            gpMessages.AddError(2, StringTable.Trans(138329) & Err.Description & StringTable.Trans(138336))
+            gpMessages.AddError(2, StringTable.GetString(138329) & Err.Description & StringTable.GetString(138336))
             Return gpMessages
         End Try
     End Function
@@ -439,10 +439,10 @@ Public Class LORBEVANPointToPolyline
             ' deleted before building; otherwise an error is added.
             If gpUtils.Exists(gpValue) Then
                 If gpEnvironmentManager.OverwriteOutput Then
-                    message.AddWarning(param_I_Output & StringTable.Trans(138355))
+                    message.AddWarning(param_I_Output & StringTable.GetString(138355))
                     gpUtils.Delete(gpValue)
                 Else
-                    message.AddError(2, param_I_Output & StringTable.Trans(138418))
+                    message.AddError(2, param_I_Output & StringTable.GetString(138418))
                 End If
             End If
 
@@ -471,7 +471,7 @@ Public Class LORBEVANPointToPolyline
             If Not fldIndex = -1 Then
                 pField = inputFC.Fields.Field(fldIndex)
                 If pField.Type = esriFieldType.esriFieldTypeGeometry Then
-                    param_I_ShapeField = StringTable.Trans(71206)
+                    param_I_ShapeField = StringTable.GetString(71206)
                 End If
             End If
 
@@ -489,7 +489,7 @@ Public Class LORBEVANPointToPolyline
             If Not fldMIndex = -1 Then
                 pField = inputFC.Fields.Field(fldMIndex)
                 If pField.Type = esriFieldType.esriFieldTypeGeometry Then
-                    param_I_ShapeMField = StringTable.Trans(71206)
+                    param_I_ShapeMField = StringTable.GetString(71206)
                 End If
             End If
 
@@ -515,39 +515,39 @@ Public Class LORBEVANPointToPolyline
 
             param_I_AddPolygonIDField = gpValue.GetAsText
             If Not 2 * ToolConfig.ShapeCodes(5) + ToolConfig.ShapeCodes(2) + ToolConfig.ShapeCodes(9) = 10 Then
-                Dim time As Boolean = ErrorReporter.ShowError(StringTable.Trans(148))
+                Dim time As Boolean = ErrorReporter.ShowError(StringTable.GetString(148))
                 Exit Sub
             End If
 
             ' The license is checked again at run time. On failure the tool returns before any
             ' output is created, and nothing is added to message.
-            If Not LicenseChecker.IsValid(LicenseChecker.GetLicense()) Then
-                ErrorReporter.ShowError(StringTable.Trans(148))
+            If Not LicenseChecker.IsLicenseValid(LicenseChecker.GetLicenseKey()) Then
+                ErrorReporter.ShowError(StringTable.GetString(148))
                 Exit Sub
             End If
-            Dim sFrom As String = StringTable.Trans(139729)
+            Dim sFrom As String = StringTable.GetString(139729)
             Dim sTitre As String = DisplayName
-            Dim sToolNameKey As String = StringTable.Trans(139784)
+            Dim sToolNameKey As String = StringTable.GetString(139784)
             Dim bool As Boolean = True
             ' A status is shown before building. Both exit paths below close it with the 138699
             ' call.
-            MessageHelper.ShowStatus(sToolNameKey, sTitre, bool)
+            MessageHelper.LogAction(sToolNameKey, sTitre, bool)
             ' Argument order must match TableBuilder.PBLToplPLfromFC. The geometry token
             ' replacements above travel in the shape field slots.
-            pFeC = TableBuilder.PBLToplPLfromFC(inputFC, param_I_Output, param_I_AddSortField, param_I_AddLineIDField, StringTable.Trans(8981), param_I_ShapeField, param_I_ShapeMField, param_I_AddPolygonIDField)
+            pFeC = TableBuilder.PBLToplPLfromFC(inputFC, param_I_Output, param_I_AddSortField, param_I_AddLineIDField, StringTable.GetString(8981), param_I_ShapeField, param_I_ShapeMField, param_I_AddPolygonIDField)
             ' Nothing signals that no output was created. This is reported as error 2 and closes
             ' the status.
             If pFeC Is Nothing Then
-                message.AddError(2, StringTable.Trans(138649) & sTitre & sFrom)
-                MessageHelper.ShowStatus(StringTable.Trans(138684), sTitre, True)
-                MessageHelper.ShowStatus(StringTable.Trans(138699), "", False)
+                message.AddError(2, StringTable.GetString(138649) & sTitre & sFrom)
+                MessageHelper.LogAction(StringTable.GetString(138684), sTitre, True)
+                MessageHelper.LogAction(StringTable.GetString(138699), "", False)
                 Exit Sub
             End If
-            MessageHelper.ShowStatus(StringTable.Trans(138790), sTitre, True)
-            MessageHelper.ShowStatus(StringTable.Trans(138699), "", False)
+            MessageHelper.LogAction(StringTable.GetString(138790), sTitre, True)
+            MessageHelper.LogAction(StringTable.GetString(138699), "", False)
         Catch
             ' Exceptions are turned into a tool error and are not rethrown to the framework.
-            message.AddError(2, StringTable.Trans(146894) & Err.Description)
+            message.AddError(2, StringTable.GetString(146894) & Err.Description)
         End Try
 
     End Sub

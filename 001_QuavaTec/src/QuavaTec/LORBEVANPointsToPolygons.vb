@@ -90,7 +90,7 @@ Public Class LORBEVANPointsToPolygons
     Private Function IGPFunction_IsLicensed() As Boolean _
       Implements IGPFunction.IsLicensed
         ' When this returns False, the geoprocessing framework will not run the tool.
-        Return LicenseChecker.IsGPExtensionEnabled()
+        Return LicenseChecker.IsLicensed()
     End Function
 
     Private ReadOnly Property IGPFunction_ParameterInfo() As IArray _
@@ -264,7 +264,7 @@ Public Class LORBEVANPointsToPolygons
         Dim strOutFeatureClassType As String = String.Empty
         Dim pMessages As IGPMessages = New GPMessages
         Try
-            ErrorReporter.CheckExtensions()
+            ErrorReporter.ClearErrors()
 
             ' First get the messages from the original validate.
             If v_paramvalues Is Nothing Then v_paramvalues = CType(IGPFunction_ParameterInfo, IArray)
@@ -338,9 +338,9 @@ Public Class LORBEVANPointsToPolygons
 
                             Dim vGeoB As IClone
                             Dim newFields As IFields = Nothing
-                            If strOutFeatureClassType = "PolyLine" Then
+                            If strOutFeatureClassType = StringTable.GetString(53541) Then
                                 newFields = FieldHelper.GetFeatureClassFields(pNewFieldsEdit, Nothing)
-                            ElseIf strOutFeatureClassType = "Polygon" Or strOutFeatureClassType = "MultiPatch" Then
+                            ElseIf strOutFeatureClassType = StringTable.GetString(53651) Or strOutFeatureClassType = StringTable.GetString(53743) Then
                                 Dim bIsValid As Boolean = True
                                 If FieldHelper.IsFileGeodatabaseFeatureClass(outFeaturename, bIsValid) Then
                                     If Not bIsValid Then
@@ -350,7 +350,7 @@ Public Class LORBEVANPointsToPolygons
                                         Exit For
                                     End If
                                 End If
-                                ' Polygon and MultiPatch outputs both get polygon fields.
+                                ' Both geodatabase kinds get the same fields.
                                 newFields = FieldHelper.PrepareFields(pNewFieldsEdit)
                             Else
                                 ' Any other reported type is rejected as an output.
@@ -502,13 +502,13 @@ Public Class LORBEVANPointsToPolygons
             ' example, 3, 2 and 2 give 2×3 + 2 + 2 = 10. Otherwise the tool reports an error and
             ' stops before building anything.
             If Not (2 * ToolConfig.ShapeCodes(5) + ToolConfig.ShapeCodes(2) + ToolConfig.ShapeCodes(9)) = 10 Then
-                ErrorReporter.ReportError(StringTable.GetString(148))
+                ErrorReporter.ShowError(StringTable.GetString(148))
                 Return
             End If
 
             ' A second gate uses the same message and also returns without building.
             If Not LicenseChecker.IsLicenseValid(LicenseChecker.GetLicenseKey()) Then
-                ErrorReporter.ReportError(StringTable.GetString(148))
+                ErrorReporter.ShowError(StringTable.GetString(148))
                 Return
             End If
 
@@ -518,7 +518,7 @@ Public Class LORBEVANPointsToPolygons
             Dim helptopic As String = StringTable.GetString(139784)
             Dim [short] As Boolean = True
 
-            MessageHelper.ShowStatus(helptopic, displayname, [short])
+            MessageHelper.LogAction(helptopic, displayname, [short])
             ' Returns Nothing on failure. The output name is passed as text, so the builder
             ' creates it from that name.
             Dim pOutfc As IFeatureClass = TableBuilder.PointToPolygon(InputPointFC, strOutFeatureClass, inGroupName, inGeoName, StringTable.GetString(8814), inObjectGroup, inObjectName, inGeoZ)
@@ -529,22 +529,22 @@ Public Class LORBEVANPointsToPolygons
 
                 helptopic = StringTable.GetString(138684)
                 [short] = True
-                MessageHelper.ShowStatus(helptopic, displayname, [short])
+                MessageHelper.LogAction(helptopic, displayname, [short])
 
                 helptopic = StringTable.GetString(138699)
                 [short] = False
-                MessageHelper.ShowStatus(helptopic, "", [short])
+                MessageHelper.LogAction(helptopic, "", [short])
 
                 Return
             End If
 
             helptopic = StringTable.GetString(138790)
             [short] = True
-            MessageHelper.ShowStatus(helptopic, displayname, [short])
+            MessageHelper.LogAction(helptopic, displayname, [short])
 
             helptopic = StringTable.GetString(138699)
             [short] = False
-            MessageHelper.ShowStatus(helptopic, "", [short])
+            MessageHelper.LogAction(helptopic, "", [short])
         Catch
             ' Errors thrown by any step, including a null input feature class, end up here as one
             ' GP error.
