@@ -132,6 +132,7 @@ Namespace ESRI.ArcGIS.Geometry
     Public Interface ITopologicalOperator
         ReadOnly Property IsKnownSimple() As Boolean
         Sub Simplify()
+        Function Intersect(ByVal other As IGeometry, ByVal resultDimension As esriGeometryDimension) As IGeometry
     End Interface
 
     Public Interface ITopologicalOperator2

@@ -12,6 +12,7 @@ Public Class FunctionFactory
     ''' </summary>
     Private Shared ReadOnly Tools As New SortedDictionary(Of Integer, Func(Of ESRI.ArcGIS.Geoprocessing.IGPFunction)) From {
         {2, Function() New LORBEVANCalculate},
+        {19, Function() New LORBEVANBuildThiessen},
         {43, Function() New LORBEVANPolygonCoordinates},
         {44, Function() New LORBEVANPolylineCoordinates}}
 

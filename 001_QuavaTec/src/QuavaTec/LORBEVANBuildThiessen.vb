@@ -382,35 +382,35 @@ Namespace QuavaTec
                 pBoolean = pGPBoolean.Value
 
                 If Not 2 * ToolConfig.ShapeCodes(5) + ToolConfig.ShapeCodes(2) + ToolConfig.ShapeCodes(9) = 10 Then
-                    Dim vError3 As Boolean = ErrorReporter.ExitGPTool("")
+                    Dim vError3 As Boolean = ErrorReporter.ShowError("")
                     Return
                 End If
 
                 ' The license level is checked again at run time, and the tool stops before any
                 ' output is created if it fails.
-                If LicenseChecker.CheckLevel(LicenseChecker.GetLicenseLevel()) = False Then
-                    Dim vError4 As Boolean = ErrorReporter.ExitGPTool("")
+                If LicenseChecker.IsLicenseValid(LicenseChecker.GetLicenseKey()) = False Then
+                    Dim vError4 As Boolean = ErrorReporter.ShowError("")
                     Return
                 End If
 
                 Dim vPoint As String = String.Empty
                 Dim vShape As String = "Thiessen Polygons"
-                MessageHelper.ExitGPMessage(StringTable.GetString(85648), vShape, True)
+                MessageHelper.LogAction(StringTable.GetString(85648), vShape, True)
 
                 'Run Routine
-                Dim pFClass As IFeatureClass = AppPaths.CreateThiessen(pIFeatClss, vGPString, vArea, pBoolean, vPoint)
+                Dim pFClass As IFeatureClass = AppPaths.CreateThiessen(pIFeatClss, pQueryFilter1, vGPString, vArea, pBoolean, vPoint)
 
                 ' A Nothing result means no output was produced; the error message names the shape
                 ' type followed by vPoint.
                 If pFClass Is Nothing Then
                     message.AddError(2, "Error generating layer: " & vShape & vPoint)
-                    Dim vMsgBool1 As Boolean = MessageHelper.ExitGPMessage(StringTable.GetString(138684), vShape, True)
-                    Dim vMsgBool2 As Boolean = MessageHelper.ExitGPMessage(StringTable.GetString(138699), "", False)
+                    Dim vMsgBool1 As Boolean = MessageHelper.LogAction(StringTable.GetString(138684), vShape, True)
+                    Dim vMsgBool2 As Boolean = MessageHelper.LogAction(StringTable.GetString(138699), "", False)
                     Return
                 End If
 
-                MessageHelper.ExitGPMessage(StringTable.GetString(138790), vShape, True)
-                Dim vMsgBool As Boolean = MessageHelper.ExitGPMessage(StringTable.GetString(138699), "", False)
+                MessageHelper.LogAction(StringTable.GetString(138790), vShape, True)
+                Dim vMsgBool As Boolean = MessageHelper.LogAction(StringTable.GetString(138699), "", False)
 
             Catch ex As Exception
                 ' Any exception during execution is reported as an error message and is not
