@@ -14,6 +14,7 @@ Public Class FunctionFactory
         {2, Function() New LORBEVANCalculate},
         {3, Function() New LORBEVANPointToPolyline},
         {17, Function() New LORBEVANPointsToPolygons},
+        {19, Function() New LORBEVANBuildThiessen},
         {43, Function() New LORBEVANPolygonCoordinates},
         {44, Function() New LORBEVANPolylineCoordinates}}
 
