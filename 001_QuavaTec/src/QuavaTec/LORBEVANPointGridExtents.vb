@@ -90,7 +90,7 @@ Public Class LORBEVANPointGridExtents
 
     Private Function IsLicensed() As Boolean Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.IsLicensed
 
-        Return LicenseChecker.IsProductLicensed()
+        Return LicenseChecker.IsLicensed()
     End Function
 
     Private ReadOnly Property ParameterInfo() As ESRI.ArcGIS.esriSystem.IArray Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.ParameterInfo
@@ -209,7 +209,7 @@ Public Class LORBEVANPointGridExtents
         Dim i As Integer
 
         Try
-            ErrorReporter.ResetErrors()
+            ErrorReporter.ClearErrors()
 
             ' Get the parameter info array from the parameters that were passed in.
             ' This array should contain the correct data types.
@@ -468,7 +468,7 @@ Public Class LORBEVANPointGridExtents
             If status2 <> 10 Then
 
                 Dim blnError2 As Boolean = False
-                blnError2 = ErrorReporter.ReportError(StringTable.GetString(148))
+                blnError2 = ErrorReporter.ShowError(StringTable.GetString(148))
 
                 ' This exit and the one below report through ErrorReporter only. No error is added
                 ' to the geoprocessing messages.
@@ -478,11 +478,11 @@ Public Class LORBEVANPointGridExtents
 
             '*****************************************************
 
-            Dim LicCode = LicenseChecker.GetLicenseCode()
+            Dim LicCode = LicenseChecker.GetLicenseKey()
 
-            If Not LicenseChecker.IsLicenseAllowed(LicCode) Then
+            If Not LicenseChecker.IsLicenseValid(LicCode) Then
                 Dim blnError As Boolean = False
-                blnError = ErrorReporter.ReportError(StringTable.GetString(148))
+                blnError = ErrorReporter.ShowError(StringTable.GetString(148))
                 Exit Sub
             End If
 
@@ -494,7 +494,7 @@ Public Class LORBEVANPointGridExtents
 
             ' The start message is shown before the grid is built. Both outcomes below follow it
             ' with a closing message.
-            MessageHelper.ShowMessage(startTag, optionalTag, True)
+            MessageHelper.LogAction(startTag, optionalTag, True)
 
             '***************************************************        
             Dim JSondata As IFeatureClass = GridExtentBuilder.CreatePointGrid(JSON_filename2, extent, outCS, gTypeStr, cellXStr, cellYStr)
@@ -504,16 +504,16 @@ Public Class LORBEVANPointGridExtents
             If JSondata Is Nothing Then
                 message.AddError(2, StringTable.GetString(138649) & optionalTag & endTag)
                 Dim startTag3 As String = StringTable.GetString(138684)
-                MessageHelper.ShowMessage(startTag3, optionalTag, True)
+                MessageHelper.LogAction(startTag3, optionalTag, True)
                 Dim endTag3 As String = StringTable.GetString(138699)
                 Dim optionalTag3 As String = ""
-                MessageHelper.ShowMessage(endTag3, optionalTag3, False)
+                MessageHelper.LogAction(endTag3, optionalTag3, False)
             Else
                 Dim startTag2 As String = StringTable.GetString(138790)
-                MessageHelper.ShowMessage(startTag2, optionalTag, True)
+                MessageHelper.LogAction(startTag2, optionalTag, True)
                 Dim endTag2 As String = StringTable.GetString(138699)
                 Dim optionalTag2 As String = ""
-                MessageHelper.ShowMessage(endTag2, optionalTag2, False)
+                MessageHelper.LogAction(endTag2, optionalTag2, False)
             End If
         Catch ex As Exception
             ' Any exception during the run becomes a tool error, and the closing messages above

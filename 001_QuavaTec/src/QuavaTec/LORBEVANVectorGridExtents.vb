@@ -62,7 +62,7 @@ Public Class LORBEVANVectorGridExtents : Implements IGPFunction
         Return Nothing
     End Function
     Public Function IsLicensed() As Boolean Implements IGPFunction.IsLicensed
-        Return LicenseChecker.bbx()
+        Return LicenseChecker.IsLicensed()
     End Function
     ''' <summary>
     ''' Validate and Execute read parameters by position, so adding, removing or reordering entries
@@ -177,7 +177,7 @@ Public Class LORBEVANVectorGridExtents : Implements IGPFunction
         Dim pGPMessage As IGPMessage
         Dim pGPMessages As IGPMessages = New GPMessages
         Try
-            ErrorReporter.ex()
+            ErrorReporter.ClearErrors()
 
             'Cache the Parameter array
             If m_pParamArray Is Nothing Then
@@ -197,7 +197,7 @@ Public Class LORBEVANVectorGridExtents : Implements IGPFunction
                 If m_pGPValue.IsEmpty = False Then
                     If intI = 0 Then
                         Dim strName As String = m_pGPValue.GetAsText
-                        ' Paths are normalised before FieldHelper.avo. If it returns an empty
+                        ' Paths are normalised before FieldHelper.ValidateOutputFilePaths. If it returns an empty
                         ' string, the output schema is left unset.
                         If strName.Contains("\") Then
                             strName = TextNormalizer.FromLayerObjectToStringPath(strName)
@@ -391,14 +391,14 @@ Public Class LORBEVANVectorGridExtents : Implements IGPFunction
 
             'Integrity test
             If Not 2 * ToolConfig.ShapeCodes(5) + ToolConfig.ShapeCodes(2) + ToolConfig.ShapeCodes(9) = 10 Then
-                Dim bolReturn3 As Boolean = ErrorReporter.ew("Unexpected error 148")
+                Dim bolReturn3 As Boolean = ErrorReporter.ShowError("Unexpected error 148")
                 Return
             End If
 
             ' A failed licence check also aborts through ErrorReporter.ew with the same error
             ' text.
-            If Not LicenseChecker.bcn(LicenseChecker.bbv()) Then
-                Dim bolReturn5 As Boolean = ErrorReporter.ew("Unexpected error 148")
+            If Not LicenseChecker.IsLicenseValid(LicenseChecker.GetLicenseKey()) Then
+                Dim bolReturn5 As Boolean = ErrorReporter.ShowError("Unexpected error 148")
                 Return
             End If
 
@@ -408,9 +408,9 @@ Public Class LORBEVANVectorGridExtents : Implements IGPFunction
             Dim strOutLyr As String = Me.DisplayName
             Dim pPrjLayer As IFeatureClass
 
-            MessageHelper.asj("Processing ", strOutLyr, True)
+            MessageHelper.LogAction("Processing ", strOutLyr, True)
 
-            pPrjLayer = GridExtentBuilder.mx( _
+            pPrjLayer = GridExtentBuilder.CreateVectorGrid( _
                   strOutFdLayer, pGPEnvelope, pSpatRef, strType, _
                   dblSnap, dblBuffer)
 
@@ -418,13 +418,13 @@ Public Class LORBEVANVectorGridExtents : Implements IGPFunction
             ' reset to Ready before leaving.
             If pPrjLayer Is Nothing Then
                 message.AddError(2, """" & strOutLyr & strFailed)
-                MessageHelper.asj("Operation aborted - return to dialog ...", strOutLyr, True)
-                Dim bolReturn2 As Boolean = MessageHelper.asj("Ready", "", False)
+                MessageHelper.LogAction("Operation aborted - return to dialog ...", strOutLyr, True)
+                Dim bolReturn2 As Boolean = MessageHelper.LogAction("Ready", "", False)
                 Exit Sub
             End If
 
-            Dim bolReturn As Boolean = MessageHelper.asj("Operation completed", strOutLyr, True)
-            MessageHelper.asj("Ready", "", False)
+            Dim bolReturn As Boolean = MessageHelper.LogAction("Operation completed", strOutLyr, True)
+            MessageHelper.LogAction("Ready", "", False)
         Catch
             ' Every failure after the parameters are read, including conversion errors, ends here
             ' as a single error message.
