@@ -16,7 +16,9 @@ Public Class FunctionFactory
         {17, Function() New LORBEVANPointsToPolygons},
         {19, Function() New LORBEVANBuildThiessen},
         {43, Function() New LORBEVANPolygonCoordinates},
-        {44, Function() New LORBEVANPolylineCoordinates}}
+        {44, Function() New LORBEVANPolylineCoordinates},
+        {63, Function() New LORBEVANPointGridExtents},
+        {64, Function() New LORBEVANVectorGridExtents}}
 
     ''' <summary>A new tool of the number, Nothing when no tool of the build has it.</summary>
     Friend Shared Function CreateTool(ByVal index As Integer) As ESRI.ArcGIS.Geoprocessing.IGPFunction
