@@ -87,7 +87,7 @@ Namespace QuavaTec
 
         Function IsLicensed() As Boolean Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.IsLicensed
             ' When this returns False, the tool cannot be run.
-            Return LicenseChecker.CheckLicense()
+            Return LicenseChecker.IsLicensed()
         End Function
 
         ''' <summary>
@@ -272,7 +272,7 @@ Namespace QuavaTec
             Dim fieldErrorDesc As String
 
             Try
-                ErrorReporter.checkSupportFiles()
+                ErrorReporter.ClearErrors()
 
                 ' The parameter definitions are built once per instance and reused on later
                 ' Validate calls.
@@ -341,9 +341,9 @@ Namespace QuavaTec
                                 ' Each recognised extension adds its own field set. Any other
                                 ' extension is reported as a wrong output type, and validation
                                 ' stops.
-                                If [error] = My.Resources.PointsExt Then
+                                If [error] = StringTable.GetString(53541) Then
                                     outFields2 = FieldHelper.GetFeatureClassFields(outFields1, Nothing)
-                                ElseIf [error] = My.Resources.PolgonsExt Or [error] = My.Resources.LinesExt Then
+                                ElseIf [error] = StringTable.GetString(53651) Or [error] = StringTable.GetString(53743) Then
                                     Dim nextbool As Boolean = True
 
                                     ' The helper sets nextbool by reference. An error is raised
@@ -658,7 +658,7 @@ Namespace QuavaTec
                     Return
                 End If
 
-                If Not LicenseChecker.checkGeoWizLicenseCommercial(LicenseChecker.GetLicenseLevel()) Then
+                If Not LicenseChecker.IsLicenseValid(LicenseChecker.GetLicenseKey()) Then
                     ErrorReporter.ShowError(My.Resources.GPLicenseError)
                     Return
 
@@ -667,7 +667,7 @@ Namespace QuavaTec
                 Dim symbType As String = My.Resources.ETSimplifyPolygons
                 Dim functioname As String = DisplayName()
                 Dim geowizOK As Boolean = True
-                MessageHelper.setStepProgressorMessage("Creating the new feature class", functioname, geowizOK)
+                MessageHelper.LogAction("Creating the new feature class", functioname, geowizOK)
 
                 ' A Nothing result signals failure: an error is added, and the progressor shows
                 ' the error before it is hidden.
@@ -675,15 +675,15 @@ Namespace QuavaTec
 
                 If resultingFC Is Nothing Then
                     message.AddError(2, My.Resources.GPErrorIn + functioname + symbType)
-                    MessageHelper.setStepProgressorMessage(My.Resources.GPFunctionError, functioname, True)
-                    MessageHelper.setStepProgressorMessage(My.Resources.GPHideStepProgressor, "", False)
+                    MessageHelper.LogAction(My.Resources.GPFunctionError, functioname, True)
+                    MessageHelper.LogAction(My.Resources.GPHideStepProgressor, "", False)
                     Return
                 End If
 
-                MessageHelper.setStepProgressorMessage(My.Resources.GPFunctionFinishedNoError, functioname, True)
+                MessageHelper.LogAction(My.Resources.GPFunctionFinishedNoError, functioname, True)
                 ' The progressor is hidden after the final status on both the success and the
                 ' failure path.
-                MessageHelper.setStepProgressorMessage(My.Resources.GPHideStepProgressor, "", False)
+                MessageHelper.LogAction(My.Resources.GPHideStepProgressor, "", False)
 
             Catch ex As Exception
                 ' Exceptions during the run likewise become a single error message.

@@ -71,7 +71,7 @@ Public Class LORBEVANPolygonCharacteristics
     End Function
 
     Private Function IsLicensed() As Boolean Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.IsLicensed
-        Dim licensed As Boolean = LicenseChecker.CheckLicense()
+        Dim licensed As Boolean = LicenseChecker.IsLicensed()
         Return licensed
     End Function
 
@@ -145,7 +145,7 @@ Public Class LORBEVANPolygonCharacteristics
         Dim msgs As IGPMessages = New GPMessagesClass
         Try
             ' Clears any earlier errors so each validation reports only its own.
-            ErrorReporter.Reset()
+            ErrorReporter.ClearErrors()
             Dim outValues As IGPValue
             Dim outDET As IDETable
 
@@ -301,7 +301,7 @@ Public Class LORBEVANPolygonCharacteristics
             Else
 
                 'Check the license
-                If Not LicenseChecker.CheckArcInfoLicense(LicenseChecker.GetArcInfoLicense()) Then
+                If Not LicenseChecker.IsLicenseValid(LicenseChecker.GetLicenseKey()) Then
 
                     Dim reported As Boolean = ErrorReporter.ShowError(StringTable.GetString(148))
 
@@ -313,7 +313,7 @@ Public Class LORBEVANPolygonCharacteristics
             Dim loc1 As String = DisplayName
             Dim info1 As String = StringTable.GetString(139784)
             Dim output1 As Boolean = True
-            MessageHelper.SetupMessage(info1, loc1, output1)
+            MessageHelper.LogAction(info1, loc1, output1)
 
             ' CShort cannot overflow here because the domain keeps precision within 0 to 8.
             bOKShape = DissolveRunner.Run(inFL, CShort(intPrecision))
@@ -324,19 +324,19 @@ Public Class LORBEVANPolygonCharacteristics
                 message.AddError(2, StringTable.GetString(138649) & loc1 & tablename)
                 Dim inputLocation As String = StringTable.GetString(138684)
                 Dim inputoutput As Boolean = True
-                MessageHelper.SetupMessage(inputLocation, loc1, inputoutput)
+                MessageHelper.LogAction(inputLocation, loc1, inputoutput)
                 strWarning = StringTable.GetString(138699)
                 inputoutput = False
-                MessageHelper.SetupMessage(strWarning, "", inputoutput)
+                MessageHelper.LogAction(strWarning, "", inputoutput)
                 Exit Sub
             Else
                 strWarning = StringTable.GetString(138790)
                 output1 = True
-                MessageHelper.SetupMessage(strWarning, loc1, output1)
+                MessageHelper.LogAction(strWarning, loc1, output1)
                 strWarning = StringTable.GetString(138699)
                 info1 = ""
                 output1 = False
-                MessageHelper.SetupMessage(strWarning, info1, output1)
+                MessageHelper.LogAction(strWarning, info1, output1)
             End If
 
         Catch
