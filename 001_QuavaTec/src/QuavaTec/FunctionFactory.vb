@@ -18,7 +18,9 @@ Public Class FunctionFactory
         {43, Function() New LORBEVANPolygonCoordinates},
         {44, Function() New LORBEVANPolylineCoordinates},
         {63, Function() New LORBEVANPointGridExtents},
-        {64, Function() New LORBEVANVectorGridExtents}}
+        {64, Function() New LORBEVANVectorGridExtents},
+        {89, Function() New LORBEVANPolygonCharacteristics},
+        {136, Function() New LORBEVANDissolvePolygons}}
 
     ''' <summary>A new tool of the number, Nothing when no tool of the build has it.</summary>
     Friend Shared Function CreateTool(ByVal index As Integer) As ESRI.ArcGIS.Geoprocessing.IGPFunction
