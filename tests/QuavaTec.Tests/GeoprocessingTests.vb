@@ -82,7 +82,7 @@ Public Class GeoprocessingTests
             Assert.Equal(name.Name, factory.GetFunction(name.Name).Name)
             name = names.Next()
         Loop
-        Assert.Equal({"2109", "Polygon Coordinates", "LORBEVANPolylineCoordinates"}, published.ToArray())
+        Assert.Equal({"2109", "Polygon Coordinates", "LORBEVANPolylineCoordinates", "3467", "ET_GeoWizards_SplitPolylines"}, published.ToArray())
         Assert.Null(factory.GetFunction("missing"))
     End Sub
 

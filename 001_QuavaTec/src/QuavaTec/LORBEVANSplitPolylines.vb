@@ -59,7 +59,7 @@ Namespace QuavaTec
     End Function
 
     Private Function IGPFunction_IsLicensed() As Boolean Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.IsLicensed
-      Return LicenseChecker.ETLicenseValid()
+      Return LicenseChecker.IsLicensed()
     End Function
 
     Private ReadOnly Property IGPFunction_ParameterInfo() As ESRI.ArcGIS.esriSystem.IArray Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.ParameterInfo
@@ -120,11 +120,11 @@ Namespace QuavaTec
           param.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
           Dim point_sourceDomain As IGPCodedValueDomain = New GPCodedValueDomain
           ' The first code added here is the point source that works without a position value.
-          point_sourceDomain.AddStringCode(StringTable.GetTranslatedString(71596), StringTable.GetTranslatedString(71596))
-          point_sourceDomain.AddStringCode(StringTable.GetTranslatedString(104976), StringTable.GetTranslatedString(104976))
-          point_sourceDomain.AddStringCode(StringTable.GetTranslatedString(105007), StringTable.GetTranslatedString(105007))
-          point_sourceDomain.AddStringCode(StringTable.GetTranslatedString(105034), StringTable.GetTranslatedString(105034))
-          point_sourceDomain.AddStringCode(StringTable.GetTranslatedString(104930), StringTable.GetTranslatedString(104930))
+          point_sourceDomain.AddStringCode(StringTable.GetString(71596), StringTable.GetString(71596))
+          point_sourceDomain.AddStringCode(StringTable.GetString(104976), StringTable.GetString(104976))
+          point_sourceDomain.AddStringCode(StringTable.GetString(105007), StringTable.GetString(105007))
+          point_sourceDomain.AddStringCode(StringTable.GetString(105034), StringTable.GetString(105034))
+          point_sourceDomain.AddStringCode(StringTable.GetString(104930), StringTable.GetString(104930))
           param.Domain = point_sourceDomain
           [paramArray].Add(param)
 
@@ -140,16 +140,16 @@ Namespace QuavaTec
 
           param = New GPParameter
           Dim columnClsid As ESRI.ArcGIS.esriSystem.UID = New UIDClass
-          columnClsid.Value = StringTable.GetTranslatedString(137257)
+          columnClsid.Value = StringTable.GetString(137257)
 
           codedValueDomain = New GPCodedValueDomain
           ' The order of these method codes is what the comments in Validate mean by first to
           ' fifth code.
-          codedValueDomain.AddStringCode(StringTable.GetTranslatedString(86257), StringTable.GetTranslatedString(86257))
-          codedValueDomain.AddStringCode(StringTable.GetTranslatedString(55447), StringTable.GetTranslatedString(55447))
-          codedValueDomain.AddStringCode(StringTable.GetTranslatedString(55426), StringTable.GetTranslatedString(55426))
-          codedValueDomain.AddStringCode(StringTable.GetTranslatedString(171461), StringTable.GetTranslatedString(171461))
-          codedValueDomain.AddStringCode(StringTable.GetTranslatedString(102070), StringTable.GetTranslatedString(102070))
+          codedValueDomain.AddStringCode(StringTable.GetString(86257), StringTable.GetString(86257))
+          codedValueDomain.AddStringCode(StringTable.GetString(55447), StringTable.GetString(55447))
+          codedValueDomain.AddStringCode(StringTable.GetString(55426), StringTable.GetString(55426))
+          codedValueDomain.AddStringCode(StringTable.GetString(171461), StringTable.GetString(171461))
+          codedValueDomain.AddStringCode(StringTable.GetString(102070), StringTable.GetString(102070))
 
           valueDomain1 = New GPFieldDomain
           valueDomain1.AddType(esriFieldType.esriFieldTypeDouble)
@@ -185,7 +185,7 @@ Namespace QuavaTec
           fieldName.AddDataType(dataType2, "Value", 10, columnClsid)
 
           dataType3 = New FieldType
-          fieldName.AddDataType(dataType3, StringTable.GetTranslatedString(171494), 10, columnClsid)
+          fieldName.AddDataType(dataType3, StringTable.GetString(171494), 10, columnClsid)
           param.DataType = fieldName
 
           ' Initialize the value table
@@ -221,7 +221,7 @@ Namespace QuavaTec
       Dim pOutMsgs As IGPMessages = New GPMessages
       Dim PinFC As IFeatureClass = Nothing
       Try
-        ErrorReporter.HandleEvent()
+        ErrorReporter.ClearErrors()
         'set the initial value during the first execution of validate
         If m_parameters Is Nothing Then m_parameters = IGPFunction_ParameterInfo
         pOutMsgs = m_GPUtilities.InternalValidate(m_parameters, paramvalues, updateValues, True, envMgr)
@@ -246,7 +246,7 @@ Namespace QuavaTec
                 If m_GPUtilities.Exists(m_value) Then
                   Dim sInValue As String
                   sInValue = m_value.GetAsText
-                  If sInValue.Contains(StringTable.GetTranslatedString(51533)) Then sInValue = TextNormalizer.FromLayerObjectToStringPath(sInValue)
+                  If sInValue.Contains(StringTable.GetString(51533)) Then sInValue = TextNormalizer.FromLayerObjectToStringPath(sInValue)
                 End If
 
               Case 1
@@ -255,7 +255,7 @@ Namespace QuavaTec
                 Dim pClone As IClone, pCloneFields As IFieldsEdit
                 Dim sOutline As String
                 sOutline = m_value.GetAsText
-                If sOutline.Contains(StringTable.GetTranslatedString(51533)) Then sOutline = TextNormalizer.FromLayerObjectToStringPath(sOutline)
+                If sOutline.Contains(StringTable.GetString(51533)) Then sOutline = TextNormalizer.FromLayerObjectToStringPath(sOutline)
                 Dim sPath As String = FieldHelper.ValidateOutputFilePaths(sOutline)
                 If sPath <> String.Empty Then
                   Dim pValueIn As IGPValue, GPvaluein As IGPParameter
@@ -274,21 +274,21 @@ Namespace QuavaTec
 
                   ' The path kind decides how the fields are prepared. A kind other than these
                   ' three ends validation with an error.
-                  If sPath = StringTable.GetTranslatedString(53541) Then
+                  If sPath = StringTable.GetString(53541) Then
                     pResultFields = FieldHelper.GetFeatureClassFields(pCloneFields, Nothing)
-                  ElseIf sPath = StringTable.GetTranslatedString(53651) Or sPath = StringTable.GetTranslatedString(53743) Then
+                  ElseIf sPath = StringTable.GetString(53651) Or sPath = StringTable.GetString(53743) Then
                     Dim bIsValid As Boolean = True
                     ' The workspace check may succeed yet set bIsValid to False. That case is
                     ' reported as an invalid output.
                     If FieldHelper.IsFileGeodatabaseFeatureClass(sOutline, bIsValid) Then
                       If bIsValid = False Then
-                        pOutMsgs.ReplaceError(i, 2, pParam.DisplayName & StringTable.GetTranslatedString(139518))
+                        pOutMsgs.ReplaceError(i, 2, pParam.DisplayName & StringTable.GetString(139518))
                         Exit For
                       End If
                     End If
                     pResultFields = FieldHelper.PrepareFields(pCloneFields)
                   Else
-                    pOutMsgs.ReplaceError(i, 2, pParam.DisplayName & StringTable.GetTranslatedString(139670))
+                    pOutMsgs.ReplaceError(i, 2, pParam.DisplayName & StringTable.GetString(139670))
                     Exit For
                   End If
 
@@ -331,7 +331,7 @@ Namespace QuavaTec
                 ' Text that is not a number makes CDbl throw. The Catch below then reports it as a
                 ' general validation error, not as a message on this parameter.
                 If CDbl(m_value.GetAsText) < 0 Then
-                  pOutMsgs.ReplaceError(i, 2, pParam.DisplayName & StringTable.GetTranslatedString(138258))
+                  pOutMsgs.ReplaceError(i, 2, pParam.DisplayName & StringTable.GetString(138258))
                 End If
               Case 4
                 'attributes change
@@ -350,7 +350,7 @@ Namespace QuavaTec
                 ' The path is taken from the output parameter (index 1), even though the variable
                 ' is named inName.
                 inName = outGPValue.GetAsText
-                If inName.Contains(StringTable.GetTranslatedString(51533)) Then inName = TextNormalizer.FromLayerObjectToStringPath(inName)
+                If inName.Contains(StringTable.GetString(51533)) Then inName = TextNormalizer.FromLayerObjectToStringPath(inName)
                 Dim sPath As String = FieldHelper.ValidateOutputFilePaths(inName)
 
                 Dim pDETable As IDETable, pDEInFeatClass As IDEFeatureClass = Nothing
@@ -389,7 +389,7 @@ Namespace QuavaTec
                         ' An empty method cell is filled with the first method code, which is also
                         ' the default that Execute uses.
                         If valueCell.IsEmpty Then
-                          pGPString.Value = StringTable.GetTranslatedString(86257)
+                          pGPString.Value = StringTable.GetString(86257)
                           pValueTable.SetValue(t, 1, pGPString)
                           pOutMsgs.ReplaceMessage(i, "")
                         Else
@@ -399,23 +399,23 @@ Namespace QuavaTec
                           If pField.Type <= esriFieldType.esriFieldTypeDouble Then
                             ' A numeric field accepts the first, third, fourth and fifth method
                             ' codes. Any other value is reset to the first code.
-                            If sFieldValue <> StringTable.GetTranslatedString(86257) And sFieldValue <> StringTable.GetTranslatedString(55426) And sFieldValue <> StringTable.GetTranslatedString(171461) And sFieldValue <> StringTable.GetTranslatedString(102070) Then
-                              pGPString.Value = StringTable.GetTranslatedString(86257)
+                            If sFieldValue <> StringTable.GetString(86257) And sFieldValue <> StringTable.GetString(55426) And sFieldValue <> StringTable.GetString(171461) And sFieldValue <> StringTable.GetString(102070) Then
+                              pGPString.Value = StringTable.GetString(86257)
                               pValueTable.SetValue(t, 1, pGPString)
                               pOutMsgs.ReplaceMessage(i, "")
-                            ElseIf sFieldValue = StringTable.GetTranslatedString(171461) Or sFieldValue = StringTable.GetTranslatedString(102070) Then
+                            ElseIf sFieldValue = StringTable.GetString(171461) Or sFieldValue = StringTable.GetString(102070) Then
                               Dim relCell As IGPValue = pValueTable.GetValue(t, 2)
                               sRelField = relCell.GetAsText
                               Dim lRelIndex As Integer = pCopyInFields.FindField(sRelField)
                               If lRelIndex = -1 Then
-                                pOutMsgs.ReplaceError(i, 2, StringTable.GetTranslatedString(171519))
+                                pOutMsgs.ReplaceError(i, 2, StringTable.GetString(171519))
                                 Exit For
                               End If
                               Dim pRelField As IField = pCopyInFields.Field(lRelIndex)
                               ' A related field with a type above Double is rejected. Every
                               ' non-numeric type falls in that range.
                               If pRelField.Type > esriFieldType.esriFieldTypeDouble Then
-                                pOutMsgs.ReplaceError(i, 2, StringTable.GetTranslatedString(171564))
+                                pOutMsgs.ReplaceError(i, 2, StringTable.GetString(171564))
                                 Exit For
                               End If
                               pOutMsgs.ReplaceMessage(i, "")
@@ -428,21 +428,21 @@ Namespace QuavaTec
                           Else
                             ' A non-numeric field accepts the first, second, fourth and fifth
                             ' method codes. Any other value is reset to the first code.
-                            If sFieldValue <> StringTable.GetTranslatedString(86257) And sFieldValue <> StringTable.GetTranslatedString(55447) And sFieldValue <> StringTable.GetTranslatedString(171461) And sFieldValue <> StringTable.GetTranslatedString(102070) Then
-                              pGPString.Value = StringTable.GetTranslatedString(86257)
+                            If sFieldValue <> StringTable.GetString(86257) And sFieldValue <> StringTable.GetString(55447) And sFieldValue <> StringTable.GetString(171461) And sFieldValue <> StringTable.GetString(102070) Then
+                              pGPString.Value = StringTable.GetString(86257)
                               pValueTable.SetValue(t, 1, pGPString)
                               pOutMsgs.ReplaceMessage(i, "")
-                            ElseIf sFieldValue = StringTable.GetTranslatedString(171461) Or sFieldValue = StringTable.GetTranslatedString(102070) Then
+                            ElseIf sFieldValue = StringTable.GetString(171461) Or sFieldValue = StringTable.GetString(102070) Then
                               Dim relCell As IGPValue = pValueTable.GetValue(t, 2)
                               sRelField = relCell.GetAsText
                               Dim lRelIndex As Integer = pCopyInFields.FindField(sRelField)
                               If lRelIndex = -1 Then
-                                pOutMsgs.ReplaceError(i, 2, StringTable.GetTranslatedString(171519))
+                                pOutMsgs.ReplaceError(i, 2, StringTable.GetString(171519))
                                 Exit For
                               End If
                               Dim pRelField As IField = pCopyInFields.Field(lRelIndex)
                               If pRelField.Type > esriFieldType.esriFieldTypeDouble Then
-                                pOutMsgs.ReplaceError(i, 2, StringTable.GetTranslatedString(171564))
+                                pOutMsgs.ReplaceError(i, 2, StringTable.GetString(171564))
                                 Exit For
                               End If
                               pOutMsgs.ReplaceMessage(i, "")
@@ -450,8 +450,6 @@ Namespace QuavaTec
                               pGPString.Value = ""
                               pValueTable.SetValue(t, 2, pGPString)
                             End If
-                            pGPString.Value = ""
-                            pValueTable.SetValue(t, 2, pGPString)
                           End If
                         End If
                       Else
@@ -472,8 +470,8 @@ Namespace QuavaTec
               Dim pSourceParam As IGPParameter = paramvalues.Element(2)
               Dim pSourceValue As IGPValue = m_GPUtilities.UnpackGPValue(pSourceParam)
               Dim sPointSource As String = pSourceValue.GetAsText
-              If sPointSource <> String.Empty And sPointSource <> StringTable.GetTranslatedString(71596) Then
-                pOutMsgs.ReplaceError(i, 2, pParam.DisplayName & StringTable.GetTranslatedString(172993))
+              If sPointSource <> String.Empty And sPointSource <> StringTable.GetString(71596) Then
+                pOutMsgs.ReplaceError(i, 2, pParam.DisplayName & StringTable.GetString(172993))
               End If
             End If
           End If
@@ -523,10 +521,10 @@ Namespace QuavaTec
         pGPProcessorSettings = envMgr
         If m_GPUtilities.Exists(m_value) Then
           If pGPProcessorSettings.OverwriteOutput = True Then
-            message.AddWarning(outworkspace & StringTable.GetTranslatedString(138355))
+            message.AddWarning(outworkspace & StringTable.GetString(138355))
             m_GPUtilities.Delete(m_value)
           Else
-            message.AddError(2, outworkspace & StringTable.GetTranslatedString(138418))
+            message.AddError(2, outworkspace & StringTable.GetString(138418))
           End If
         End If
 
@@ -541,8 +539,8 @@ Namespace QuavaTec
         ' This mirrors the check in Validate. A missing or non-numeric position value ends the run
         ' unless the source is the first point-source code, which then uses 0.
         If m_value.IsEmpty Then
-          If point_sourceValue <> StringTable.GetTranslatedString(71596) Then
-            message.AddError(2, StringTable.GetTranslatedString(173082))
+          If point_sourceValue <> StringTable.GetString(71596) Then
+            message.AddError(2, StringTable.GetString(173082))
             Exit Sub
           Else
             rest_of_value = 0
@@ -550,8 +548,8 @@ Namespace QuavaTec
         Else
           If IsNumeric(m_value.GetAsText) Then
             rest_of_value = CDbl(m_value.GetAsText)
-          ElseIf point_sourceValue <> StringTable.GetTranslatedString(71596) Then
-            message.AddError(2, StringTable.GetTranslatedString(173082))
+          ElseIf point_sourceValue <> StringTable.GetString(71596) Then
+            message.AddError(2, StringTable.GetString(173082))
             Exit Sub
           Else
             rest_of_value = 0
@@ -566,7 +564,7 @@ Namespace QuavaTec
         For i = 0 To pFields.FieldCount - 1
           pField = pFields.Field(i)
           If pField.Editable = True Then
-            sFieldsDic.Add(pField.Name, StringTable.GetTranslatedString(86257))
+            sFieldsDic.Add(pField.Name, StringTable.GetString(86257))
           End If
         Next
 
@@ -590,7 +588,7 @@ Namespace QuavaTec
               ' For the fourth and fifth method codes, the stored rule becomes the method, a
               ' separator and the related field name. The related field is moved from sFieldsDic
               ' to fieldsDic so that it is not also carried over by a rule of its own.
-              If fieldsStr = StringTable.GetTranslatedString(171461) Or fieldsStr = StringTable.GetTranslatedString(102070) Then
+              If fieldsStr = StringTable.GetString(171461) Or fieldsStr = StringTable.GetString(102070) Then
                 fieldTValue = valueTable.GetValue(i, 2)
                 If Not fieldTValue.IsEmpty Then
                   destField = fieldTValue.GetAsText
@@ -601,10 +599,10 @@ Namespace QuavaTec
                     ' A field that is already used as a related field cannot take a relational
                     ' rule of its own. Its default rule stays.
                     If Not fieldsDic.ContainsKey(sfieldName) Then
-                      fieldsStr = fieldsStr & StringTable.GetTranslatedString(52233) & destField
+                      fieldsStr = fieldsStr & StringTable.GetString(52233) & destField
                       If sFieldsDic.ContainsKey(sfieldName) Then
                         sFieldsDic(sfieldName) = fieldsStr
-                        fieldsDic.Add(destField, StringTable.GetTranslatedString(105176))
+                        fieldsDic.Add(destField, StringTable.GetString(105176))
                         If sFieldsDic.ContainsKey(destField) Then
                           sFieldsDic.Remove(destField)
                         End If
@@ -613,7 +611,7 @@ Namespace QuavaTec
                   Else
                     ' If the related field is not in the input, the field gets a fixed rule here,
                     ' and the relational choice is dropped.
-                    sFieldsDic(sfieldName) = StringTable.GetTranslatedString(99286)
+                    sFieldsDic(sfieldName) = StringTable.GetString(99286)
                   End If
                 End If
               Else
@@ -630,18 +628,18 @@ Namespace QuavaTec
         Dim confirmAction As Boolean
 
         If (2 * ToolConfig.ShapeCodes(5) + ToolConfig.ShapeCodes(2) + ToolConfig.ShapeCodes(9)) <> 10 Then
-          confirmAction = ErrorReporter.ET_Info("LORBEVANSplitPolylines")
+          confirmAction = ErrorReporter.ShowError("LORBEVANSplitPolylines")
           Exit Sub
         End If
 
         If LicenseChecker.IsLicenseValid(LicenseChecker.GetLicenseKey()) = False Then
-          confirmAction = ErrorReporter.ET_Info("LORBEVANSplitPolylines")
+          confirmAction = ErrorReporter.ShowError("LORBEVANSplitPolylines")
           Exit Sub
         End If
 
-        Dim sUsageLog As String = StringTable.GetTranslatedString(139729)
+        Dim sUsageLog As String = StringTable.GetString(139729)
         Dim sDisplayName As String = IGPFunction_DisplayName
-        MessageHelper.LogAction(StringTable.GetTranslatedString(139784), sDisplayName, True)
+        MessageHelper.LogAction(StringTable.GetString(139784), sDisplayName, True)
 
         ' sFieldsDic maps each carried field to its rule, and fieldsDic lists the fields used as
         ' related fields. Both dictionaries are keyed by field name.
@@ -649,11 +647,11 @@ Namespace QuavaTec
         If pOutFeatClass Is Nothing Then
 
           message.AddError(2, "Error: failed in creating the output feature class." & sDisplayName & sUsageLog)
-          MessageHelper.LogAction(StringTable.GetTranslatedString(138684), sDisplayName, True)
-          MessageHelper.LogAction(StringTable.GetTranslatedString(138699), "", False)
+          MessageHelper.LogAction(StringTable.GetString(138684), sDisplayName, True)
+          MessageHelper.LogAction(StringTable.GetString(138699), "", False)
         Else
-          MessageHelper.LogAction(StringTable.GetTranslatedString(138790), sDisplayName, True)
-          MessageHelper.LogAction(StringTable.GetTranslatedString(138699), "", False)
+          MessageHelper.LogAction(StringTable.GetString(138790), sDisplayName, True)
+          MessageHelper.LogAction(StringTable.GetString(138699), "", False)
         End If
 
 

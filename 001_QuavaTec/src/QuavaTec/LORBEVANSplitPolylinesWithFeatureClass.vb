@@ -61,7 +61,7 @@ Namespace QuavaTec
         Private Function IsLicensed() As Boolean Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.IsLicensed
             ' The tool is offered only when the geoprocessing extension licence check passes.
             ' Execute also checks the standard licence separately.
-            IsLicensed = LicenseChecker.CheckGPExtensionLicence()
+            IsLicensed = LicenseChecker.IsLicensed()
         End Function
 
         Private ReadOnly Property ParameterInfo As ESRI.ArcGIS.esriSystem.IArray Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.ParameterInfo
@@ -227,7 +227,7 @@ Namespace QuavaTec
             Dim pGPMessages As IGPMessages = New GPMessagesClass()
 
             Try
-                ErrorReporter.ResetErrors()
+                ErrorReporter.ClearErrors()
                 Dim pFieldVal As IGPValue
                 ' The tool's own parameter definitions are built on the first validation only.
                 ' InternalValidate compares the incoming values against them, and the loop below
@@ -535,8 +535,6 @@ Namespace QuavaTec
                                                                 pGPString.Value = ""
                                                                 pTV1.SetValue(pRecs, 2, pGPString)
                                                             End If
-                                                            pGPString.Value = ""
-                                                            pTV1.SetValue(pRecs, 2, pGPString)
                                                     End Select
                                                 End If
                                             End If
@@ -733,19 +731,19 @@ Namespace QuavaTec
                 ' + 2 = 10. A failure reports the same message as a failed licence check.
                 If 2 * ToolConfig.ShapeCodes(5) + ToolConfig.ShapeCodes(2) + ToolConfig.ShapeCodes(9) <> 10 Then
                     Dim pResult As Boolean
-                    pResult = ErrorReporter.ExitWithError(StringTable.GetString(148))
+                    pResult = ErrorReporter.ShowError(StringTable.GetString(148))
                     Exit Sub
                 End If
                 'checking for license
-                If LicenseChecker.CheckStandardLicence(LicenseChecker.GetProductCode()) = False Then
+                If LicenseChecker.IsLicenseValid(LicenseChecker.GetLicenseKey()) = False Then
                     Dim pResult As Boolean
-                    pResult = ErrorReporter.ExitWithError(StringTable.GetString(148))
+                    pResult = ErrorReporter.ShowError(StringTable.GetString(148))
                     Exit Sub
                 End If
                 Dim pMsgTail As String = StringTable.GetString(139729)
                 Dim toolDispName As String = Me.DisplayName
                 Dim IsSucess As Boolean
-                IsSucess = MessageHelper.UpdateMessages(StringTable.GetString(139784), toolDispName, True)
+                IsSucess = MessageHelper.LogAction(StringTable.GetString(139784), toolDispName, True)
 
                 'Call the split function
                 pOutFClass = FeatureClassBuilder.SplitPolylinesWithFeatureClass(pInputFclass, pSplitFClass, pOutFCName, pDistValue, pDictSNCopyCollection, pDictSNCopyPath)
@@ -754,12 +752,12 @@ Namespace QuavaTec
                 ' messages are closed off, so the run does not look successful.
                 If pOutFClass Is Nothing Then
                     message.AddError(2, StringTable.GetString(138649) & toolDispName & pMsgTail)
-                    IsSucess = MessageHelper.UpdateMessages(StringTable.GetString(138684), toolDispName, True)
-                    IsSucess = MessageHelper.UpdateMessages(StringTable.GetString(138699), "", False)
+                    IsSucess = MessageHelper.LogAction(StringTable.GetString(138684), toolDispName, True)
+                    IsSucess = MessageHelper.LogAction(StringTable.GetString(138699), "", False)
                     Exit Try
                 Else
-                    MessageHelper.UpdateMessages(StringTable.GetString(138790), toolDispName, True)
-                    IsSucess = MessageHelper.UpdateMessages(StringTable.GetString(138699), "", False)
+                    MessageHelper.LogAction(StringTable.GetString(138790), toolDispName, True)
+                    IsSucess = MessageHelper.LogAction(StringTable.GetString(138699), "", False)
                 End If
 
             Catch ex As Exception
