@@ -17,9 +17,11 @@ Public Class FunctionFactory
         {19, Function() New LORBEVANBuildThiessen},
         {43, Function() New LORBEVANPolygonCoordinates},
         {44, Function() New LORBEVANPolylineCoordinates},
+        {45, Function() New LORBEVANSplitPolylinesWithFeatureClass},
         {63, Function() New LORBEVANPointGridExtents},
         {64, Function() New LORBEVANVectorGridExtents},
         {89, Function() New LORBEVANPolygonCharacteristics},
+        {94, Function() New LORBEVANSplitPolylines},
         {136, Function() New LORBEVANDissolvePolygons}}
 
     ''' <summary>A new tool of the number, Nothing when no tool of the build has it.</summary>
