@@ -192,7 +192,7 @@ Public Class LORBEVANSnapPolylines
         Dim pSnapFC As ESRI.ArcGIS.Geodatabase.IFeatureClass = Nothing
 
         Try
-            ErrorReporter.FeaturePrefix()
+            ErrorReporter.ClearErrors()
             ' Initialize the output parameters
             If m_ParameterInfo Is Nothing Then m_ParameterInfo = ParameterInfo
 
@@ -448,14 +448,14 @@ Public Class LORBEVANSnapPolylines
             End If
 
             If Not (2 * ToolConfig.ShapeCodes(5) + ToolConfig.ShapeCodes(2) + ToolConfig.ShapeCodes(9)) = 10 Then
-                Dim bStandardSuccess As Boolean = ErrorReporter.ErrorMessage(StringTable.GetString(148))
+                Dim bStandardSuccess As Boolean = ErrorReporter.ShowError(StringTable.GetString(148))
                 Exit Sub
             End If
 
             ' A failed license check reports through ErrorReporter and leaves the run without a
             ' geoprocessing error message.
-            If Not LicenseChecker.CheckLicense(LicenseChecker.GetProductCode()) Then
-                ErrorReporter.ErrorMessage(StringTable.GetString(148))
+            If Not LicenseChecker.IsLicenseValid(LicenseChecker.GetLicenseKey()) Then
+                ErrorReporter.ShowError(StringTable.GetString(148))
                 Exit Sub
             End If
 
@@ -465,7 +465,7 @@ Public Class LORBEVANSnapPolylines
             Dim addResult As Boolean = True
             ' The result header is written before the snap runs, so a failed run still shows its
             ' title ahead of the failure lines.
-            MessageHelper.WriteResult(category, ResultName, addResult)
+            MessageHelper.LogAction(category, ResultName, addResult)
 
             ' The argument order must match SnapPolylines' signature. bUnjoind comes from
             ' parameter 5, bSnapParent from 6, and bTrace from 7 after the edit-session override.
@@ -477,12 +477,12 @@ Public Class LORBEVANSnapPolylines
             ' success path writes.
             If outputPolyline Is Nothing Then
                 message.AddError(2, StringTable.GetString(138649) + ResultName + FunctionName)
-                Dim bFailed As Boolean = MessageHelper.WriteResult(StringTable.GetString(138684), ResultName, True)
-                Dim bSuccess As Boolean = MessageHelper.WriteResult(StringTable.GetString(138699), "", False)
+                Dim bFailed As Boolean = MessageHelper.LogAction(StringTable.GetString(138684), ResultName, True)
+                Dim bSuccess As Boolean = MessageHelper.LogAction(StringTable.GetString(138699), "", False)
                 Exit Sub
             End If
-            Dim bComplete As Boolean = MessageHelper.WriteResult(StringTable.GetString(138790), ResultName, True)
-            Dim bFinished As Boolean = MessageHelper.WriteResult(StringTable.GetString(138699), "", False)
+            Dim bComplete As Boolean = MessageHelper.LogAction(StringTable.GetString(138790), ResultName, True)
+            Dim bFinished As Boolean = MessageHelper.LogAction(StringTable.GetString(138699), "", False)
 
         Catch ex As Exception
             ' Any exception raised during parameter reading or the snap is reported as a single
