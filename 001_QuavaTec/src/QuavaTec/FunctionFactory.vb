@@ -18,6 +18,7 @@ Public Class FunctionFactory
         {43, Function() New LORBEVANPolygonCoordinates},
         {44, Function() New LORBEVANPolylineCoordinates},
         {45, Function() New LORBEVANSplitPolylinesWithFeatureClass},
+        {59, Function() New LORBEVANSnapPolylines},
         {63, Function() New LORBEVANPointGridExtents},
         {64, Function() New LORBEVANVectorGridExtents},
         {89, Function() New LORBEVANPolygonCharacteristics},
