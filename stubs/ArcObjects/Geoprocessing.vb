@@ -379,7 +379,7 @@ Namespace ESRI.ArcGIS.Geoprocessing
         Sub AddDomain(ByVal domain As IGPDomain)
     End Interface
 
-    ''' <summary>Values that belong to any one of the domains added.</summary>
+    ''' <summary>Values that belong to any one of the domains added (Nothing, a column without a domain, is skipped).</summary>
     Public Class GPCompositeDomain
         Implements IGPCompositeDomain
         Private ReadOnly m_domains As New List(Of IGPDomain)
@@ -389,7 +389,7 @@ Namespace ESRI.ArcGIS.Geoprocessing
         End Sub
 
         Public Function MemberOf(ByVal value As IGPValue) As IGPMessage Implements IGPDomain.MemberOf
-            Dim results = m_domains.Select(Function(d) d.MemberOf(value)).ToList()
+            Dim results = m_domains.Where(Function(d) d IsNot Nothing).Select(Function(d) d.MemberOf(value)).ToList()
             Return If(results.FirstOrDefault(Function(m) Not m.IsError), If(results.FirstOrDefault(), New GPMessage))
         End Function
     End Class

@@ -40,7 +40,7 @@ Public Class LORBEVANRedefineFields
 
     Private ReadOnly Property DisplayName() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.DisplayName
         Get
-            Return StringTable.acg(49793)
+            Return StringTable.GetString(49793)
         End Get
     End Property
 
@@ -58,19 +58,19 @@ Public Class LORBEVANRedefineFields
 
     Private ReadOnly Property IGPFunction_HelpFile() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.HelpFile
         Get
-            Return My.Application.Info.DirectoryPath & StringTable.acg(112642)
+            Return My.Application.Info.DirectoryPath & StringTable.GetString(112642)
         End Get
     End Property
 
     Private ReadOnly Property IGPFunction_MetadataFile() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.MetadataFile
         Get
-            Return StringTable.acg(153128)
+            Return StringTable.GetString(153128)
         End Get
     End Property
 
     Private ReadOnly Property IGPFunction_Name() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Name
         Get
-            Return StringTable.acg(7098)
+            Return StringTable.GetString(7098)
         End Get
     End Property
 
@@ -85,7 +85,7 @@ Public Class LORBEVANRedefineFields
     End Function
 
     Private Function IGPFunction_IsLicensed() As Boolean Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.IsLicensed
-        Return LicenseChecker.bbx()
+        Return LicenseChecker.IsLicensed()
     End Function
 
     ''' <summary>
@@ -97,7 +97,7 @@ Public Class LORBEVANRedefineFields
             Try
 
 
-                controlUID.Value = StringTable.acg(142939)
+                controlUID.Value = StringTable.GetString(142939)
                 Dim pParamArray As IArray = New ESRI.ArcGIS.esriSystem.Array
                 Dim pParam As IGPParameterEdit
 
@@ -106,8 +106,8 @@ Public Class LORBEVANRedefineFields
                 pParam.DataType = New GPFeatureLayerType
                 pParam.Value = New GPFeatureLayer
                 pParam.Direction = esriGPParameterDirection.esriGPParameterDirectionInput
-                pParam.DisplayName = StringTable.acg(138887)
-                pParam.Name = StringTable.acg(138914)
+                pParam.DisplayName = StringTable.GetString(138887)
+                pParam.Name = StringTable.GetString(138914)
                 pParam.Enabled = True
                 pParam.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
                 pParamArray.Add(pParam)
@@ -117,8 +117,8 @@ Public Class LORBEVANRedefineFields
                 pParam.DataType = New DEFeatureClassType
                 pParam.Value = New DEFeatureClass
                 pParam.Direction = esriGPParameterDirection.esriGPParameterDirectionOutput
-                pParam.DisplayName = StringTable.acg(138941)
-                pParam.Name = StringTable.acg(138982)
+                pParam.DisplayName = StringTable.GetString(138941)
+                pParam.Name = StringTable.GetString(138982)
                 pParam.Enabled = True
                 pParam.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
                 pParamArray.Add(pParam)
@@ -135,7 +135,7 @@ Public Class LORBEVANRedefineFields
                 Dim valueTable As IGPValueTable
 
                 Dim dt2UID As New esriSystem.UID
-                dt2UID.Value = StringTable.acg(137257)
+                dt2UID.Value = StringTable.GetString(137257)
 
                 'field domain for the allowed field types
                 gpDomainText = New GPFieldDomain
@@ -171,16 +171,16 @@ Public Class LORBEVANRedefineFields
                 ' Column order is input field, new name, length or precision, then scale. Validate
                 ' and Execute read cells by these indexes.
                 dt1 = New FieldType
-                valueTableType.AddDataType(dt1, StringTable.acg(153175), 10, dt2UID)
+                valueTableType.AddDataType(dt1, StringTable.GetString(153175), 10, dt2UID)
 
                 dt2 = New GPStringType
-                valueTableType.AddDataType(dt2, StringTable.acg(153184), 10, dt2UID)
+                valueTableType.AddDataType(dt2, StringTable.GetString(153184), 10, dt2UID)
 
                 dt3 = New GPLongType
-                valueTableType.AddDataType(dt3, StringTable.acg(153201), 10, dt2UID)
+                valueTableType.AddDataType(dt3, StringTable.GetString(153201), 10, dt2UID)
 
                 dt4 = New GPLongType
-                valueTableType.AddDataType(dt4, StringTable.acg(84618), 10, dt2UID)
+                valueTableType.AddDataType(dt4, StringTable.GetString(84618), 10, dt2UID)
 
                 pParam.DataType = valueTableType
 
@@ -194,16 +194,16 @@ Public Class LORBEVANRedefineFields
 
                 pParam.Value = valueTable
                 pParam.Direction = esriGPParameterDirection.esriGPParameterDirectionInput
-                pParam.DisplayName = StringTable.acg(153234)
+                pParam.DisplayName = StringTable.GetString(153234)
 
 
                 pParam.Enabled = True
                 ' Tying this parameter to the input layer's name is how the field column gets the
                 ' input's fields.
-                pParam.AddDependency(StringTable.acg(138914))
-                pParam.Name = StringTable.acg(153271)
+                pParam.AddDependency(StringTable.GetString(138914))
+                pParam.Name = StringTable.GetString(153271)
                 ' With no rows, every field keeps its own name, length and scale in the map
-                ' Execute passes to awm.
+                ' Execute passes to CopyWithRedefinedFields.
                 pParam.ParameterType = esriGPParameterType.esriGPParameterTypeOptional
                 pParam.ControlCLSID = controlUID
                 pParam.Domain = gpDomainComposite
@@ -224,14 +224,14 @@ Public Class LORBEVANRedefineFields
         Dim messages As IGPMessages = New GPMessages
 
         Dim listAdvancedOptions As New List(Of String)
-        listAdvancedOptions.Add(StringTable.acg(54016))
-        listAdvancedOptions.Add(StringTable.acg(54009))
-        listAdvancedOptions.Add(StringTable.acg(153308))
-        listAdvancedOptions.Add(StringTable.acg(153319))
-        listAdvancedOptions.Add(StringTable.acg(54859))
+        listAdvancedOptions.Add(StringTable.GetString(54016))
+        listAdvancedOptions.Add(StringTable.GetString(54009))
+        listAdvancedOptions.Add(StringTable.GetString(153308))
+        listAdvancedOptions.Add(StringTable.GetString(153319))
+        listAdvancedOptions.Add(StringTable.GetString(54859))
 
         Try
-            ErrorReporter.ex()
+            ErrorReporter.ClearErrors()
 
             ' Internal validation
             If listParameterInfo Is Nothing Then listParameterInfo = ParameterInfo
@@ -254,14 +254,14 @@ Public Class LORBEVANRedefineFields
                     If i = 0 Then
                         If gpUtils.Exists(RGS) Then
                             Dim tempPath As String = RGS.GetAsText
-                            If tempPath.Contains(StringTable.acg(51533)) Then tempPath = TextNormalizer.FromLayerObjectToStringPath(tempPath)
+                            If tempPath.Contains(StringTable.GetString(51533)) Then tempPath = TextNormalizer.FromLayerObjectToStringPath(tempPath)
                         End If
                     Else
                         If i = 1 Then
                             'check fields
 
                             Dim OutFieldName As String = RGS.GetAsText()
-                            If OutFieldName.Contains(StringTable.acg(51533)) Then
+                            If OutFieldName.Contains(StringTable.GetString(51533)) Then
                                 OutFieldName = TextNormalizer.FromLayerObjectToStringPath(OutFieldName)
                             End If
 
@@ -287,24 +287,24 @@ Public Class LORBEVANRedefineFields
 
                                 Dim tmpAllFields As IFields = Nothing
 
-                                If FieldNamePath = StringTable.acg(53541) Then
+                                If FieldNamePath = StringTable.GetString(53541) Then
                                     tmpAllFields = FieldHelper.GetFeatureClassFields(CType(outFieldsEdit, IFields), Nothing)
                                 Else
-                                    If FieldNamePath = StringTable.acg(53651) Or FieldNamePath = StringTable.acg(53743) Then
+                                    If FieldNamePath = StringTable.GetString(53651) Or FieldNamePath = StringTable.GetString(53743) Then
                                         Dim addtionalField As Boolean = True
                                         ' The error is raised only when axp returns True and
                                         ' clears addtionalField.
                                         If FieldHelper.IsFileGeodatabaseFeatureClass(OutFieldName, addtionalField) Then
                                             If Not addtionalField Then
                                                 'did not validate. Exit
-                                                messages.ReplaceError(i, 2, myParameter.DisplayName & StringTable.acg(139518))
+                                                messages.ReplaceError(i, 2, myParameter.DisplayName & StringTable.GetString(139518))
                                                 Exit For
                                             End If
                                         End If
 
                                         tmpAllFields = FieldHelper.PrepareFields(CType(outFieldsEdit, IFields))
                                     Else
-                                        messages.ReplaceError(i, 2, myParameter.DisplayName & StringTable.acg(139670))
+                                        messages.ReplaceError(i, 2, myParameter.DisplayName & StringTable.GetString(139670))
                                         Exit For
                                     End If
                                 End If
@@ -315,11 +315,11 @@ Public Class LORBEVANRedefineFields
 
                                 ' A long integer field with this name is added to the output
                                 ' schema only when it is missing, so it is never added twice.
-                                Dim AOIndex As Integer = outFieldsEdit.FindField(StringTable.acg(54859))
+                                Dim AOIndex As Integer = outFieldsEdit.FindField(StringTable.GetString(54859))
                                 If AOIndex = -1 Then
                                     Dim workaroundflag As IFieldEdit
                                     workaroundflag = New Field
-                                    workaroundflag.Name = StringTable.acg(54859)
+                                    workaroundflag.Name = StringTable.GetString(54859)
                                     workaroundflag.Type = esriFieldType.esriFieldTypeInteger
                                     outFieldsEdit.AddField(workaroundflag)
 
@@ -358,7 +358,7 @@ Public Class LORBEVANRedefineFields
                                 ' Element(1) is the output feature class, so despite its name
                                 ' OutFieldName holds the output path here, not a field name.
                                 Dim OutFieldName As String = tableValue.GetAsText()
-                                If OutFieldName.Contains(StringTable.acg(51533)) Then
+                                If OutFieldName.Contains(StringTable.GetString(51533)) Then
                                     OutFieldName = TextNormalizer.FromLayerObjectToStringPath(OutFieldName)
                                 End If
 
@@ -372,19 +372,19 @@ Public Class LORBEVANRedefineFields
 
                                 Dim GeometryName As String
 
-                                ' The geometry name is only passed on to awp. Any shape other than
+                                ' The geometry name is only passed on to OutputDiffersFromPlan. Any shape other than
                                 ' these four gets the same fallback name.
                                 If inFC.ShapeType = esriGeometryType.esriGeometryPolygon Then
-                                    GeometryName = StringTable.acg(8814)
+                                    GeometryName = StringTable.GetString(8814)
                                 ElseIf inFC.ShapeType = esriGeometryType.esriGeometryPolyline Then
-                                    GeometryName = StringTable.acg(8981)
+                                    GeometryName = StringTable.GetString(8981)
                                 ElseIf inFC.ShapeType = esriGeometryType.esriGeometryMultipoint Then
-                                    GeometryName = StringTable.acg(53988)
+                                    GeometryName = StringTable.GetString(53988)
                                 Else
                                     If inFC.ShapeType = esriGeometryType.esriGeometryPoint Then
-                                        GeometryName = StringTable.acg(16102)
+                                        GeometryName = StringTable.GetString(16102)
                                     Else
-                                        GeometryName = StringTable.acg(153326)
+                                        GeometryName = StringTable.GetString(153326)
                                     End If
 
                                 End If
@@ -424,7 +424,7 @@ Public Class LORBEVANRedefineFields
                                             Dim oldField As IField
                                             If i2 <> -1 Then
                                                 oldField = outFieldsEdit.Field(i2)
-                                                Dim oldFieldName As String = FieldHelper.aws(oldField)
+                                                Dim oldFieldName As String = FieldHelper.GetFieldTypeName(oldField)
                                                 ' Geometry, blob, raster, OID, GlobalID and GUID
                                                 ' fields cannot be redefined, so their rows are
                                                 ' dropped. Execute skips the same types.
@@ -473,7 +473,7 @@ Public Class LORBEVANRedefineFields
 
                                                     Dim prWordSub As IGPString = New GPString
                                                     If newNameValue.IsEmpty Then
-                                                        messages.ReplaceError(i, 2, StringTable.acg(153349))
+                                                        messages.ReplaceError(i, 2, StringTable.GetString(153349))
                                                         Exit For
                                                     End If
 
@@ -483,15 +483,15 @@ Public Class LORBEVANRedefineFields
                                                     ' entries in the reserved list only match if they
                                                     ' are upper case.
                                                     If listAdvancedOptions.Contains(UCase(outFieldName2)) Then
-                                                        messages.ReplaceError(i, 2, StringTable.acg(153382) & outFieldName2)
+                                                        messages.ReplaceError(i, 2, StringTable.GetString(153382) & outFieldName2)
                                                         Exit For
                                                     Else
-                                                        If FieldNamePath = StringTable.acg(53541) Then
+                                                        If FieldNamePath = StringTable.GetString(53541) Then
                                                             ' The name is trimmed before measuring. For this
                                                             ' output kind, a name of 12 characters such as
                                                             ' "STREET_NAME1" fails, and one of 10 passes.
                                                             If Len(Trim(outFieldName2)) > 10 Then
-                                                                messages.ReplaceError(i, 2, StringTable.acg(153431) & outFieldName2)
+                                                                messages.ReplaceError(i, 2, StringTable.GetString(153431) & outFieldName2)
                                                                 Exit For
                                                             End If
                                                         End If
@@ -507,7 +507,7 @@ Public Class LORBEVANRedefineFields
                                                         End If
 
                                                         Dim fieldProterties As String =
-                                                        outFieldName2 & StringTable.acg(52233) & fieldLength.GetAsText & StringTable.acg(52233) & fieldscale.GetAsText
+                                                        outFieldName2 & StringTable.GetString(52233) & fieldLength.GetAsText & StringTable.GetString(52233) & fieldscale.GetAsText
 
                                                         ' inFieldName is unique here because listOfUsedNames
                                                         ' already rejected repeats, so Add cannot fail on a
@@ -517,13 +517,13 @@ Public Class LORBEVANRedefineFields
                                                         ' "ROAD" and "Road" count as different output names
                                                         ' here. Execute checks names again, ignoring case.
                                                         If usedOutputFieldNames.ContainsKey(outFieldName2) Then
-                                                            messages.ReplaceError(i, 2, StringTable.acg(153548) & outFieldName2)
+                                                            messages.ReplaceError(i, 2, StringTable.GetString(153548) & outFieldName2)
                                                             Exit For
                                                         Else
                                                             ' Each entry joins type, length and scale with a
-                                                            ' separator. awp compares these against the output.
-                                                            usedOutputFieldNames.Add(outFieldName2, oldFieldName & StringTable.acg(53933) &
-                                                            fields2Create.GetValue(i1, 2).GetAsText & StringTable.acg(53933) & fields2Create.GetValue(i1, 3).GetAsText)
+                                                            ' separator. OutputDiffersFromPlan compares these against the output.
+                                                            usedOutputFieldNames.Add(outFieldName2, oldFieldName & StringTable.GetString(53933) &
+                                                            fields2Create.GetValue(i1, 2).GetAsText & StringTable.GetString(53933) & fields2Create.GetValue(i1, 3).GetAsText)
                                                         End If
 
 
@@ -551,9 +551,9 @@ Public Class LORBEVANRedefineFields
 
                                 Dim FieldLayerName As String = ""
 
-                                ' awp returns True when it finds a problem, and puts the error
+                                ' OutputDiffersFromPlan returns True when it finds a problem, and puts the error
                                 ' text in FieldLayerName.
-                                Dim difference As Boolean = FieldHelper.awp(OutFieldName, StringTable.acg(71238), GeometryName, usedOutputFieldNames, FieldLayerName)
+                                Dim difference As Boolean = FieldHelper.OutputDiffersFromPlan(OutFieldName, StringTable.GetString(71238), GeometryName, usedOutputFieldNames, FieldLayerName)
 
                                 If difference Then
                                     messages.ReplaceError(i, 2, FieldLayerName)
@@ -572,7 +572,7 @@ Public Class LORBEVANRedefineFields
         Catch ex As Exception
             ' Exceptions are added as error messages rather than thrown to the host, and the
             ' messages built so far are kept.
-            messages.AddError(2, StringTable.acg(138329) & Err.Description & StringTable.acg(138336))
+            messages.AddError(2, StringTable.GetString(138329) & Err.Description & StringTable.GetString(138336))
             Return messages
         End Try
 
@@ -584,11 +584,11 @@ Public Class LORBEVANRedefineFields
         Dim listAdvancedOptions As New List(Of String)
         Dim fc As IFeatureClass = Nothing
 
-        listAdvancedOptions.Add(StringTable.acg(54016))
-        listAdvancedOptions.Add(StringTable.acg(54009))
-        listAdvancedOptions.Add(StringTable.acg(153308))
-        listAdvancedOptions.Add(StringTable.acg(153319))
-        listAdvancedOptions.Add(StringTable.acg(54859))
+        listAdvancedOptions.Add(StringTable.GetString(54016))
+        listAdvancedOptions.Add(StringTable.GetString(54009))
+        listAdvancedOptions.Add(StringTable.GetString(153308))
+        listAdvancedOptions.Add(StringTable.GetString(153319))
+        listAdvancedOptions.Add(StringTable.GetString(54859))
         Try
             listParameterInfo = paramvalues
 
@@ -616,14 +616,14 @@ Public Class LORBEVANRedefineFields
             ' is added.
             If gpUtils.Exists(RGS) Then
                 If settings.OverwriteOutput Then
-                    message.AddWarning(fcName2 & StringTable.acg(138355))
+                    message.AddWarning(fcName2 & StringTable.GetString(138355))
                     gpUtils.Delete(RGS)
                 Else
-                    message.AddError(2, fcName2 & StringTable.acg(138418))
+                    message.AddError(2, fcName2 & StringTable.GetString(138418))
                 End If
             End If
 
-            Dim featureClassExtension As String = ErrorReporter.dl(fc)
+            Dim featureClassExtension As String = ErrorReporter.GetGeometryTypeName(fc)
 
             Dim shortFieldNames As IFields = fc.Fields
             Dim originalFieldProperties As New Dictionary(Of String, String)
@@ -654,12 +654,12 @@ Public Class LORBEVANRedefineFields
                         End If
 
 
-                        fieldTypeName = FieldHelper.aws(tempField)
+                        fieldTypeName = FieldHelper.GetFieldTypeName(tempField)
 
                         fieldScale = tempField.Scale.ToString
 
-                        originalFieldProperties.Add(shortFieldName, shortFieldName & StringTable.acg(52233) & fieldLength & StringTable.acg(52233) & fieldScale)
-                        beforeafterFields.Add(UCase(shortFieldName), fieldTypeName & StringTable.acg(53933) & fieldLength & StringTable.acg(53933) & fieldScale)
+                        originalFieldProperties.Add(shortFieldName, shortFieldName & StringTable.GetString(52233) & fieldLength & StringTable.GetString(52233) & fieldScale)
+                        beforeafterFields.Add(UCase(shortFieldName), fieldTypeName & StringTable.GetString(53933) & fieldLength & StringTable.GetString(53933) & fieldScale)
 
                     End If
                 End If
@@ -687,7 +687,7 @@ Public Class LORBEVANRedefineFields
 
                     If newFieldIndex <> -1 Then
                         Dim oldField As IField = shortFieldNames.Field(newFieldIndex)
-                        fieldTypeName = FieldHelper.aws(oldField)
+                        fieldTypeName = FieldHelper.GetFieldTypeName(oldField)
 
 
                         If oldField.Type = esriFieldType.esriFieldTypeGeometry Or oldField.Type = esriFieldType.esriFieldTypeBlob Or oldField.Type = esriFieldType.esriFieldTypeRaster Or oldField.Type = esriFieldType.esriFieldTypeOID Or oldField.Type = esriFieldType.esriFieldTypeGlobalID Or oldField.Type = esriFieldType.esriFieldTypeGUID Then
@@ -699,21 +699,20 @@ Public Class LORBEVANRedefineFields
                             Dim pScaleg As IGPValue = deTable.GetValue(fieldCounter, 3)
 
                             Dim newName As String = catcher.GetAsText
-                            ' A new name fails if it matches any current field name, ignoring
-                            ' case, including the row's own field. Renaming "Road" to "ROAD" or to
-                            ' "Road" stops the run.
-                            If beforeafterFields.ContainsKey(UCase(newName)) Then
-                                message.AddError(2, newName & StringTable.acg(153599))
+                            ' A new name fails if it matches any other current field name,
+                            ' ignoring case. A row keeping its field's name passes.
+                            If UCase(newName) <> UCase(inFieldName) AndAlso beforeafterFields.ContainsKey(UCase(newName)) Then
+                                message.AddError(2, newName & StringTable.GetString(153599))
                                 Return
                             End If
 
                             ' Only fields collected above get new properties. Rows for other
-                            ' fields do not change the map passed to awm.
+                            ' fields do not change the map passed to CopyWithRedefinedFields.
                             If originalFieldProperties.ContainsKey(inFieldName) Then
                                 newName = catcher.GetAsText
                                 fieldLength = pLengthg.GetAsText
                                 fieldScale = pScaleg.GetAsText
-                                Dim newProperties As String = newName & StringTable.acg(52233) & fieldLength & StringTable.acg(52233) & fieldScale
+                                Dim newProperties As String = newName & StringTable.GetString(52233) & fieldLength & StringTable.GetString(52233) & fieldScale
                                 originalFieldProperties(inFieldName) = newProperties
                             End If
 
@@ -721,7 +720,7 @@ Public Class LORBEVANRedefineFields
                             ' and blocks them from the new one. After A is renamed to B, a row
                             ' renaming C to A passes and a row renaming C to B fails.
                             beforeafterFields.Remove(UCase(inFieldName))
-                            beforeafterFields.Add(UCase(newName), fieldTypeName & StringTable.acg(53933) & pLengthg.GetAsText & StringTable.acg(53933) & pScaleg.GetAsText)
+                            beforeafterFields.Add(UCase(newName), fieldTypeName & StringTable.GetString(53933) & pLengthg.GetAsText & StringTable.GetString(53933) & pScaleg.GetAsText)
 
                         End If
                     End If
@@ -732,44 +731,44 @@ Public Class LORBEVANRedefineFields
 
 
             If Not (2 * ToolConfig.ShapeCodes(5) + ToolConfig.ShapeCodes(2) + ToolConfig.ShapeCodes(9) = 10) Then
-                fcheck = ErrorReporter.ew(StringTable.acg(148))
+                fcheck = ErrorReporter.ShowError(StringTable.GetString(148))
                 Exit Sub
             End If
 
             ' When the license check fails, the run ends here and no output is created.
-            If LicenseChecker.bcn(LicenseChecker.bbv()) = False Then
-                Dim s As Boolean = ErrorReporter.ew(StringTable.acg(148))
+            If LicenseChecker.IsLicenseValid(LicenseChecker.GetLicenseKey()) = False Then
+                Dim s As Boolean = ErrorReporter.ShowError(StringTable.GetString(148))
                 Exit Sub
             End If
 
-            Dim t1 As String = StringTable.acg(139729)
+            Dim t1 As String = StringTable.GetString(139729)
 
             Dim processdisplayname As String = DisplayName
-            Dim reportStarted As Boolean = MessageHelper.asj(StringTable.acg(139784), processdisplayname, True)
+            Dim reportStarted As Boolean = MessageHelper.LogAction(StringTable.GetString(139784), processdisplayname, True)
 
-            ' awm builds the output from fc using the renamed properties. Nothing means the copy
+            ' CopyWithRedefinedFields builds the output from fc using the renamed properties. Nothing means the copy
             ' failed.
-            Dim outTable As IFeatureClass = FieldHelper.awm(fc, fcName2, originalFieldProperties)
+            Dim outTable As IFeatureClass = FieldHelper.CopyWithRedefinedFields(fc, fcName2, originalFieldProperties)
 
             If outTable Is Nothing Then
-                message.AddError(2, StringTable.acg(138649) & processdisplayname & t1)
+                message.AddError(2, StringTable.GetString(138649) & processdisplayname & t1)
 
-                ' The failure path makes the same closing asj call as the success path, so the
+                ' The failure path makes the same closing LogAction call as the success path, so the
                 ' report is finished either way.
-                MessageHelper.asj(StringTable.acg(138684), processdisplayname, True)
+                MessageHelper.LogAction(StringTable.GetString(138684), processdisplayname, True)
 
-                Dim reportClosed As Boolean = MessageHelper.asj(StringTable.acg(138699), "", False)
+                Dim reportClosed As Boolean = MessageHelper.LogAction(StringTable.GetString(138699), "", False)
 
                 Exit Sub
             End If
 
-            Dim reportDone As Boolean = MessageHelper.asj(StringTable.acg(138790), processdisplayname, True)
+            Dim reportDone As Boolean = MessageHelper.LogAction(StringTable.GetString(138790), processdisplayname, True)
 
-            Dim reportEnded As Boolean = MessageHelper.asj(StringTable.acg(138699), "", False)
+            Dim reportEnded As Boolean = MessageHelper.LogAction(StringTable.GetString(138699), "", False)
 
         Catch ex As Exception
             ' Any exception during the run is reported as an error message.
-            message.AddError(2, StringTable.acg(153646) & Err.Description)
+            message.AddError(2, StringTable.GetString(153646) & Err.Description)
         End Try
 
     End Sub
