@@ -23,6 +23,7 @@ Public Class FunctionFactory
         {64, Function() New LORBEVANVectorGridExtents},
         {89, Function() New LORBEVANPolygonCharacteristics},
         {94, Function() New LORBEVANSplitPolylines},
+        {131, Function() New LORBEVANRedefineFields},
         {136, Function() New LORBEVANDissolvePolygons}}
 
     ''' <summary>A new tool of the number, Nothing when no tool of the build has it.</summary>
