@@ -220,6 +220,9 @@ Namespace ESRI.ArcGIS.Geometry
         Public Property YMin() As Double = Double.NaN Implements IEnvelope.YMin
         Public Property XMax() As Double = Double.NaN Implements IEnvelope.XMax
         Public Property YMax() As Double = Double.NaN Implements IEnvelope.YMax
+        ''' <summary>The Z range (NaN without Z); the corners carry it.</summary>
+        Public Property ZMin() As Double = Double.NaN
+        Public Property ZMax() As Double = Double.NaN
 
         Public ReadOnly Property Width() As Double Implements IEnvelope.Width
             Get
@@ -235,13 +238,13 @@ Namespace ESRI.ArcGIS.Geometry
 
         Public ReadOnly Property LowerLeft() As IPoint Implements IEnvelope.LowerLeft
             Get
-                Return New Point With {.X = XMin, .Y = YMin, .SpatialReference = SpatialReference}
+                Return New Point With {.X = XMin, .Y = YMin, .Z = ZMin, .SpatialReference = SpatialReference}
             End Get
         End Property
 
         Public ReadOnly Property UpperRight() As IPoint Implements IEnvelope.UpperRight
             Get
-                Return New Point With {.X = XMax, .Y = YMax, .SpatialReference = SpatialReference}
+                Return New Point With {.X = XMax, .Y = YMax, .Z = ZMax, .SpatialReference = SpatialReference}
             End Get
         End Property
 

@@ -327,6 +327,8 @@ Namespace ESRI.ArcGIS.Geodatabase
                     e.Include(re.XMin, re.YMin)
                     e.Include(re.XMax, re.YMax)
                 Next
+                Dim zs = Rows.Where(Function(r) r.Shape IsNot Nothing).SelectMany(Function(r) CType(r.Shape, GeometryBase).Vertices()).Select(Function(p) p.Z).Where(Function(z) Not Double.IsNaN(z)).ToList()
+                If zs.Count > 0 Then e.ZMin = zs.Min() : e.ZMax = zs.Max()
                 Return e
             End Get
         End Property

@@ -59,10 +59,10 @@ Module PointBinaryExport
                 binWriter.Write(zVal)
             Next
         Catch ex As Exception
-            Dim sMsg As String = Err.Description & ErrorReporter.dp()
-            Dim caption As String = StringTable.acg(116378)
+            Dim sMsg As String = Err.Description & ErrorReporter.GetErrorLocation()
+            Dim caption As String = StringTable.GetString(116378)
             Dim bLogOnly As Boolean = False
-            Dim ok As Boolean = MessageHelper.asj(sMsg, caption, bLogOnly)
+            Dim ok As Boolean = MessageHelper.LogAction(sMsg, caption, bLogOnly)
         End Try
     End Sub
 
@@ -146,9 +146,9 @@ Module PointBinaryExport
             zMax = CSng(p_B.Z)
             ' The first keyword takes the Z-values of the geometries. The second (ZZ) writes zero
             ' for every third value. Any other text is used as a field name.
-            If elfN = StringTable.acg(116415) Then
+            If elfN = StringTable.GetString(116415) Then
                 bZZ = True
-            ElseIf elfN = StringTable.acg(66002) Then 'ZZ
+            ElseIf elfN = StringTable.GetString(66002) Then 'ZZ
                 bZZ = True
                 bZzero = True
                 zVal = 0
@@ -160,10 +160,10 @@ Module PointBinaryExport
                 ' This check runs before the progressor and the output file are set up, so no file
                 ' is created. The Finally block still runs on Exit Function.
                 If elfIndex < 0 Then
-                    sMsg = StringTable.acg(116450)
-                    caption = StringTable.acg(116511)
+                    sMsg = StringTable.GetString(116450)
+                    caption = StringTable.GetString(116511)
                     bLogOnly = False
-                    Dim ok1 As Boolean = MessageHelper.asj(sMsg, caption, bLogOnly)
+                    Dim ok1 As Boolean = MessageHelper.LogAction(sMsg, caption, bLogOnly)
                     ETM_WritePointCoords = 0
                     Exit Function
                 End If
@@ -172,9 +172,9 @@ Module PointBinaryExport
             iSize = ErrorReporter.fc(numFeatures)
             bBBOK = True
             ' The point limit aP is enforced only when this check returns False.
-            bBBOK = LicenseChecker.bbx()
+            bBBOK = LicenseChecker.IsLicensed()
             'setup the progressor
-            sTasklabel = StringTable.acg(116552)
+            sTasklabel = StringTable.GetString(116552)
             ' ok starts out as the progressor setup result, and only the cancel checks change it
             ' later. If the setup reports failure, the function returns -1 just as it does for a
             ' cancel.
@@ -192,10 +192,10 @@ Module PointBinaryExport
             currentPoint = 0
             currentParts = 0
 
-            sFType = ErrorReporter.dl(pInFeatureClass)
+            sFType = ErrorReporter.GetGeometryTypeName(pInFeatureClass)
             ' Only the four feature types tested below are exported. For any other type only the
             ' header is written and the function returns 0, the same value as for a missing field.
-            If sFType = StringTable.acg(8814) Then
+            If sFType = StringTable.GetString(8814) Then
                 pFeatureCursor = pInFeatureClass.Search(Nothing, False)
                 pFeature = pFeatureCursor.NextFeature()
                 Do While Not pFeature Is Nothing
@@ -207,7 +207,7 @@ Module PointBinaryExport
                             Exit Do
                         End If
                         'update the progressor
-                        pStepProgressor.Message = c & StringTable.acg(55739) & numFeatures & StringTable.acg(55748)
+                        pStepProgressor.Message = c & StringTable.GetString(55739) & numFeatures & StringTable.GetString(55748)
                         pStepProgressor.Position = c
                     End If
                     pPolygon = CType(pFeature.Shape, IPolygon)
@@ -253,7 +253,7 @@ Module PointBinaryExport
                         Next
                         If Not bBBOK Then
                             If totalPoints > aP Then
-                                sMessage = StringTable.acg(116589)
+                                sMessage = StringTable.GetString(116589)
                                 ' -99 is the return value for an exceeded limit. It goes out
                                 ' through the normal return because ok is still True. The file
                                 ' keeps the header and the features written so far.
@@ -269,7 +269,7 @@ Module PointBinaryExport
                     pFeature = pFeatureCursor.NextFeature()
                     c = c + 1
                 Loop
-            ElseIf sFType = StringTable.acg(8981) Then
+            ElseIf sFType = StringTable.GetString(8981) Then
                 pFeatureCursor = pInFeatureClass.Search(Nothing, False)
                 pFeature = pFeatureCursor.NextFeature()
                 Do While Not pFeature Is Nothing
@@ -279,7 +279,7 @@ Module PointBinaryExport
                             Exit Do
                         End If
                         'update the progressor
-                        pStepProgressor.Message = c & StringTable.acg(55739) & numFeatures & StringTable.acg(55748)
+                        pStepProgressor.Message = c & StringTable.GetString(55739) & numFeatures & StringTable.GetString(55748)
                         pStepProgressor.Position = c
                     End If
                     pPolycurve = CType(pFeature.Shape, IPolycurve2)
@@ -313,7 +313,7 @@ Module PointBinaryExport
                         Next
                         If Not bBBOK Then
                             If totalPoints > aP Then
-                                sMessage = StringTable.acg(116589)
+                                sMessage = StringTable.GetString(116589)
                                 totalPoints = -99
                                 Exit Do
                             End If
@@ -326,7 +326,7 @@ Module PointBinaryExport
                     pFeature = pFeatureCursor.NextFeature()
                     c = c + 1
                 Loop
-            ElseIf sFType = StringTable.acg(53988) Then
+            ElseIf sFType = StringTable.GetString(53988) Then
                 pFeatureCursor = pInFeatureClass.Search(Nothing, False)
                 pFeature = pFeatureCursor.NextFeature()
                 Do While Not pFeature Is Nothing
@@ -336,7 +336,7 @@ Module PointBinaryExport
                             Exit Do
                         End If
                         'update the progressor
-                        pStepProgressor.Message = c & StringTable.acg(55739) & numFeatures & StringTable.acg(55748)
+                        pStepProgressor.Message = c & StringTable.GetString(55739) & numFeatures & StringTable.GetString(55748)
                         pStepProgressor.Position = c
                     End If
                     pGeom = pFeature.Shape
@@ -362,7 +362,7 @@ Module PointBinaryExport
                         totalPoints = totalPoints + numPoints
                         If Not bBBOK Then
                             If totalPoints > aP Then
-                                sMessage = StringTable.acg(116589)
+                                sMessage = StringTable.GetString(116589)
                                 totalPoints = -99
                                 Exit Do
                             End If
@@ -372,7 +372,7 @@ Module PointBinaryExport
                             pPoint = pPointColl.Point(currentParts)
                             If bZZ Then
                                 ' When this check fails, zero is written instead of the point's Z.
-                                If GeometryChecks.apv(pPoint, True) Then
+                                If Not bZzero AndAlso GeometryChecks.apv(pPoint, True) Then
                                     zVal = CSng(pPoint.Z)
                                 Else
                                     zVal = 0
@@ -393,7 +393,7 @@ Module PointBinaryExport
                     pFeature = pFeatureCursor.NextFeature()
                     c = c + 1
                 Loop
-            ElseIf sFType = StringTable.acg(16102) Then
+            ElseIf sFType = StringTable.GetString(16102) Then
                 pFeatureCursor = pInFeatureClass.Search(Nothing, False)
                 pFeature = pFeatureCursor.NextFeature()
                 Do While Not pFeature Is Nothing
@@ -403,7 +403,7 @@ Module PointBinaryExport
                             Exit Do
                         End If
                         'update the progressor
-                        pStepProgressor.Message = c & StringTable.acg(55739) & numFeatures & StringTable.acg(55748)
+                        pStepProgressor.Message = c & StringTable.GetString(55739) & numFeatures & StringTable.GetString(55748)
                         pStepProgressor.Position = c
                     End If
                     ' ShapeCopy is used here, so projecting the point does not touch the feature's
@@ -413,7 +413,7 @@ Module PointBinaryExport
                         totalPoints = totalPoints + 1
                         If Not bBBOK Then
                             If totalPoints > aP Then
-                                sMessage = StringTable.acg(116589)
+                                sMessage = StringTable.GetString(116589)
                                 totalPoints = -99
                                 Exit Do
                             End If
@@ -447,10 +447,10 @@ Module PointBinaryExport
             ' the partial file stays on disk.
             binWriter.Close()
             If Not ok Then
-                sMsg = StringTable.acg(55787)
-                caption = StringTable.acg(116511)
+                sMsg = StringTable.GetString(55787)
+                caption = StringTable.GetString(116511)
                 bLogOnly = False
-                MessageHelper.asj(sMsg, caption, bLogOnly)
+                MessageHelper.LogAction(sMsg, caption, bLogOnly)
                 ' -1 tells a cancel apart from an error or an exceeded limit, which both return
                 ' -99.
                 ETM_WritePointCoords = -1
@@ -459,16 +459,16 @@ Module PointBinaryExport
                 ETM_WritePointCoords = totalPoints
             End If
         Catch ex As Exception
-            sMsg = Err.Description & ErrorReporter.dp()
-            caption = StringTable.acg(116511)
+            sMsg = Err.Description & ErrorReporter.GetErrorLocation()
+            caption = StringTable.GetString(116511)
             bLogOnly = False
-            Dim ok2 As Boolean = MessageHelper.asj(sMsg, caption, bLogOnly)
+            Dim ok2 As Boolean = MessageHelper.LogAction(sMsg, caption, bLogOnly)
             ETM_WritePointCoords = -99
         Finally
             ' Runs on every exit path, including the early exit for a missing field, so the cursor
             ' and the progressor are always released.
             oCursor = pFeatureCursor
-            ErrorReporter.ef(oCursor)
+            ErrorReporter.ReleaseComObject(oCursor)
             'clean up the progressor
             ok = AppPaths.fw(pProgressDlg, pStepProgressor, pTrackCancel)
         End Try

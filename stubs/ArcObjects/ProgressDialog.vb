@@ -1,0 +1,55 @@
+' Stand-in for the host GIS's API: the progress dialog (Framework) and its step progressor
+' (esriSystem). Plain: it holds what it is told and shows nothing; nothing cancels it.
+Namespace ESRI.ArcGIS.esriSystem
+
+    Public Interface IStepProgressor
+        Property MinRange() As Integer
+        Property MaxRange() As Integer
+        Property StepValue() As Integer
+        Property Position() As Integer
+        Property Message() As String
+    End Interface
+
+End Namespace
+
+Namespace ESRI.ArcGIS.Framework
+
+    Public Interface IProgressDialog2
+        Property CancelEnabled() As Boolean
+        Property Title() As String
+        Property Description() As String
+        Sub ShowDialog()
+        Sub HideDialog()
+    End Interface
+
+    Public Interface IProgressDialogFactory
+        Function Create(ByVal trackCancel As ESRI.ArcGIS.esriSystem.ITrackCancel, ByVal hWnd As Integer) As IProgressDialog2
+    End Interface
+
+    Public Class ProgressDialog
+        Implements IProgressDialog2, ESRI.ArcGIS.esriSystem.IStepProgressor
+        Public Property CancelEnabled() As Boolean Implements IProgressDialog2.CancelEnabled
+        Public Property Title() As String Implements IProgressDialog2.Title
+        Public Property Description() As String Implements IProgressDialog2.Description
+        Public Property MinRange() As Integer Implements ESRI.ArcGIS.esriSystem.IStepProgressor.MinRange
+        Public Property MaxRange() As Integer Implements ESRI.ArcGIS.esriSystem.IStepProgressor.MaxRange
+        Public Property StepValue() As Integer Implements ESRI.ArcGIS.esriSystem.IStepProgressor.StepValue
+        Public Property Position() As Integer Implements ESRI.ArcGIS.esriSystem.IStepProgressor.Position
+        Public Property Message() As String Implements ESRI.ArcGIS.esriSystem.IStepProgressor.Message
+
+        ''' <summary>There is no window to show or hide.</summary>
+        Public Sub ShowDialog() Implements IProgressDialog2.ShowDialog
+        End Sub
+
+        Public Sub HideDialog() Implements IProgressDialog2.HideDialog
+        End Sub
+    End Class
+
+    Public Class ProgressDialogFactory
+        Implements IProgressDialogFactory
+        Public Function Create(ByVal trackCancel As ESRI.ArcGIS.esriSystem.ITrackCancel, ByVal hWnd As Integer) As IProgressDialog2 Implements IProgressDialogFactory.Create
+            Return New ProgressDialog
+        End Function
+    End Class
+
+End Namespace
