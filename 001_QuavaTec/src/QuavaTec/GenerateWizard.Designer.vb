@@ -112,11 +112,11 @@ Partial Class GenerateWizard
         'CloseCheck
         '
         Me.CloseCheck.AutoSize = True
-        Me.CloseCheck.Location = New System.Drawing.Point(189, 73)
+        Me.CloseCheck.Location = New System.Drawing.Point(127, 73)
         Me.CloseCheck.Name = "CloseCheck"
         Me.CloseCheck.Size = New System.Drawing.Size(90, 17)
         Me.CloseCheck.TabIndex = 33
-        Me.CloseCheck.Text = "Attributter"
+        Me.CloseCheck.Text = "Luk lukkede geometrityper"
         Me.CloseCheck.UseVisualStyleBackColor = True
         Me.CloseCheck.Visible = False
         '
@@ -156,7 +156,7 @@ Partial Class GenerateWizard
         Me.TypeCombo.FormattingEnabled = True
         Me.TypeCombo.Location = New System.Drawing.Point(15, 71)
         Me.TypeCombo.Name = "TypeCombo"
-        Me.TypeCombo.Size = New System.Drawing.Size(168, 21)
+        Me.TypeCombo.Size = New System.Drawing.Size(106, 21)
         Me.TypeCombo.TabIndex = 31
         Me.TypeCombo.Visible = False
         '
@@ -285,7 +285,7 @@ Partial Class GenerateWizard
         Me.AttachCheck.Name = "AttachCheck"
         Me.AttachCheck.Size = New System.Drawing.Size(158, 17)
         Me.AttachCheck.TabIndex = 22
-        Me.AttachCheck.Text = "Luk lukkede geometrityper"
+        Me.AttachCheck.Text = "Attributter"
         Me.AttachCheck.UseVisualStyleBackColor = True
         '
         'labFields

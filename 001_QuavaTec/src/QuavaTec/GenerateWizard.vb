@@ -61,14 +61,14 @@ Public Class GenerateWizard
         Select Case e.KeyCode
             Case Keys.F1
                 ' F1 reaches this from any control because KeyPreview is set.
-                Call HelpLauncher.ShowContextHelp(Me.Handle.ToInt32, StringTable.GetString(219785))
+                Call HelpLauncher.ShowHelp(Me.Handle.ToInt32, StringTable.GetString(219785))
         End Select
     End Sub
 
     Private Sub MainWizard_HelpClick() Handles MainWizard.HelpClick
 
         Dim msg As Integer = Handle.ToInt32
-        Call HelpLauncher.ShowContextHelp(msg, StringTable.GetString(219785))
+        Call HelpLauncher.ShowHelp(msg, StringTable.GetString(219785))
 
     End Sub
 
@@ -141,7 +141,7 @@ Public Class GenerateWizard
                     Dim pMsg As String = StringTable.GetString(219824)
                     Dim pCaption As String = StringTable.GetString(219931)
                     Dim pErr As Boolean = False
-                    Dim pRes As Boolean = MessageHelper.EcMsg(pMsg, pCaption, pErr)
+                    Dim pRes As Boolean = MessageHelper.LogAction(pMsg, pCaption, pErr)
                     pHasAtt = False
                 End If
             End If
@@ -152,7 +152,7 @@ Public Class GenerateWizard
             x.Text = pForm
             Dim pMsg2 As String = StringTable.GetString(139784)
             Dim pBreak2 As Boolean = True
-            Dim pRes2 As Boolean = MessageHelper.EcMsg(pMsg2, pForm, pBreak2)
+            Dim pRes2 As Boolean = MessageHelper.LogAction(pMsg2, pForm, pBreak2)
 
             ' Nothing here selects the failure text for the result dialog.
             Dim pFc As ESRI.ArcGIS.Geodatabase.IFeatureClass = FeatureClassBuilder2.FC_CreateAndReplaceCheckExists2(pLayerPath, pLayerName, pShpType, pClose, pHasAtt, pAttDic, pDS, m_pOutputSpRef)
@@ -161,11 +161,11 @@ Public Class GenerateWizard
                 x.lblText.Text = StringTable.GetString(122590)
                 Dim pStr As String = StringTable.GetString(138790)
                 Dim pBreak1 As Boolean = True
-                Dim pRes1 As Boolean = MessageHelper.EcMsg(pStr, pForm, pBreak1)
+                Dim pRes1 As Boolean = MessageHelper.LogAction(pStr, pForm, pBreak1)
                 pStr = StringTable.GetString(138699)
                 Dim pCaption1 As String = ""
                 pBreak1 = False
-                pRes1 = MessageHelper.EcMsg(pStr, pCaption1, pBreak1)
+                pRes1 = MessageHelper.LogAction(pStr, pCaption1, pBreak1)
             Else
                 If pLengthValidType = String.Empty Then
                     x.lblText.Text = StringTable.GetString(180998)
@@ -174,11 +174,11 @@ Public Class GenerateWizard
                 End If
                 Dim pStr As String = StringTable.GetString(138684)
                 Dim pBreak1 As Boolean = True
-                Dim pRes1 As Boolean = MessageHelper.EcMsg(pStr, pForm, pBreak1)
+                Dim pRes1 As Boolean = MessageHelper.LogAction(pStr, pForm, pBreak1)
                 pStr = StringTable.GetString(138699)
                 Dim pCaption1 As String = ""
                 pBreak1 = False
-                pRes1 = MessageHelper.EcMsg(pStr, pCaption1, pBreak1)
+                pRes1 = MessageHelper.LogAction(pStr, pCaption1, pBreak1)
             End If
             ' The result dialog opens at the wizard's top-left corner with the same owner, and the
             ' wizard closes only after it is dismissed.
@@ -599,7 +599,7 @@ Public Class GenerateWizard
                 Dim strLine As String
                 strLine = objReader.ReadLine()
                 If Len(strLine) = 0 Then
-                    Do While (Len(strLine) = 0 Or objReader.EndOfStream = False)
+                    Do While (Len(strLine) = 0 And objReader.EndOfStream = False)
                         strLine = objReader.ReadLine()
                         If objReader.EndOfStream Then
                             Return StringTable.GetString(87070)
@@ -614,7 +614,7 @@ Public Class GenerateWizard
                 Dim intValue2 As Long
                 Dim intValue3 As Long
                 For pLineCnt = 0 To 100
-                    If objReader.EndOfStream Then Exit For
+                    If strLine Is Nothing Then Exit For
 
                     strLine = ErrorReporter.EcTrimAll(strLine)
 
@@ -680,9 +680,9 @@ skip:
     End Function
 
     ''' <summary>
-    ''' Returns the first line trimmed and, through sFirstLine, the line after it. When the first
-    ''' line is not blank, these are the header and the sample row. Returns empty when the file is
-    ''' missing or an error occurs.
+    ''' Returns the first non-blank line trimmed and, through sFirstLine, the line after it: the
+    ''' header and the sample row. Returns empty when the file is missing, holds only blank lines,
+    ''' or an error occurs.
     ''' </summary>
     Private Function GetFirstLineDC(ByVal FileName As String, ByRef sFirstLine As String) As String
         Dim pFileInfo As New System.IO.FileInfo(FileName)
@@ -693,7 +693,7 @@ skip:
                 Dim strLine As String
                 strLine = objReader.ReadLine()
                 If Len(strLine) = 0 Then
-                    Do While (Len(strLine) = 0 Or objReader.EndOfStream = False)
+                    Do While (Len(strLine) = 0 And objReader.EndOfStream = False)
                         strLine = objReader.ReadLine()
                     Loop
                 End If
@@ -842,7 +842,7 @@ skip:
                     If pMapChoice.ContainsKey(substringArray1Left) Then
                         n = 1
                         While pMapChoice.ContainsKey(substringArray1Left)
-                            substringArray1Left = Strings.Left(substringArray1, 8) & n
+                            substringArray1Left = Replace(Strings.Left(substringArray1, 8), StringTable.GetString(54685), StringTable.GetString(54621)) & n
                             n += 1
                             ' The counter stops after 98 tries. If the name still collides, Add
                             ' throws, the Catch returns Nothing, and AttachCheck_Click unchecks
@@ -870,9 +870,9 @@ skip:
                     If pMapChoice.ContainsKey(substringArray1Left) Then
                         n = 1
                         While pMapChoice.ContainsKey(substringArray1Left)
-                            ' Shorter names get the counter appended to the name as it was before
-                            ' the space replacement, so the result stays within 10 characters.
-                            substringArray1Left = substringArray1 & n
+                            ' Shorter names get the counter appended to the name (cut to 8, spaces
+                            ' replaced), so the result stays within 10 characters.
+                            substringArray1Left = Replace(substringArray1, StringTable.GetString(54685), StringTable.GetString(54621)) & n
                             n += 1
                             If n > 98 Then Exit While
                         End While
@@ -973,7 +973,7 @@ skip:
                             Dim pCaption As String = StringTable.GetString(52104) & pMsg
                             Dim pTitle As String = StringTable.GetString(48941)
                             Dim pErr As Boolean = False
-                            Dim pRes As Boolean = MessageHelper.EcMsg(pCaption, pTitle, pErr)
+                            Dim pRes As Boolean = MessageHelper.LogAction(pCaption, pTitle, pErr)
                     End Select
                     Dim pValue As String = txt & StringTable.GetString(53933) & pLongitude & StringTable.GetString(53933) & pDecession
 
@@ -988,7 +988,7 @@ skip:
                         Dim pCaption As String = StringTable.GetString(52104) & pMsg
                         Dim pTitle As String = StringTable.GetString(48941)
                         Dim pErr As Boolean = False
-                        Dim pRes As Boolean = MessageHelper.EcMsg(pCaption, pTitle, pErr)
+                        Dim pRes As Boolean = MessageHelper.LogAction(pCaption, pTitle, pErr)
                     End If
                 Else
                     Dim result As MsgBoxResult = MsgBox(StringTable.GetString(153349), MsgBoxStyle.OkOnly, StringTable.GetString(148))

@@ -14,6 +14,7 @@ Public Class frmAlternative
 
     Shared Sub New()
         ' e.g. Wizards.Add(caption, Function() New GenerateWizard)
+        Wizards.Add("Skab linje indenfor polygon", Function() New GenerateWizard)
     End Sub
 
     Public Sub New()
