@@ -1,6 +1,6 @@
 Namespace App
 
-Module TempPathHelpers
+Partial Module TempPathHelpers
     ''' <summary>
     ''' Cuts the path just after its first segment named TEMP in any case, e.g. C:\Data\Temp\job1
     ''' gives C:\Data\Temp. Returns an empty string when no segment after the first matches.
