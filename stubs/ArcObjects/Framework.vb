@@ -81,6 +81,7 @@ Namespace ESRI.ArcGIS.Carto
     Public Interface IMap
         ReadOnly Property LayerCount() As Integer
         ReadOnly Property Layer(ByVal index As Integer) As ILayer
+        ReadOnly Property Layers(ByVal uid As ESRI.ArcGIS.esriSystem.UID, ByVal recursive As Boolean) As IEnumLayer
         Sub AddLayer(ByVal layer As ILayer)
     End Interface
 

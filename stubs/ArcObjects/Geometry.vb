@@ -31,6 +31,7 @@ Namespace ESRI.ArcGIS.Geometry
         ReadOnly Property Envelope() As IEnvelope
         Property SpatialReference() As ISpatialReference
         Sub SetEmpty()
+        Sub Project(ByVal newReferenceSystem As ISpatialReference)
     End Interface
 
     Public Interface IZAware
@@ -103,6 +104,7 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Interface IRing
         Inherits IPath
+        ReadOnly Property IsExterior() As Boolean
     End Interface
 
     Public Interface IPolycurve

@@ -235,7 +235,7 @@ Namespace ESRI.ArcGIS.Geoprocessing
 
         Public Function Exists(ByVal value As IGPValue) As Boolean Implements IGPUtilities.Exists
             Dim path As String = value.GetAsText()
-            Return path <> "" AndAlso (File.Exists(DEFeatureClass.ShapefileOf(path)) OrElse Directory.Exists(path))
+            Return path <> "" AndAlso (File.Exists(DEFeatureClass.ShapefileOf(path)) OrElse Directory.Exists(path) OrElse (TypeOf value Is DEFile AndAlso File.Exists(path)))
         End Function
 
         Public Sub DecodeFeatureLayer(ByVal value As IGPValue, ByRef featureClass As IFeatureClass, ByRef filter As IQueryFilter) Implements IGPUtilities.DecodeFeatureLayer
@@ -253,6 +253,7 @@ Namespace ESRI.ArcGIS.Geoprocessing
         End Sub
 
         Public Sub Delete(ByVal value As IGPValue) Implements IGPUtilities.Delete
+            If TypeOf value Is DEFile Then File.Delete(value.GetAsText()) : Return
             Dim shp As String = DEFeatureClass.ShapefileOf(value.GetAsText())
             For Each ext As String In {".shp", ".shx", ".dbf", ".prj", ".cpg", ".sbn", ".sbx"}
                 File.Delete(Path.ChangeExtension(shp, ext))

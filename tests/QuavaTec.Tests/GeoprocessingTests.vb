@@ -82,7 +82,7 @@ Public Class GeoprocessingTests
             Assert.Equal(name.Name, factory.GetFunction(name.Name).Name)
             name = names.Next()
         Loop
-        Assert.Equal({"2109", "Polygon Coordinates", "LORBEVANPolylineCoordinates"}, published.ToArray())
+        Assert.Equal({"2109", "Polygon Coordinates", "LORBEVANPolylineCoordinates", "4975"}, published.ToArray())
         Assert.Null(factory.GetFunction("missing"))
     End Sub
 

@@ -75,7 +75,6 @@ Namespace QuavaTec
             Me.LabelGridColumn = New System.Windows.Forms.DataGridViewCheckBoxColumn()
             Me.SymbolGridColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
             Me.ScaleGridColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
-            CType(Me.LayerDataset, System.ComponentModel.ISupportInitialize).BeginInit()
             CType(Me.LayersTable, System.ComponentModel.ISupportInitialize).BeginInit()
             Me.MainWizard.SuspendLayout()
             Me.FirstPage.SuspendLayout()

@@ -136,7 +136,7 @@ Namespace QuavaTec
 
         Private Sub ExportToGoogle_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
             If e.KeyCode = Keys.F1 Then
-                Call HelpLauncher.ShowHTMLHelp(Me.Handle.ToInt32, g_oMsg.getMessage("toGoogleHelpFile"))
+                Call HelpLauncher.ShowHelp(Me.Handle.ToInt32, g_oMsg.getMessage("toGoogleHelpFile"))
             End If
         End Sub
 
@@ -148,7 +148,7 @@ Namespace QuavaTec
         End Sub
 
         Private Sub MainWizard_HelpClick() Handles MainWizard.HelpClick
-            Call HelpLauncher.ShowHTMLHelp(Me.Handle.ToInt32, g_oMsg.getMessage("toGoogleHelpFile"))
+            Call HelpLauncher.ShowHelp(Me.Handle.ToInt32, g_oMsg.getMessage("toGoogleHelpFile"))
         End Sub
 
         Private Sub MainWizard_CancelClick() Handles MainWizard.CancelClick
@@ -209,7 +209,7 @@ Namespace QuavaTec
                 Dim mycB As New ResultDialog
                 mycB.Text = sDlgTitle
                 Dim sUserName As String = g_oMsg.getMessage("namesUserName")
-                Dim bRet As Boolean = MessageHelper.SetUserData(sUserName, sDlgTitle, True)
+                Dim bRet As Boolean = MessageHelper.LogAction(sUserName, sDlgTitle, True)
 
                 ' m_layerList is passed as pLayerList, so exportOutput updates the wizard's own
                 ' collection.
@@ -217,15 +217,15 @@ Namespace QuavaTec
                 If bSuccess Then
                     mycB.lblText.Text = g_oMsg.getMessage("completeExp")
                     sUserName = g_oMsg.getMessage("completeMessage")
-                    bRet = MessageHelper.SetUserData(sUserName, sDlgTitle, True)
+                    bRet = MessageHelper.LogAction(sUserName, sDlgTitle, True)
                     sUserName = g_oMsg.getMessage("doneExp")
-                    bRet = MessageHelper.SetUserData(sUserName, "", False)
+                    bRet = MessageHelper.LogAction(sUserName, "", False)
                 Else
                     mycB.lblText.Text = g_oMsg.getMessage("incompExp")
                     sUserName = g_oMsg.getMessage("incompMessage")
-                    bRet = MessageHelper.SetUserData(sUserName, sDlgTitle, True)
+                    bRet = MessageHelper.LogAction(sUserName, sDlgTitle, True)
                     sUserName = g_oMsg.getMessage("doneExp")
-                    Call MessageHelper.SetUserData(sUserName, "", False)
+                    Call MessageHelper.LogAction(sUserName, "", False)
                 End If
                 mycB.StartPosition = FormStartPosition.Manual
                 mycB.Left = Me.Left
@@ -373,7 +373,7 @@ Namespace QuavaTec
                             Else
                                 'need the transformation
                                 If Not ErrorReporter.AreSpatialReferencesEqual(pSpatialRef, m_WGS84CS) Then
-                                    clayerdef.transParam = ErrorReporter.ReturnTransParam(pSpatialRef, m_WGS84CS, iTransDirection)
+                                    clayerdef.transParam = ErrorReporter.GetTransformation(pSpatialRef, m_WGS84CS, iTransDirection)
                                     clayerdef.projectionType = g_oMsg.getMessage("shapeExportToShape14")
                                     clayerdef.transDirection = iTransDirection
                                 Else
@@ -478,7 +478,7 @@ ExitLoop:
                 ' Any other path is written to directly.
                 Dim sExtension As String = UCase(Strings.Right(directoryName, 3))
                 If sExtension = g_oMsg.getMessage("commonKMZ") Then
-                    Dim sResultPath As String = TempPathHelpers.GetResultPath()
+                    Dim sResultPath As String = TempPathHelpers.GetTemporaryResultsFolder()
                     Dim myFileInfo As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(directoryName)
                     ' Len - 4 drops the extension and its dot, so roads.kmz gives roads. If that
                     ' folder already exists, the first free name of roads1, roads2 and so on is
@@ -535,7 +535,7 @@ ExitLoop:
                 ' layer folder, so it sits ahead of the placemarks.
                 For Each pRow As DataRow In pLayersTable.Rows
                     sLayerName = pRow(g_oMsg.getMessage("toGoogleWizard2")).ToString
-                    pFeatLayer = LayerLookup.GrabLayer(sLayerName)
+                    pFeatLayer = LayerLookup.GetFeatureLayer(sLayerName)
                     cLayerDef = CType(pLayerList(sLayerName), ErrorReporter.KmlLayerSettings)
                     cLayerDef.layerFC = pFeatLayer.FeatureClass
                     cLayerDef.layerNameField = CStr(pRow(g_oMsg.getMessage("toGoogleWizard3")))
@@ -568,7 +568,7 @@ ExitLoop:
                 ' feature folder is opened.
                 For Each pRow As DataRow In pLayersTable.Rows
                     sLayerName = pRow(g_oMsg.getMessage("toGoogleWizard2")).ToString
-                    pFeatLayer = LayerLookup.GrabLayer(sLayerName)
+                    pFeatLayer = LayerLookup.GetFeatureLayer(sLayerName)
                     cLayerDef = CType(pLayerList(sLayerName), ErrorReporter.KmlLayerSettings)
                     ErrorReporter.AddLayerStyles(cLayerDef, writer)
                 Next
@@ -577,7 +577,7 @@ ExitLoop:
                 ' on the first page.
                 For Each pRow As DataRow In pLayersTable.Rows
                     sLayerName = pRow(g_oMsg.getMessage("toGoogleWizard2")).ToString
-                    pFeatLayer = LayerLookup.GrabLayer(sLayerName)
+                    pFeatLayer = LayerLookup.GetFeatureLayer(sLayerName)
                     cLayerDef = CType(pLayerList(sLayerName), ErrorReporter.KmlLayerSettings)
                     Dim pFeatureLayerDefn As IFeatureLayerDefinition
                     Dim layerDefinition As String
@@ -629,7 +629,7 @@ ExitLoop:
                     End If
                     ' A layer with no features in scope is reported and gets no folder at all.
                     If numLayerFeatures = 0 Then 'no features at all
-                        Dim bRet As Boolean = MessageHelper.SetUserData(g_oMsg.getMessage("exportShape240"), g_oMsg.getMessage("vb221"), False)
+                        Dim bRet As Boolean = MessageHelper.LogAction(g_oMsg.getMessage("exportShape240"), g_oMsg.getMessage("vb221"), False)
                     Else
                         'sort by attribute  
                         pFeatCursor = Nothing
@@ -732,7 +732,7 @@ ExitLoop:
                 Dim sMsg As String = g_oMsg.getMessage("incompMessage") & ex.Message
                 Dim sSource As String = Me.Name
                 Dim bQuery As Boolean = True
-                Dim bRet As Boolean = MessageHelper.SetUserData(sMsg, sSource, bQuery)
+                Dim bRet As Boolean = MessageHelper.LogAction(sMsg, sSource, bQuery)
                 Me.Name = sSource
                 Return False
             Finally
@@ -775,7 +775,7 @@ ExitLoop:
                     ' fields the user is told, and nothing is added to the dictionary.
                     If pUVRenderer.FieldCount > 1 Then
                         pUVRenderer = Nothing
-                        MessageHelper.SetUserData(g_oMsg.getMessage("rendererFields1"), g_oMsg.getMessage("rendererFields2"), False)
+                        MessageHelper.LogAction(g_oMsg.getMessage("rendererFields1"), g_oMsg.getMessage("rendererFields2"), False)
                     Else
                         sFieldName = pUVRenderer.Field(0)
                         ' getStyleName and exportOutput split this header on styleSplitLabel and
@@ -790,7 +790,7 @@ ExitLoop:
                         sSplit = g_oMsg.getMessage("styleSplitLabel")
                         If sLayerType = g_oMsg.getMessage("shapePoint") Then
                             pMarkerSymbol = pSymbol
-                            sColor = ErrorReporter.ReturnKmlColor(pMarkerSymbol.Color, dTransparency)
+                            sColor = ErrorReporter.ConvertRgbColorToHex(pMarkerSymbol.Color, dTransparency)
                             ' The marker size is divided by 12 for the size part, so a size 24
                             ' marker gives 2. Points and lines repeat the color so every entry has
                             ' the same three parts as a polygon entry: fill, outline, width.
@@ -798,14 +798,14 @@ ExitLoop:
                             styleDictionary.Add(sValue, sColor & sSplit & sColor & sSplit & sSize)
                         ElseIf sLayerType = g_oMsg.getMessage("shapePolyline") Then
                             pLineSymbol = pSymbol
-                            sColor = ErrorReporter.ReturnKmlColor(pLineSymbol.Color, dTransparency)
+                            sColor = ErrorReporter.ConvertRgbColorToHex(pLineSymbol.Color, dTransparency)
                             sSize = pLineSymbol.Width.ToString
                             styleDictionary.Add(sValue, sColor & sSplit & sColor & sSplit & sSize)
                         ElseIf sLayerType = g_oMsg.getMessage("shapePolygon") Then
                             pFillSymbol = pSymbol
-                            sColor = ErrorReporter.ReturnKmlColor(pFillSymbol.Color, dTransparency)
+                            sColor = ErrorReporter.ConvertRgbColorToHex(pFillSymbol.Color, dTransparency)
                             pLineSymbol = pFillSymbol.Outline
-                            sOutlineColor = ErrorReporter.ReturnKmlColor(pLineSymbol.Color, dTransparency)
+                            sOutlineColor = ErrorReporter.ConvertRgbColorToHex(pLineSymbol.Color, dTransparency)
                             sSize = pLineSymbol.Width.ToString
                             styleDictionary.Add(sValue, sColor & sSplit & sOutlineColor & sSplit & sSize)
                         End If
@@ -814,19 +814,19 @@ ExitLoop:
                             pSymbol = pUVRenderer.Symbol(sValue)
                             If sLayerType = g_oMsg.getMessage("shapePoint") Then
                                 pMarkerSymbol = pSymbol
-                                sColor = ErrorReporter.ReturnKmlColor(pMarkerSymbol.Color, dTransparency)
+                                sColor = ErrorReporter.ConvertRgbColorToHex(pMarkerSymbol.Color, dTransparency)
                                 sSize = CStr(pMarkerSymbol.Size / 12)
                                 styleDictionary.Add(sValue, sColor & g_oMsg.getMessage("styleSplitLabel") & sColor & g_oMsg.getMessage("styleSplitLabel") & sSize)
                             ElseIf sLayerType = g_oMsg.getMessage("shapePolyline") Then
                                 pLineSymbol = pSymbol
-                                sColor = ErrorReporter.ReturnKmlColor(pLineSymbol.Color, dTransparency)
+                                sColor = ErrorReporter.ConvertRgbColorToHex(pLineSymbol.Color, dTransparency)
                                 sSize = pLineSymbol.Width.ToString
                                 styleDictionary.Add(sValue, sColor & g_oMsg.getMessage("styleSplitLabel") & sColor & g_oMsg.getMessage("styleSplitLabel") & sSize)
                             ElseIf sLayerType = g_oMsg.getMessage("shapePolygon") Then
                                 pFillSymbol = pSymbol
-                                sColor = ErrorReporter.ReturnKmlColor(pFillSymbol.Color, dTransparency)
+                                sColor = ErrorReporter.ConvertRgbColorToHex(pFillSymbol.Color, dTransparency)
                                 pLineSymbol = pFillSymbol.Outline
-                                sOutlineColor = ErrorReporter.ReturnKmlColor(pLineSymbol.Color, dTransparency)
+                                sOutlineColor = ErrorReporter.ConvertRgbColorToHex(pLineSymbol.Color, dTransparency)
                                 sSize = pLineSymbol.Width.ToString
                                 styleDictionary.Add(sValue, sColor & g_oMsg.getMessage("styleSplitLabel") & sOutlineColor & g_oMsg.getMessage("styleSplitLabel") & sSize)
                             End If
@@ -863,19 +863,19 @@ ExitLoop:
                             pSymbol = pCBRenderer.Symbol(j)
                             If sLayerType = g_oMsg.getMessage("shapePoint") Then
                                 pMarkerSymbol = pSymbol
-                                sColor = ErrorReporter.ReturnKmlColor(pMarkerSymbol.Color, dTransparency)
+                                sColor = ErrorReporter.ConvertRgbColorToHex(pMarkerSymbol.Color, dTransparency)
                                 sSize = CStr(pMarkerSymbol.Size / 12)
                                 sBreakInfo = sColor & g_oMsg.getMessage("styleSplitLabel") & sColor & g_oMsg.getMessage("styleSplitLabel") & sSize & g_oMsg.getMessage("styleSplitLabel") & sBreakInfo
                             ElseIf sLayerType = g_oMsg.getMessage("shapePolyline") Then
                                 pLineSymbol = pSymbol
-                                sColor = ErrorReporter.ReturnKmlColor(pLineSymbol.Color, dTransparency)
+                                sColor = ErrorReporter.ConvertRgbColorToHex(pLineSymbol.Color, dTransparency)
                                 sSize = pLineSymbol.Width.ToString
                                 sBreakInfo = sColor & g_oMsg.getMessage("styleSplitLabel") & sColor & g_oMsg.getMessage("styleSplitLabel") & sSize & g_oMsg.getMessage("styleSplitLabel") & sBreakInfo
                             ElseIf sLayerType = g_oMsg.getMessage("shapePolygon") Then
                                 pFillSymbol = pSymbol
-                                sColor = ErrorReporter.ReturnKmlColor(pFillSymbol.Color, dTransparency)
+                                sColor = ErrorReporter.ConvertRgbColorToHex(pFillSymbol.Color, dTransparency)
                                 pLineSymbol = pFillSymbol.Outline
-                                sOutlineColor = ErrorReporter.ReturnKmlColor(pLineSymbol.Color, dTransparency)
+                                sOutlineColor = ErrorReporter.ConvertRgbColorToHex(pLineSymbol.Color, dTransparency)
                                 sSize = pLineSymbol.Width.ToString
                                 sBreakInfo = sColor & g_oMsg.getMessage("styleSplitLabel") & sOutlineColor & g_oMsg.getMessage("styleSplitLabel") & sSize & g_oMsg.getMessage("styleSplitLabel") & sBreakInfo
                             End If
@@ -889,19 +889,19 @@ ExitLoop:
                     styleDictionary.Add(g_oMsg.getMessage("style0"), g_oMsg.getMessage("style1"))
                     If sLayerType = g_oMsg.getMessage("shapePoint") Then
                         pMarkerSymbol = pSymbol
-                        sColor = ErrorReporter.ReturnKmlColor(pMarkerSymbol.Color, dTransparency)
+                        sColor = ErrorReporter.ConvertRgbColorToHex(pMarkerSymbol.Color, dTransparency)
                         sSize = CStr(pMarkerSymbol.Size / 12)
                         styleDictionary.Add(g_oMsg.getMessage("style1"), sColor & g_oMsg.getMessage("styleSplitLabel") & sColor & g_oMsg.getMessage("styleSplitLabel") & sSize)
                     ElseIf sLayerType = g_oMsg.getMessage("shapePolyline") Then
                         pLineSymbol = pSymbol
-                        sColor = ErrorReporter.ReturnKmlColor(pLineSymbol.Color, dTransparency)
+                        sColor = ErrorReporter.ConvertRgbColorToHex(pLineSymbol.Color, dTransparency)
                         sSize = pLineSymbol.Width.ToString
                         styleDictionary.Add(g_oMsg.getMessage("style1"), sColor & g_oMsg.getMessage("styleSplitLabel") & sColor & g_oMsg.getMessage("styleSplitLabel") & sSize)
                     ElseIf sLayerType = g_oMsg.getMessage("shapePolygon") Then
                         pFillSymbol = pSymbol
-                        sColor = ErrorReporter.ReturnKmlColor(pFillSymbol.Color, dTransparency)
+                        sColor = ErrorReporter.ConvertRgbColorToHex(pFillSymbol.Color, dTransparency)
                         pLineSymbol = pFillSymbol.Outline
-                        sOutlineColor = ErrorReporter.ReturnKmlColor(pLineSymbol.Color, dTransparency)
+                        sOutlineColor = ErrorReporter.ConvertRgbColorToHex(pLineSymbol.Color, dTransparency)
                         sSize = pLineSymbol.Width.ToString
                         styleDictionary.Add(g_oMsg.getMessage("style1"), sColor & g_oMsg.getMessage("styleSplitLabel") & sOutlineColor & g_oMsg.getMessage("styleSplitLabel") & sSize)
                     End If
@@ -914,7 +914,7 @@ ExitLoop:
                 Dim sMsg As String = g_oMsg.getMessage("errMsg") & Err.Description & ErrorReporter.GetErrorLocation()
                 Dim sSource As String = g_oMsg.getMessage("toGoogleWizard78")
                 Dim bQuery As Boolean = False
-                MessageHelper.SetUserData(sMsg, sSource, bQuery)
+                MessageHelper.LogAction(sMsg, sSource, bQuery)
                 ' On error the caller gets Nothing rather than a partly filled dictionary.
                 getStyleDictionary = Nothing
             End Try
@@ -1002,10 +1002,9 @@ ExitLoop:
                                 ' normalization field, e.g. 50 over 200 gives 0.25. A zero divisor
                                 ' returns an empty style name instead of dividing.
                                 dRatio = dValue / dNormValue
-                                ' On the ratio path, the class at iKeyIndex 0 has no lower bound
-                                ' and the one at Count - 1 has no upper bound. iKeyIndex counts
-                                ' every dictionary key, the style0 header included.
-                                If iKeyIndex = 0 Then
+                                ' On the ratio path, the first class (iKeyIndex 1, after the style0
+                                ' header) has no lower bound and the one at Count - 1 has no upper bound.
+                                If iKeyIndex = 1 Then
                                     If dRatio <= dMaxBreak Then
                                         sStyleKey = sKey
                                         sStyleName = sLayerName & g_oMsg.getMessage("commonCharDash") & sStyleKey
@@ -1038,7 +1037,7 @@ ExitLoop:
                 Dim sMsg As String = g_oMsg.getMessage("errMsg") & Err.Description & ErrorReporter.GetErrorLocation()
                 Dim sSource As String = g_oMsg.getMessage("toGoogleWizard79")
                 Dim bQuery As Boolean = False
-                Dim bRet As Boolean = MessageHelper.SetUserData(sMsg, sSource, bQuery)
+                Dim bRet As Boolean = MessageHelper.LogAction(sMsg, sSource, bQuery)
                 Return String.Empty
             End Try
         End Function
@@ -1072,14 +1071,14 @@ ExitLoop:
                 Dim sMsg As String = g_oMsg.getMessage("errMsg") & Err.Description & ErrorReporter.GetErrorLocation()
                 Dim sSource As String = g_oMsg.getMessage("toGoogleWizard80")
                 Dim bQuery As Boolean = False
-                MessageHelper.SetUserData(sMsg, sSource, bQuery)
+                MessageHelper.LogAction(sMsg, sSource, bQuery)
                 getLayerNameField = String.Empty
             End Try
         End Function
 
         ''' <summary>
         ''' Returns a cursor sorted on the field named by sortOrder. It runs over the selection set
-        ''' for the toGoogleWizard50 option, and over the whole table filtered by pQueryFilter
+        ''' for the toGoogleWizard50 and 51 options, and over the whole table filtered by pQueryFilter
         ''' otherwise. OrderSortType 1 sorts ascending; any other value sorts descending. Returns
         ''' Nothing on error.
         ''' </summary>
@@ -1097,7 +1096,7 @@ ExitLoop:
                 'Set the properties based upon the object type
                 With pTableSort
                     ' - Assign a chosen selection set or the entire table
-                    If spatialQuery = g_oMsg.getMessage("toGoogleWizard50") Then 'selected
+                    If spatialQuery = g_oMsg.getMessage("toGoogleWizard50") Or spatialQuery = g_oMsg.getMessage("toGoogleWizard51") Then 'selected or visible
                         .SelectionSet = pSelectionSet
                     Else
                         .Table = pTable
@@ -1124,7 +1123,7 @@ ExitLoop:
                 Dim sMsg As String = g_oMsg.getMessage("errMsg") & Err.Description & ErrorReporter.GetErrorLocation()
                 Dim sSource As String = g_oMsg.getMessage("toGoogleWizard66")
                 Dim bQuery As Boolean = False
-                Dim bRet As Boolean = MessageHelper.SetUserData(sMsg, sSource, bQuery)
+                Dim bRet As Boolean = MessageHelper.LogAction(sMsg, sSource, bQuery)
                 Return Nothing
             End Try
 
@@ -1173,7 +1172,7 @@ ExitLoop:
                             Me.ResultGrid.Rows(rIndex).Cells(10).Value = 0.8
                         End If
                     Else
-                        Me.ResultGrid.Rows(rIndex).Cells(2).Value = 0.8
+                        Me.ResultGrid.Rows(rIndex).Cells(10).Value = 0.8
                     End If
 
                 Next
@@ -1541,7 +1540,7 @@ ExitLoop:
                         End If
                     End If
 
-                    ErrorReporter.StoreGoogleFeature(nextFeature, cLayerDef, writer, graphicSize,
+                    ErrorReporter.CreateKMLFeature(nextFeature, cLayerDef, writer, graphicSize,
                     zValue, zExtrude, bExtrude, zMode, labelString, m_WGS84CS)
 
                     iCnt = iCnt + 1
@@ -1554,7 +1553,7 @@ ExitLoop:
                                 'warn user max count
                                 Dim sTitle As String = g_oMsg.getMessage("checkKML1")
                                 Dim sMsg As String = g_oMsg.getMessage("checkKML2")
-                                MessageHelper.SetUserData(sTitle, sMsg, False)
+                                MessageHelper.LogAction(sTitle, sMsg, False)
                                 m_NextFileFolder = True
                             End If
                             Exit Do

@@ -13,7 +13,8 @@ Public Class FunctionFactory
     Private Shared ReadOnly Tools As New SortedDictionary(Of Integer, Func(Of ESRI.ArcGIS.Geoprocessing.IGPFunction)) From {
         {2, Function() New LORBEVANCalculate},
         {43, Function() New LORBEVANPolygonCoordinates},
-        {44, Function() New LORBEVANPolylineCoordinates}}
+        {44, Function() New LORBEVANPolylineCoordinates},
+        {84, Function() New LORBEVANExportToGoogleEarth}}
 
     ''' <summary>A new tool of the number, Nothing when no tool of the build has it.</summary>
     Friend Shared Function CreateTool(ByVal index As Integer) As ESRI.ArcGIS.Geoprocessing.IGPFunction

@@ -403,7 +403,7 @@ Public Class LORBEVANExportToGoogleEarth
         Dim _paramvarID As IGPParameter
         Dim displayName As String = String.Empty
         Try
-            ErrorReporter.CheckAndSetProduct()
+            ErrorReporter.ClearErrors()
             ' ParameterInfo is built once and cached. Execute replaces _arraySet with the run's
             ' values, so later calls iterate that array instead.
             If _arraySet Is Nothing Then
@@ -829,7 +829,7 @@ Public Class LORBEVANExportToGoogleEarth
             Dim stylePopupArray As New ErrorReporter.KmlLayerSettings
 
             Dim layerType As String = String.Empty
-            stylePopupArray.layerName = _inputFeatureClass.AliasName
+            stylePopupArray.layerName = If(strLayerName = String.Empty, _inputFeatureClass.AliasName, strLayerName)
             ' layerType stays empty for shape types other than these four.
             If _inputFeatureClass.ShapeType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolygon Then
                 layerType = StringTable.GetString(8814)
@@ -954,12 +954,12 @@ Public Class LORBEVANExportToGoogleEarth
             ' When either fails, a message box is shown and the run ends without writing a file or
             ' adding a geoprocessing error.
             If Not (2 * ToolConfig.ShapeCodes(5) + ToolConfig.ShapeCodes(2) + ToolConfig.ShapeCodes(9) = 10) Then
-                ErrorReporter.ShowMessage(StringTable.GetString(148))
+                ErrorReporter.ShowError(StringTable.GetString(148))
                 Exit Sub
             End If
 
-            If Not LicenseChecker.CheckExtension(LicenseChecker.GetExtension()) Then
-                ErrorReporter.ShowMessage(StringTable.GetString(148))
+            If Not LicenseChecker.IsLicenseValid(LicenseChecker.GetLicenseKey()) Then
+                ErrorReporter.ShowError(StringTable.GetString(148))
                 Exit Sub
             End If
 
@@ -976,7 +976,7 @@ Public Class LORBEVANExportToGoogleEarth
 
     End Sub
 
-    Private Function ExportToGoogle(ByRef currentFC As IFeatureClass, kmlLayerPath As String, ByRef kmlArrays As ErrorReporter.KmlLayerSettings, intLineWidth As Integer) As Boolean
+    Friend Function ExportToGoogle(ByRef currentFC As IFeatureClass, kmlLayerPath As String, ByRef kmlArrays As ErrorReporter.KmlLayerSettings, intLineWidth As Integer) As Boolean
         Try
             Dim workspacePath As String = String.Empty
             ' Only the last three characters are compared, upper-cased. A match switches to the
@@ -985,7 +985,7 @@ Public Class LORBEVANExportToGoogleEarth
 
             Dim kmlXMLPath As String
             If kmlExt = StringTable.GetString(156169) Then
-                Dim ETTempFolder = TempPathHelpers.GetTempFolder()
+                Dim ETTempFolder = TempPathHelpers.GetTemporaryResultsFolder()
                 Dim kmlInfo As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(kmlLayerPath)
                 ' The last four characters (dot and extension) are dropped. For example, an
                 ' 11-character file name keeps its first 7.
@@ -1106,7 +1106,7 @@ Public Class LORBEVANExportToGoogleEarth
                 .StepValue = 1
             End With
 
-            Dim featureType As String = currentFC.AliasName
+            Dim featureType As String = kmlArrays.layerName
             Dim catFeature As IFeature = kmlFeatures.NextFeature()
             Do While Not (catFeature Is Nothing)
                 ' The text shows features completed before this one, so the first feature shows 0.

@@ -14,6 +14,7 @@ Public Class frmAlternative
 
     Shared Sub New()
         ' e.g. Wizards.Add(caption, Function() New GenerateWizard)
+        Wizards.Add(g_oMsg.getMessage("toGoogleWizard46"), Function() New ExportToGoogleWizard)
     End Sub
 
     Public Sub New()

@@ -1,0 +1,124 @@
+Imports System.Windows.Forms
+Imports System.Xml.Linq
+Imports App
+Imports QuavaTec
+Imports NetTopologySuite.Features
+Imports NetTopologySuite.IO.Esri
+
+Public Class KmlTests
+    ReadOnly Folder As String = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "kml" & Guid.NewGuid().ToString("N"))).FullName
+    Const Wgs84 As String = "GEOGCS[""GCS_WGS_1984"",DATUM[""D_WGS_1984"",SPHEROID[""WGS_1984"",6378137.0,298.257223563]],PRIMEM[""Greenwich"",0.0],UNIT[""Degree"",0.0174532925199433],AUTHORITY[""EPSG"",4326]]"
+    Const Utm32 As String = "PROJCS[""WGS_1984_UTM_Zone_32N"",GEOGCS[""GCS_WGS_1984"",DATUM[""D_WGS_1984"",SPHEROID[""WGS_1984"",6378137.0,298.257223563]],PRIMEM[""Greenwich"",0.0],UNIT[""Degree"",0.0174532925199433]],PROJECTION[""Transverse_Mercator""],PARAMETER[""False_Easting"",500000.0],PARAMETER[""False_Northing"",0.0],PARAMETER[""Central_Meridian"",9.0],PARAMETER[""Scale_Factor"",0.9996],PARAMETER[""Latitude_Of_Origin"",0.0],UNIT[""Meter"",1.0]]"
+    Shared ReadOnly Kml As XNamespace = "http://www.opengis.net/kml/2.2"
+
+    ''' <summary>A shapefile of the shapes (well-known text) in the system, each named N1, N2, ...</summary>
+    Function Layer(ByVal name As String, ByVal prj As String, ByVal wkt As IEnumerable(Of String)) As String
+        Dim reader As New NetTopologySuite.IO.WKTReader
+        Dim path As String = IO.Path.Combine(Folder, name & ".shp")
+        Shapefile.WriteAllFeatures(wkt.Select(Function(w, i) CType(New Feature(reader.Read(w), New AttributesTable From {{"NAME", "N" & (i + 1)}}), NetTopologySuite.Features.IFeature)), path)
+        IO.File.WriteAllText(IO.Path.ChangeExtension(path, ".prj"), prj)
+        Return path
+    End Function
+
+    ''' <summary>The host's application with a map of the layers, as the panel commands store it.</summary>
+    Sub Map(ParamArray paths As String())
+        Dim app As New ESRI.ArcGIS.ArcMapUI.MxApplication
+        Dim ws = CType(New ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactory().OpenFromFile(Folder, 0), ESRI.ArcGIS.Geodatabase.IFeatureWorkspace)
+        For Each path As String In paths
+            CType(app.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument).FocusMap.AddLayer(New ESRI.ArcGIS.Carto.FeatureLayer With {.Name = IO.Path.GetFileNameWithoutExtension(path), .FeatureClass = ws.OpenFeatureClass(IO.Path.GetFileName(path))})
+        Next
+        ApplicationHost.MxApplication = app
+    End Sub
+
+    ''' <summary>Fills the first page, moves on and clicks Finish; the text of the result dialog.</summary>
+    Shared Function Export(ByVal output As String) As String
+        Dim result As String = Nothing
+        Using w As New ExportToGoogleWizard, t As New Timer With {.Interval = 200}
+            w.Show()
+            w.txtResult.Text = output
+            w.NameTextBox.Text = "Doc"
+            w.DescriptionTextBox.Text = "Test"
+            w.MainWizard.btnNext.PerformClick()
+            AddHandler t.Tick, Sub()
+                                   Dim shown = Application.OpenForms.OfType(Of ResultDialog)().FirstOrDefault()
+                                   If shown IsNot Nothing Then result = shown.lblText.Text : shown.Close()
+                               End Sub
+            t.Start()
+            w.MainWizard.btnFinish.PerformClick()
+        End Using
+        Return result
+    End Function
+
+    Shared Function Unzip(ByVal kmz As String) As XDocument
+        Dim zip As New ESRI.ArcGIS.esriSystem.ZipArchive
+        zip.OpenArchive(kmz)
+        Dim folder As String = kmz & ".d"
+        zip.ExtractFile("doc.kml", folder)
+        zip.CloseArchive()
+        Return XDocument.Load(IO.Path.Combine(folder, "doc.kml"))
+    End Function
+
+    <Fact>
+    Public Sub WizardExportsEachLayerUpToTheUnregisteredLimit()
+        Dim pts As String = Layer("pts", Wgs84, Enumerable.Range(0, 102).Select(Function(i) "POINT (8." & i & " 47.5)"))
+        Dim polys As String = Layer("polys", Utm32, {"POLYGON ((500000 5200000, 500000 5201000, 501000 5201000, 501000 5200000, 500000 5200000), (500200 5200200, 500800 5200200, 500800 5200800, 500200 5200800, 500200 5200200))"})
+        Map(pts, polys)
+        Dim kmz As String = IO.Path.Combine(Folder, "out.kmz")
+        Assert.Equal("The layers were exported.", Export(kmz))
+
+        Dim doc As XDocument = Unzip(kmz)
+        Dim folders = doc.Descendants(Kml + "Folder").ToList()
+        Assert.Equal({"polys", "pts"}, folders.Select(Function(f) f.Element(Kml + "name").Value).ToArray())
+        Assert.Equal(101, folders(1).Elements(Kml + "Placemark").Count())
+        Assert.Equal("#pts", folders(1).Element(Kml + "Placemark").Element(Kml + "styleUrl").Value)
+        Assert.Equal("8,47.5,0", folders(1).Element(Kml + "Placemark").Descendants(Kml + "coordinates").Single().Value)
+        Dim polygon As XElement = folders(0).Descendants(Kml + "Polygon").Single()
+        Assert.Single(polygon.Elements(Kml + "innerBoundaryIs"))
+        Dim corner As Double() = polygon.Descendants(Kml + "coordinates").First().Value.Split(" "c)(0).Split(","c).Select(Function(v) Double.Parse(v, Globalization.CultureInfo.InvariantCulture)).ToArray()
+        Assert.Equal(9.0, corner(0), 6)
+        Assert.Equal(46.9535, corner(1), 4)
+        Assert.Equal({"polys_n", "pts_n"}, doc.Descendants(Kml + "Style").Select(Function(s) s.Attribute("id").Value).ToArray())
+        Assert.Contains("first 101 features", IO.File.ReadAllText(AppPaths.fg))
+    End Sub
+
+    <Fact>
+    Public Sub WizardReportsAnExportItCannotWrite()
+        Map(Layer("pts", Wgs84, {"POINT (8 47)"}))
+        Assert.Equal("The export did not complete; see the log.", Export(IO.Path.Combine(Folder, "missing", "out.kmz")))
+    End Sub
+
+    <Fact>
+    Public Sub ToolWritesTheLayerAsKmlBehindItsGate()
+        Dim polys As String = Layer("polys", Utm32, {"POLYGON ((500000 5200000, 500000 5201000, 501000 5201000, 501000 5200000, 500000 5200000))"})
+        Dim fc = ESRI.ArcGIS.Geodatabase.ShapefileClass.Open(polys)
+        Dim settings As New ErrorReporter.KmlLayerSettings With {
+            .layerName = "polys", .layerType = "8814", .layerFC = fc, .spatialReference = fc.SpatialReference, .layerNameField = "NAME",
+            .layerZFrom = "154651", .layerZValue = "10", .layerZUnits = "51511", .settingAltitude = "154934", .labelSymbol = "64992", .labelScale = 1,
+            .styleDictionary = New Dictionary(Of String, String) From {{"63026", "63069"}, {"63069", "ff0000ff52233ff80808052233" & "2"}}}
+        Dim output As String = IO.Path.Combine(Folder, "out.kml")
+        Assert.True(New LORBEVANExportToGoogleEarth().ExportToGoogle(fc, output, settings, 2))
+
+        ' The tool's own element names are string numbers here; the placemark and its style are KML.
+        Dim text As String = IO.File.ReadAllText(output)
+        Assert.Contains("<name>N1</name>", text)
+        Assert.Contains("<styleUrl>#polys</styleUrl>", text)
+        Assert.Contains("<coordinates>9,46.95,3.05 ", text)
+        Assert.Matches("<PolyStyle>\s*<color>ff0000ff</color>", text)
+        Assert.Contains("<href>http://maps.google.com/mapfiles/kml/shapes/placemark_square.png</href>", text)
+    End Sub
+
+    <Fact>
+    Public Sub ToolGateRefusesAndWritesNothing()
+        Dim fn = New FunctionFactory().GetFunction("4975")
+        Assert.False(fn.IsLicensed)
+        Dim params As ESRI.ArcGIS.esriSystem.IArray = fn.ParameterInfo
+        Dim output As String = IO.Path.Combine(Folder, "out.kml")
+        CType(params.Element(0), ESRI.ArcGIS.Geoprocessing.IGPParameter).Value.SetAsText(Layer("pts", Wgs84, {"POINT (8 47)"}))
+        CType(params.Element(1), ESRI.ArcGIS.Geoprocessing.IGPParameter).Value.SetAsText(output)
+        Dim messages As New ESRI.ArcGIS.Geodatabase.GPMessages
+        fn.Execute(params, New ESRI.ArcGIS.Display.CancelTracker, New ESRI.ArcGIS.Geoprocessing.GPEnvironmentManager, messages)
+        Assert.Equal(0, messages.Count)
+        Assert.Equal("148", ErrorReporter.LastError)
+        Assert.False(IO.File.Exists(output))
+    End Sub
+End Class
