@@ -116,6 +116,7 @@ Public Class KmlTests
         CType(params.Element(0), ESRI.ArcGIS.Geoprocessing.IGPParameter).Value.SetAsText(Layer("pts", Wgs84, {"POINT (8 47)"}))
         CType(params.Element(1), ESRI.ArcGIS.Geoprocessing.IGPParameter).Value.SetAsText(output)
         Dim messages As New ESRI.ArcGIS.Geodatabase.GPMessages
+        ErrorReporter.ClearErrors()
         fn.Execute(params, New ESRI.ArcGIS.Display.CancelTracker, New ESRI.ArcGIS.Geoprocessing.GPEnvironmentManager, messages)
         Assert.Equal(0, messages.Count)
         Assert.Equal("148", ErrorReporter.LastError)
