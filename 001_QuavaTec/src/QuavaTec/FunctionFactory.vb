@@ -21,6 +21,7 @@ Public Class FunctionFactory
         {59, Function() New LORBEVANSnapPolylines},
         {63, Function() New LORBEVANPointGridExtents},
         {64, Function() New LORBEVANVectorGridExtents},
+        {84, Function() New LORBEVANExportToGoogleEarth},
         {89, Function() New LORBEVANPolygonCharacteristics},
         {94, Function() New LORBEVANSplitPolylines},
         {131, Function() New LORBEVANRedefineFields},

@@ -1,5 +1,5 @@
-' Stand-in for the host GIS's API: the progress dialog (Framework) and its step progressor
-' (esriSystem). Plain: it holds what it is told and shows nothing; nothing cancels it.
+' Stand-in for the host GIS's API: the progress dialog (Framework) and its step progressor (esriSystem).
+' Nothing is shown here; the dialog keeps what it is told and counts its steps.
 Namespace ESRI.ArcGIS.esriSystem
 
     Public Interface IStepProgressor
@@ -8,22 +8,29 @@ Namespace ESRI.ArcGIS.esriSystem
         Property StepValue() As Integer
         Property Position() As Integer
         Property Message() As String
+        Sub [Step]()
+        Sub Hide()
     End Interface
 
 End Namespace
 
 Namespace ESRI.ArcGIS.Framework
 
+    Public Enum esriProgressAnimationTypes
+        esriProgressSpiral = 0
+    End Enum
+
     Public Interface IProgressDialog2
         Property CancelEnabled() As Boolean
         Property Title() As String
         Property Description() As String
+        Property Animation() As esriProgressAnimationTypes
         Sub ShowDialog()
         Sub HideDialog()
     End Interface
 
     Public Interface IProgressDialogFactory
-        Function Create(ByVal trackCancel As ESRI.ArcGIS.esriSystem.ITrackCancel, ByVal hWnd As Integer) As IProgressDialog2
+        Function Create(ByVal trackCancel As ESRI.ArcGIS.esriSystem.ITrackCancel, ByVal hWnd As Integer) As ESRI.ArcGIS.esriSystem.IStepProgressor
     End Interface
 
     Public Class ProgressDialog
@@ -31,13 +38,20 @@ Namespace ESRI.ArcGIS.Framework
         Public Property CancelEnabled() As Boolean Implements IProgressDialog2.CancelEnabled
         Public Property Title() As String Implements IProgressDialog2.Title
         Public Property Description() As String Implements IProgressDialog2.Description
+        Public Property Animation() As esriProgressAnimationTypes Implements IProgressDialog2.Animation
         Public Property MinRange() As Integer Implements ESRI.ArcGIS.esriSystem.IStepProgressor.MinRange
         Public Property MaxRange() As Integer Implements ESRI.ArcGIS.esriSystem.IStepProgressor.MaxRange
         Public Property StepValue() As Integer Implements ESRI.ArcGIS.esriSystem.IStepProgressor.StepValue
-        Public Property Position() As Integer Implements ESRI.ArcGIS.esriSystem.IStepProgressor.Position
         Public Property Message() As String Implements ESRI.ArcGIS.esriSystem.IStepProgressor.Message
+        Public Property Position() As Integer Implements ESRI.ArcGIS.esriSystem.IStepProgressor.Position
 
-        ''' <summary>There is no window to show or hide.</summary>
+        Public Sub [Step]() Implements ESRI.ArcGIS.esriSystem.IStepProgressor.Step
+            Position += StepValue
+        End Sub
+
+        Public Sub Hide() Implements ESRI.ArcGIS.esriSystem.IStepProgressor.Hide
+        End Sub
+
         Public Sub ShowDialog() Implements IProgressDialog2.ShowDialog
         End Sub
 
@@ -47,9 +61,14 @@ Namespace ESRI.ArcGIS.Framework
 
     Public Class ProgressDialogFactory
         Implements IProgressDialogFactory
-        Public Function Create(ByVal trackCancel As ESRI.ArcGIS.esriSystem.ITrackCancel, ByVal hWnd As Integer) As IProgressDialog2 Implements IProgressDialogFactory.Create
+
+        Public Function Create(ByVal trackCancel As ESRI.ArcGIS.esriSystem.ITrackCancel, ByVal hWnd As Integer) As ESRI.ArcGIS.esriSystem.IStepProgressor Implements IProgressDialogFactory.Create
             Return New ProgressDialog
         End Function
+    End Class
+
+    Public Class ProgressDialogFactoryClass
+        Inherits ProgressDialogFactory
     End Class
 
 End Namespace
