@@ -19,6 +19,13 @@ Partial Public Class Wizard
         InitializeComponent()
     End Sub
 
+    ''' <summary>The wizard has a fixed size, so its pages and buttons keep their places when the form scales to its font.</summary>
+    Protected Overrides ReadOnly Property ScaleChildren() As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
     ''' <summary>The pages in order. Each is also placed in Controls, at (0, 50).</summary>
     Public ReadOnly Property Pages() As New List(Of WizardPage)
 
