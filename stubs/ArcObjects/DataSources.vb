@@ -1,9 +1,11 @@
 ' Stand-in for the host GIS's API: the workspace factories (DataSourcesFile, DataSourcesGDB). Every
-' workspace is a folder of shapefiles, also for file and personal geodatabase paths.
+' workspace is a folder of shapefiles, also for file and personal geodatabase paths. Their ProgIds are
+' those the plug-in asks for, as its string table gives them (numbers).
 Imports ESRI.ArcGIS.Geodatabase
 
 Namespace ESRI.ArcGIS.DataSourcesFile
 
+    <System.Runtime.InteropServices.ProgId("53560")>
     Public Class ShapefileWorkspaceFactory
         Implements IWorkspaceFactory
 
@@ -25,6 +27,7 @@ End Namespace
 
 Namespace ESRI.ArcGIS.DataSourcesGDB
 
+    <System.Runtime.InteropServices.ProgId("53660")>
     Public Class FileGDBWorkspaceFactory
         Inherits ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactory
     End Class
@@ -33,6 +36,7 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
         Inherits FileGDBWorkspaceFactory
     End Class
 
+    <System.Runtime.InteropServices.ProgId("53752")>
     Public Class AccessWorkspaceFactory
         Inherits ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactory
     End Class

@@ -57,8 +57,7 @@ Public Class ImportFromGoogleWizard
     ''' </summary>
     Private m_bSilentMode As Boolean
     ''' <summary>
-    ''' Raised once per placemark in searchNodes and once more per successful insert. Compared
-    ''' against 100 for the unlicensed limit.
+    ''' Raised once per placemark in searchNodes. Compared against 100 for the unlicensed limit.
     ''' </summary>
     Private m_iErrFeat As Integer
     ''' <summary>
@@ -105,12 +104,12 @@ Public Class ImportFromGoogleWizard
     Private Sub ImportFromGoogleWizard_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
         Select Case e.KeyCode
             Case System.Windows.Forms.Keys.F1
-                HelpLauncher.OpenChm(Me.Handle.ToInt32, StringTable.GetString(221162))
+                HelpLauncher.ShowHelp(Me.Handle.ToInt32, StringTable.GetString(221162))
         End Select
     End Sub
 
     Private Sub con_HelpClick() Handles WizardControl.HelpClick
-        HelpLauncher.OpenChm(Me.Handle.ToInt32, StringTable.GetString(221162))
+        HelpLauncher.ShowHelp(Me.Handle.ToInt32, StringTable.GetString(221162))
     End Sub
 
     ''' <summary>
@@ -159,7 +158,7 @@ Public Class ImportFromGoogleWizard
             Dim f1 As New ResultDialog
             f1.Text = winCap
             '
-            Call MessageHelper.ReportUserEx(StringTable.GetString(139784), winCap, True)
+            Call MessageHelper.LogAction(StringTable.GetString(139784), winCap, True)
             If Me.ImportFile(googleZ,
                                Me.m_pCycle.wsName,
                                Me.m_pCycle.wsCategory,
@@ -167,12 +166,12 @@ Public Class ImportFromGoogleWizard
                               pMap) Then
                 '
                 f1.lblText.Text = StringTable.GetString(122590)
-                Call MessageHelper.ReportUserEx(StringTable.GetString(138790), winCap, True)
-                Call MessageHelper.ReportUserEx(StringTable.GetString(138699), "", False)
+                Call MessageHelper.LogAction(StringTable.GetString(138790), winCap, True)
+                Call MessageHelper.LogAction(StringTable.GetString(138699), "", False)
             Else
                 f1.lblText.Text = StringTable.GetString(180998)
-                Call MessageHelper.ReportUserEx(StringTable.GetString(138684), winCap, True)
-                Call MessageHelper.ReportUserEx(StringTable.GetString(138699), "", False)
+                Call MessageHelper.LogAction(StringTable.GetString(138684), winCap, True)
+                Call MessageHelper.LogAction(StringTable.GetString(138699), "", False)
             End If
             'show the dialog
             f1.StartPosition = FormStartPosition.Manual
@@ -188,8 +187,8 @@ Public Class ImportFromGoogleWizard
         Catch
 
         Finally
-            ErrorReporter.SafeRelease(pDoc)
-            ErrorReporter.SafeRelease(pMap)
+            ErrorReporter.ReleaseComObject(pDoc)
+            ErrorReporter.ReleaseComObject(pMap)
         End Try
     End Sub
 
@@ -198,7 +197,11 @@ Public Class ImportFromGoogleWizard
     ''' Finish matches the current state.
     ''' </summary>
     Private Sub cmdImportFile_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdInput.Click
-        Me.FileOpenDialog.Filter = StringTable.GetString(221213)
+        Try
+            Me.FileOpenDialog.Filter = StringTable.GetString(221213)
+        Catch ex As ArgumentException
+            ' A text that is no valid filter (the string table's numbers) leaves all files listed.
+        End Try
         If FileOpenDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
             Me.txtIn.Text = Me.FileOpenDialog.FileName
             Me.ResultLabel.Visible = True
@@ -275,7 +278,7 @@ Public Class ImportFromGoogleWizard
             sFileExt = UCase(Strings.Right(fileName, 3))
             'Input-File Zip or not
             If sFileExt <> StringTable.GetString(156169) And sFileExt <> StringTable.GetString(156707) Then
-                Call MessageHelper.ReportUserEx(StringTable.GetString(221371), StringTable.GetString(221416), False)
+                Call MessageHelper.LogAction(StringTable.GetString(221371), StringTable.GetString(221416), False)
                 Return False
             ElseIf sFileExt = StringTable.GetString(156169) Then
                 '
@@ -326,7 +329,7 @@ Public Class ImportFromGoogleWizard
             For Each strXMLFileName In arrayFiles
                 ' An empty path stops the loop, so later files are not read.
                 If strXMLFileName = String.Empty Then
-                    Call MessageHelper.ReportUserEx(StringTable.GetString(221467), StringTable.GetString(221416), False)
+                    Call MessageHelper.LogAction(StringTable.GetString(221467), StringTable.GetString(221416), False)
                     Exit For
                 End If
                 '
@@ -376,7 +379,7 @@ Public Class ImportFromGoogleWizard
             Return True
         Catch ex As Exception
             ' Any exception is reported with its message and returns False.
-            Call MessageHelper.ReportUserEx(StringTable.GetString(138684) + ex.Message, Me.Name, True)
+            Call MessageHelper.LogAction(StringTable.GetString(138684) + ex.Message, Me.Name, True)
             Return False
         Finally
         End Try
@@ -729,7 +732,7 @@ ExitFor:
                     If Not m_bSilentMode Then
                         If m_iErrFeat > 100 Then
                             If Not m_bstop Then
-                                Call MessageHelper.ReportUserEx(StringTable.GetString(222051), StringTable.GetString(222363), False)
+                                Call MessageHelper.LogAction(StringTable.GetString(222051), StringTable.GetString(222363), False)
                                 m_bstop = True
                             End If
                             Exit For
@@ -739,14 +742,14 @@ ExitFor:
             Next i
             ' These messages are raised per container call, so nested containers can each report.
             If _iErrCount > 0 Then
-                Call MessageHelper.ReportUserEx(StringTable.GetString(222406), StringTable.GetString(222493), False)
+                Call MessageHelper.LogAction(StringTable.GetString(222406), StringTable.GetString(222493), False)
             End If
             If _iErrRows > 0 Then
-                Call MessageHelper.ReportUserEx(StringTable.GetString(222516), StringTable.GetString(222493), False)
+                Call MessageHelper.LogAction(StringTable.GetString(222516), StringTable.GetString(222493), False)
             End If
             'hide the progress dialogbox
             pProgDlg.HideDialog()
-            ErrorReporter.SafeRelease(pProgDlg)
+            ErrorReporter.ReleaseComObject(pProgDlg)
             'Alles in Ordnung
             searchNodes = True
         Catch ex As Exception
@@ -999,11 +1002,11 @@ ExitFor:
             'check the Workspace file GDB or SHP connection
             If nameAtt = StringTable.GetString(113105) Or nameAtt = StringTable.GetString(113138) Then
                 If nameAtt = StringTable.GetString(113105) Then
-                    pType = Type.GetTypeFromProgID(StringTable.GetString(53752))
+                    pType = ApplicationHost.GetTypeFromProgID(StringTable.GetString(53752))
                     pObject = Activator.CreateInstance(pType)
                     pWorkspaceFactory = CType(pObject, IWorkspaceFactory)
                 ElseIf nameAtt = StringTable.GetString(113138) Then
-                    pType = Type.GetTypeFromProgID(StringTable.GetString(53660))
+                    pType = ApplicationHost.GetTypeFromProgID(StringTable.GetString(53660))
                     pObject = Activator.CreateInstance(pType)
                     pWorkspaceFactory = CType(pObject, IWorkspaceFactory)
                 End If
@@ -1025,7 +1028,7 @@ ExitFor:
                 End If
             ElseIf nameAtt = StringTable.GetString(113092) Then
                 'Shapefile
-                pType = Type.GetTypeFromProgID(StringTable.GetString(53560))
+                pType = ApplicationHost.GetTypeFromProgID(StringTable.GetString(53560))
                 pObject = Activator.CreateInstance(pType)
                 pWorkspaceFactory = CType(pObject, IWorkspaceFactory)
                 '
@@ -1145,8 +1148,8 @@ ExitFor:
         Catch ex As Exception
             ' Any failure, including an unknown workspace category that leaves pFeatureWorkspace
             ' as Nothing, is reported and returns Nothing.
-            Dim winCaption As String = StringTable.GetString(52104) & Err.Description & ErrorReporter.ErrorDetails()
-            Call MessageHelper.ReportUserEx(winCaption, StringTable.GetString(222802), False)
+            Dim winCaption As String = StringTable.GetString(52104) & Err.Description & ErrorReporter.GetErrorLocation()
+            Call MessageHelper.LogAction(winCaption, StringTable.GetString(222802), False)
             createGoogleOutputShape = Nothing
         End Try
     End Function
@@ -1259,7 +1262,7 @@ ExitFor:
 
     ''' <summary>
     ''' Writes exactly one feature per call. The insert cursor is opened, flushed and released each
-    ''' time. Any exception reports the error and skips the feature, and m_iErrFeat is not raised.
+    ''' time. Any exception reports the error and skips the feature.
     ''' </summary>
     Private Sub insertMeasureGoogleShape(ByVal pNewShapeclass As IFeatureClass, ByVal messType As String, ByVal subName As String, ByVal textstyle As String, ByVal _pGeoCol As IGeometryCollection, ByRef pAttributeFields As Dictionary(Of String, String), ByRef pSchemaFields As Dictionary(Of String, String))
         Dim growset As IFeatureCursor = Nothing
@@ -1384,14 +1387,12 @@ ExitFor:
             End If
             Dim rowid As Object = growset.InsertFeature(rowbuffer)
             growset.Flush()
-
-            m_iErrFeat += 1
         Catch ex As Exception
-            Dim winCaption As String = StringTable.GetString(52104) & Err.Description & ErrorReporter.ErrorDetails()
-            Call MessageHelper.ReportUserEx(winCaption, StringTable.GetString(222831), False)
+            Dim winCaption As String = StringTable.GetString(52104) & Err.Description & ErrorReporter.GetErrorLocation()
+            Call MessageHelper.LogAction(winCaption, StringTable.GetString(222831), False)
         Finally
-            ErrorReporter.SafeRelease(growset)
-            ErrorReporter.SafeRelease(rowbuffer)
+            ErrorReporter.ReleaseComObject(growset)
+            ErrorReporter.ReleaseComObject(rowbuffer)
         End Try
     End Sub
 

@@ -14,6 +14,7 @@ Public Class frmAlternative
 
     Shared Sub New()
         ' e.g. Wizards.Add(caption, Function() New GenerateWizard)
+        Wizards.Add(StringTable.GetString(221113), Function() New ImportFromGoogleWizard)
     End Sub
 
     Public Sub New()
