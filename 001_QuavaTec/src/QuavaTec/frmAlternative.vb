@@ -16,6 +16,7 @@ Public Class frmAlternative
         ' e.g. Wizards.Add(caption, Function() New GenerateWizard)
         Wizards.Add("Skab linje indenfor polygon", Function() New GenerateWizard)
         Wizards.Add(g_oMsg.getMessage("toGoogleWizard46"), Function() New ExportToGoogleWizard)
+        Wizards.Add(StringTable.GetString(221113), Function() New ImportFromGoogleWizard)
     End Sub
 
     Public Sub New()
