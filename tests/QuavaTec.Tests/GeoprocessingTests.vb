@@ -82,7 +82,7 @@ Public Class GeoprocessingTests
             Assert.Equal(name.Name, factory.GetFunction(name.Name).Name)
             name = names.Next()
         Loop
-        Assert.Equal({"2109", "2138", "PointsToPolygons", "Polygon Coordinates", "LORBEVANPolylineCoordinates", "ET_BuildThiessenPolygons", "4064", "VectorGridExtents", "5188", "LORBEVANDissolvePolygons", "3467", "ET_GeoWizards_SplitPolylines", "3924", "7098"}.OrderBy(Function(n) n), published.OrderBy(Function(n) n))
+        Assert.Equal({"2109", "2138", "2391", "PointsToPolygons", "Polygon Coordinates", "LORBEVANPolylineCoordinates", "ET_BuildThiessenPolygons", "4064", "VectorGridExtents", "5188", "LORBEVANDissolvePolygons", "3467", "ET_GeoWizards_SplitPolylines", "3924", "7098"}.OrderBy(Function(n) n), published.OrderBy(Function(n) n))
         Assert.Null(factory.GetFunction("missing"))
     End Sub
 

@@ -234,7 +234,7 @@ Public Class CleanPseudoWizard
 
             strCaption = StringTable.GetString(139784)
             showProgress = True
-            MessageHelper.SetProgress(strCaption, pearlRiver, showProgress)
+            MessageHelper.LogAction(strCaption, pearlRiver, showProgress)
 
             ' The check gets 100 and the feature count of the whole layer; a Nothing filter counts
             ' every feature. If it is not allowed, the limit message is shown, progress is updated
@@ -243,7 +243,7 @@ Public Class CleanPseudoWizard
                 ErrorReporter.ShowLimitMessage(pearlRiver)
                 strCaption = StringTable.GetString(138790)
                 showProgress = True
-                MessageHelper.SetProgress(strCaption, pearlRiver, showProgress)
+                MessageHelper.LogAction(strCaption, pearlRiver, showProgress)
                 Me.Close()
                 Me.Finalize()
                 Exit Sub
@@ -258,12 +258,12 @@ Public Class CleanPseudoWizard
 
                 strCaption = StringTable.GetString(138790)
                 showProgress = True
-                MessageHelper.SetProgress(strCaption, pearlRiver, showProgress)
+                MessageHelper.LogAction(strCaption, pearlRiver, showProgress)
 
                 ' This second call, with showProgress False, ends the progress display.
                 strCaption = StringTable.GetString(138699)
                 showProgress = False
-                MessageHelper.SetProgress(strCaption, "", showProgress)
+                MessageHelper.LogAction(strCaption, "", showProgress)
 
             Else
                 If strFinish = String.Empty Then
@@ -274,11 +274,11 @@ Public Class CleanPseudoWizard
 
                 strCaption = StringTable.GetString(138684)
                 showProgress = True
-                MessageHelper.SetProgress(strCaption, pearlRiver, showProgress)
+                MessageHelper.LogAction(strCaption, pearlRiver, showProgress)
 
                 strCaption = StringTable.GetString(138699)
                 showProgress = False
-                MessageHelper.SetProgress(strCaption, "", showProgress)
+                MessageHelper.LogAction(strCaption, "", showProgress)
             End If
             frm.StartPosition = System.Windows.Forms.FormStartPosition.Manual
             frm.Left = Me.Left
@@ -294,9 +294,9 @@ Public Class CleanPseudoWizard
             ' returns.
             Dim releaseTarget As Object
             releaseTarget = pDocument
-            ErrorReporter.ReleaseObject(releaseTarget)
+            ErrorReporter.ReleaseComObject(releaseTarget)
             releaseTarget = pMap
-            ErrorReporter.ReleaseObject(releaseTarget)
+            ErrorReporter.ReleaseComObject(releaseTarget)
         End Try
     End Sub
 

@@ -13,6 +13,7 @@ Public Class FunctionFactory
     Private Shared ReadOnly Tools As New SortedDictionary(Of Integer, Func(Of ESRI.ArcGIS.Geoprocessing.IGPFunction)) From {
         {2, Function() New LORBEVANCalculate},
         {3, Function() New LORBEVANPointToPolyline},
+        {10, Function() New LORBEVANCleanPseudo},
         {17, Function() New LORBEVANPointsToPolygons},
         {19, Function() New LORBEVANBuildThiessen},
         {43, Function() New LORBEVANPolygonCoordinates},

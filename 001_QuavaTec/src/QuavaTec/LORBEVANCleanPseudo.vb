@@ -68,7 +68,7 @@ Namespace QuavaTec
         End Function
 
         Private Function IsLicensed() As Boolean Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.IsLicensed
-            Return LicenseChecker.CheckPassport()
+            Return LicenseChecker.IsLicensed()
         End Function
 
         Private ReadOnly Property ParameterInfo() As ESRI.ArcGIS.esriSystem.IArray Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.ParameterInfo
@@ -239,7 +239,7 @@ Namespace QuavaTec
 
 
             Try
-                ErrorReporter.Reset()
+                ErrorReporter.ClearErrors()
 
                 Dim cleanstr As String
                 Dim DETable As ESRI.ArcGIS.Geodatabase.IDETable
@@ -826,7 +826,7 @@ Namespace QuavaTec
                 End If
 
                 ' The licence key is checked again at run time, independent of IsLicensed.
-                If Not LicenseChecker.CheckLicense(LicenseChecker.GetLicenseKey()) Then
+                If Not LicenseChecker.IsLicenseValid(LicenseChecker.GetLicenseKey()) Then
                     ErrorReporter.ShowError(StringTable.GetString(148))
                     Return
                 End If
@@ -836,7 +836,7 @@ Namespace QuavaTec
                 Dim c3000DesError As String = StringTable.GetString(139784)
 
                 Dim c3000DesError2 As Boolean = True
-                MessageHelper.OpenDefine(c3000DesError, cName, c3000DesError2)
+                MessageHelper.LogAction(c3000DesError, cName, c3000DesError2)
 
                 ' The input class, output path, field list and rule map are handed to the builder.
                 ' A result of Nothing is treated as failure and reported as an error.
@@ -848,27 +848,27 @@ Namespace QuavaTec
 
                     Dim c2000sInfomation As String = StringTable.GetString(138684)
                     Dim c2000Infomation As Boolean = True
-                    MessageHelper.OpenDefine(c2000sInfomation, cName, c2000Infomation)
+                    MessageHelper.LogAction(c2000sInfomation, cName, c2000Infomation)
 
                     Dim c2000sInfomation2 As String = StringTable.GetString(138699)
                     Dim c2000Infomation2 As String = String.Empty
                     Dim c2000Infomation3 As Boolean = False
                     Dim c20001 As Boolean
-                    c20001 = MessageHelper.OpenDefine(c2000sInfomation2, c2000Infomation2, c2000Infomation3)
+                    c20001 = MessageHelper.LogAction(c2000sInfomation2, c2000Infomation2, c2000Infomation3)
 
                     Exit Sub
                 End If
 
                 Dim c2000sInfomation3 As String = StringTable.GetString(138790)
                 Dim c2000Infomation4 As Boolean = True
-                MessageHelper.OpenDefine(c2000sInfomation3, cName, c2000Infomation4)
+                MessageHelper.LogAction(c2000sInfomation3, cName, c2000Infomation4)
 
                 Dim c2000sInfomation4 As String = StringTable.GetString(138699)
                 Dim c2000Infomation5 As String = String.Empty
                 Dim c2000Infomation6 As Boolean = False
                 Dim c20004 As Boolean
 
-                c20004 = MessageHelper.OpenDefine(c2000sInfomation4, c2000Infomation5, c2000Infomation6)
+                c20004 = MessageHelper.LogAction(c2000sInfomation4, c2000Infomation5, c2000Infomation6)
 
             Catch ex As Exception
 

@@ -14,6 +14,7 @@ Public Class frmAlternative
 
     Shared Sub New()
         ' e.g. Wizards.Add(caption, Function() New GenerateWizard)
+        Wizards.Add("Clean Roads network dataset", Function() New CleanPseudoWizard)
     End Sub
 
     Public Sub New()
