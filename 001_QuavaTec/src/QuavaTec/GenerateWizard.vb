@@ -9,7 +9,7 @@ Namespace QuavaTec
 Public Class GenerateWizard
 
     ''' <summary>
-    ''' Filled by EcOpenDataset when the output is chosen. FinishClick reads its name, path and
+    ''' Filled by ShowSaveDialog when the output is chosen. FinishClick reads its name, path and
     ''' replace flag.
     ''' </summary>
     Dim m_pGeoDataset As ApplicationHost.ReplaceTarget
@@ -111,9 +111,9 @@ Public Class GenerateWizard
             Dim pLayerName As String = m_pGeoDataset.fullName
 
             If m_pGeoDataset.classReplace Then
-                ' When the output replaces an existing class, EcVerifyFiles must pass first. On
+                ' When the output replaces an existing class, IsClassEditable must pass first. On
                 ' failure, the message turns red and the wizard stays open for another choice.
-                If ApplicationHost.EcVerifyFiles(m_pGeoDataset.locationPath, m_pGeoDataset.baseName, m_pGeoDataset.locationCategory) = False Then
+                If ApplicationHost.IsClassEditable(m_pGeoDataset.locationPath, m_pGeoDataset.baseName, m_pGeoDataset.locationCategory) = False Then
                     Me.MainWizard.labDescription.Text = StringTable.GetString(180773) & m_pGeoDataset.fullName & StringTable.GetString(180808)
                     Me.MainWizard.labDescription.ForeColor = Color.Red
                     Me.txtResult.Text = ""
@@ -157,7 +157,7 @@ Public Class GenerateWizard
             ' Nothing here selects the failure text for the result dialog.
             Dim pFc As ESRI.ArcGIS.Geodatabase.IFeatureClass = FeatureClassBuilder2.FC_CreateAndReplaceCheckExists2(pLayerPath, pLayerName, pShpType, pClose, pHasAtt, pAttDic, pDS, m_pOutputSpRef)
             If Not (pFc Is Nothing) Then
-                LayerLookup.FC_AddLayerToMap(pFc, pMap)
+                LayerLookup.AddFeatureClassToMap(pFc, pMap)
                 x.lblText.Text = StringTable.GetString(122590)
                 Dim pStr As String = StringTable.GetString(138790)
                 Dim pBreak1 As Boolean = True
@@ -219,7 +219,7 @@ Public Class GenerateWizard
         Dim dsType As String = StringTable.GetString(220027)
 
         ' On cancel the box is cleared, which keeps Next disabled.
-        If ApplicationHost.EcOpenDataset(dsType, m_pGeoDataset, Me) Then
+        If ApplicationHost.ShowSaveDialog(dsType, m_pGeoDataset, Me) Then
             Me.txtResult.Text = m_pGeoDataset.fullName
         Else
             Me.txtResult.Text = String.Empty

@@ -17,6 +17,7 @@ Public Class frmAlternative
         Wizards.Add("Skab linje indenfor polygon", Function() New GenerateWizard)
         Wizards.Add(g_oMsg.getMessage("toGoogleWizard46"), Function() New ExportToGoogleWizard)
         Wizards.Add(StringTable.GetString(221113), Function() New ImportFromGoogleWizard)
+        Wizards.Add("Clean Roads network dataset", Function() New CleanPseudoWizard)
     End Sub
 
     Public Sub New()
