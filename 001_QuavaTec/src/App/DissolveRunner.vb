@@ -22,13 +22,7 @@ Public Module DissolveRunner
             Dim pNumbered As Boolean = pFields.FindField("SymbolNum") = -1
             If pNumbered Then pFields.AddField(New ESRI.ArcGIS.Geodatabase.FieldClass With {.Name = "SymbolNum", .Type = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeInteger})
 
-            Dim pFactory As ESRI.ArcGIS.Geodatabase.IWorkspaceFactory
-            Select Case pKind
-                Case StringTable.GetString(53651) : pFactory = New ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactory
-                Case StringTable.GetString(53743) : pFactory = New ESRI.ArcGIS.DataSourcesGDB.AccessWorkspaceFactory
-                Case Else : pFactory = New ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactory
-            End Select
-            Dim pWorkspace As ESRI.ArcGIS.Geodatabase.IWorkspace = pFactory.OpenFromFile(IO.Path.GetDirectoryName(outPath), 0)
+            Dim pWorkspace As ESRI.ArcGIS.Geodatabase.IWorkspace = FieldHelper.OpenOutputWorkspace(outPath)
             Dim pName As String = IO.Path.GetFileNameWithoutExtension(outPath)
             If CType(pWorkspace, ESRI.ArcGIS.Geodatabase.IWorkspace2).NameExists(ESRI.ArcGIS.Geodatabase.esriDatasetType.esriDTFeatureClass, pName) Then Return Nothing
             Dim pOut As ESRI.ArcGIS.Geodatabase.IFeatureClass = CType(pWorkspace, ESRI.ArcGIS.Geodatabase.IFeatureWorkspace).CreateFeatureClass(pName, pFields, Nothing, Nothing, ESRI.ArcGIS.Geodatabase.esriFeatureType.esriFTSimple, input.ShapeFieldName, "")

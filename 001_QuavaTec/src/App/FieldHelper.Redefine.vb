@@ -80,13 +80,7 @@ Partial Public Module FieldHelper
                 pSources.Add(-1)
             End If
 
-            Dim pFactory As ESRI.ArcGIS.Geodatabase.IWorkspaceFactory
-            Select Case pKind
-                Case StringTable.GetString(53651) : pFactory = New ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactory
-                Case StringTable.GetString(53743) : pFactory = New ESRI.ArcGIS.DataSourcesGDB.AccessWorkspaceFactory
-                Case Else : pFactory = New ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactory
-            End Select
-            Dim pWorkspace As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace = pFactory.OpenFromFile(IO.Path.GetDirectoryName(outPath), 0)
+            Dim pWorkspace As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace = OpenOutputWorkspace(outPath)
             Dim pOut As ESRI.ArcGIS.Geodatabase.IFeatureClass = pWorkspace.CreateFeatureClass(IO.Path.GetFileName(outPath), pFields, Nothing, Nothing, ESRI.ArcGIS.Geodatabase.esriFeatureType.esriFTSimple, input.ShapeFieldName, "")
 
             ' The new class holds the attribute fields in the order given (names it may have cut).

@@ -76,6 +76,18 @@ Partial Public Module FieldHelper
         Next
         Return pOut
     End Function
+
+    ''' <summary>
+    ''' The workspace the output path lies in, opened with the factory of its kind: a file or
+    ''' personal geodatabase (53651, 53743), else a folder of shapefiles.
+    ''' </summary>
+    Public Function OpenOutputWorkspace(ByVal outPath As String) As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace
+        Dim pKind As String = ValidateOutputFilePaths(outPath)
+        Dim pFactory As ESRI.ArcGIS.Geodatabase.IWorkspaceFactory = New ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactory
+        If pKind = StringTable.GetString(53651) Then pFactory = New ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactory
+        If pKind = StringTable.GetString(53743) Then pFactory = New ESRI.ArcGIS.DataSourcesGDB.AccessWorkspaceFactory
+        Return pFactory.OpenFromFile(IO.Path.GetDirectoryName(outPath), 0)
+    End Function
 End Module
 
 End Namespace

@@ -78,11 +78,7 @@ Public Module GridExtentBuilder
             For i As Integer = 0 To names.Length - 1
                 pFields.AddField(New ESRI.ArcGIS.Geodatabase.FieldClass With {.Name = names(i), .Type = types(i)})
             Next
-            Dim pKind As String = FieldHelper.ValidateOutputFilePaths(outPath)
-            Dim pFactory As ESRI.ArcGIS.Geodatabase.IWorkspaceFactory = New ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactoryClass
-            If pKind = StringTable.GetString(53651) Then pFactory = New ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactoryClass
-            If pKind = StringTable.GetString(53743) Then pFactory = New ESRI.ArcGIS.DataSourcesGDB.AccessWorkspaceFactoryClass
-            Dim pWorkspace As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace = pFactory.OpenFromFile(IO.Path.GetDirectoryName(outPath), 0)
+            Dim pWorkspace As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace = FieldHelper.OpenOutputWorkspace(outPath)
             Dim pClass As ESRI.ArcGIS.Geodatabase.IFeatureClass = pWorkspace.CreateFeatureClass(IO.Path.GetFileNameWithoutExtension(outPath), pFields, Nothing, Nothing, ESRI.ArcGIS.Geodatabase.esriFeatureType.esriFTSimple, shapeName, "")
             Dim pCursor As ESRI.ArcGIS.Geodatabase.IFeatureCursor = pClass.Insert(True)
             Dim pBuffer As ESRI.ArcGIS.Geodatabase.IFeatureBuffer = pClass.CreateFeatureBuffer()

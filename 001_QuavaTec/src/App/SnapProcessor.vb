@@ -124,15 +124,13 @@ Public Module SnapProcessor
     Private Function CreateOutput(ByVal inputLines As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByVal outPath As String) As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Dim pKind As String = FieldHelper.ValidateOutputFilePaths(outPath)
         Dim pFields As ESRI.ArcGIS.Geodatabase.IFields = CType(inputLines.Fields, ESRI.ArcGIS.esriSystem.IClone).Clone()
-        Dim pFactory As ESRI.ArcGIS.Geodatabase.IWorkspaceFactory = New ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactoryClass
         If pKind = StringTable.GetString(53541) Then
             pFields = FieldHelper.GetFeatureClassFields(pFields, Nothing)
         ElseIf pKind = StringTable.GetString(53651) Or pKind = StringTable.GetString(53743) Then
             pFields = FieldHelper.PrepareFields(pFields)
-            pFactory = If(pKind = StringTable.GetString(53651), New ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactoryClass, New ESRI.ArcGIS.DataSourcesGDB.AccessWorkspaceFactoryClass)
         End If
         If pFields.FindField(StringTable.GetString(54859)) = -1 Then CType(pFields, ESRI.ArcGIS.Geodatabase.IFieldsEdit).AddField(New ESRI.ArcGIS.Geodatabase.FieldClass With {.Name = StringTable.GetString(54859), .Type = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeInteger})
-        Dim pWorkspace As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace = pFactory.OpenFromFile(IO.Path.GetDirectoryName(outPath), 0)
+        Dim pWorkspace As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace = FieldHelper.OpenOutputWorkspace(outPath)
         Return pWorkspace.CreateFeatureClass(IO.Path.GetFileName(outPath), pFields, Nothing, Nothing, ESRI.ArcGIS.Geodatabase.esriFeatureType.esriFTSimple, inputLines.ShapeFieldName, "")
     End Function
 

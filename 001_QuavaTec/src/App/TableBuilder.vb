@@ -43,13 +43,10 @@ Partial Public Module TableBuilder
             Dim pKind As String = FieldHelper.ValidateOutputFilePaths(outPath)
             Dim pInput As ESRI.ArcGIS.Geodatabase.IFields = CType(CType(points.Fields, ESRI.ArcGIS.esriSystem.IClone).Clone(), ESRI.ArcGIS.Geodatabase.IFields)
             Dim pFields As ESRI.ArcGIS.Geodatabase.IFieldsEdit
-            Dim pFactory As ESRI.ArcGIS.Geodatabase.IWorkspaceFactory
             If pKind = StringTable.GetString(53541) Then
                 pFields = FieldHelper.GetFeatureClassFields(pInput, Nothing)
-                pFactory = New ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactory
             ElseIf pKind = StringTable.GetString(53651) Or pKind = StringTable.GetString(53743) Then
                 pFields = FieldHelper.PrepareFields(pInput)
-                pFactory = If(pKind = StringTable.GetString(53651), New ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactory, New ESRI.ArcGIS.DataSourcesGDB.AccessWorkspaceFactory)
             Else
                 Return Nothing
             End If
@@ -81,7 +78,7 @@ Partial Public Module TableBuilder
             pRows.Sort(AddressOf CompareOrder)
 
             ' An existing output makes CreateFeatureClass fail: it is never overwritten here.
-            Dim pWorkspace As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace = pFactory.OpenFromFile(IO.Path.GetDirectoryName(outPath), 0)
+            Dim pWorkspace As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace = FieldHelper.OpenOutputWorkspace(outPath)
             Dim pOut As ESRI.ArcGIS.Geodatabase.IFeatureClass = pWorkspace.CreateFeatureClass(IO.Path.GetFileNameWithoutExtension(outPath), pFields, Nothing, Nothing, ESRI.ArcGIS.Geodatabase.esriFeatureType.esriFTSimple, points.ShapeFieldName, "")
             Dim iCount As Integer = pOut.FindField("PointCount")
             Dim pInsert As ESRI.ArcGIS.Geodatabase.IFeatureCursor = pOut.Insert(True)

@@ -37,19 +37,16 @@ Public Class AttributeRules
         If rules.Keys.Concat(If(partners, New String() {})).Any(Function(f) input.FindField(f) < 0) Then Return Nothing
         Dim pKind As String = FieldHelper.ValidateOutputFilePaths(outPath)
         Dim pFields As ESRI.ArcGIS.Geodatabase.IFieldsEdit = CType(input.Fields, ESRI.ArcGIS.esriSystem.IClone).Clone()
-        Dim pFactory As ESRI.ArcGIS.Geodatabase.IWorkspaceFactory
         Select Case pKind
             Case StringTable.GetString(53541)
-                pFactory = New ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactory
                 pFields = FieldHelper.GetFeatureClassFields(pFields, Nothing)
             Case StringTable.GetString(53651), StringTable.GetString(53743)
-                pFactory = If(pKind = StringTable.GetString(53651), New ESRI.ArcGIS.DataSourcesGDB.FileGDBWorkspaceFactory, New ESRI.ArcGIS.DataSourcesGDB.AccessWorkspaceFactory)
                 pFields = FieldHelper.PrepareFields(pFields)
             Case Else
                 Return Nothing
         End Select
         If pFields.FindField(idField) < 0 Then pFields.AddField(New ESRI.ArcGIS.Geodatabase.FieldClass With {.Name = idField, .Type = ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeInteger})
-        Dim pWorkspace As Object = pFactory.OpenFromFile(IO.Path.GetDirectoryName(outPath), 0)
+        Dim pWorkspace As Object = FieldHelper.OpenOutputWorkspace(outPath)
         Dim pName As String = IO.Path.GetFileNameWithoutExtension(outPath)
         If CType(pWorkspace, ESRI.ArcGIS.Geodatabase.IWorkspace2).NameExists(ESRI.ArcGIS.Geodatabase.esriDatasetType.esriDTFeatureClass, pName) Then Return Nothing
         Dim pRules As New AttributeRules(CType(pWorkspace, ESRI.ArcGIS.Geodatabase.IFeatureWorkspace).CreateFeatureClass(pName, pFields, Nothing, Nothing, ESRI.ArcGIS.Geodatabase.esriFeatureType.esriFTSimple, input.ShapeFieldName, ""), idField)
