@@ -240,7 +240,7 @@ Public Class CleanPseudoWizard
             ' every feature. If it is not allowed, the limit message is shown, progress is updated
             ' and the wizard closes.
             If Not LicenseChecker.IsAllowed(LicenseChecker.CheckFeatureLimit(100, pRoadsFC.FeatureCount(Nothing))) Then
-                ErrorReporter.ShowLimitMessage(pearlRiver)
+                ErrorReporter.ShowError(pearlRiver)
                 strCaption = StringTable.GetString(138790)
                 showProgress = True
                 MessageHelper.LogAction(strCaption, pearlRiver, showProgress)
