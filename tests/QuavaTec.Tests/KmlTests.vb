@@ -30,8 +30,8 @@ Public Class KmlTests
         ApplicationHost.MxApplication = app
     End Sub
 
-    ''' <summary>Fills the first page, moves on and clicks Finish; the text of the result dialog.</summary>
-    Shared Function Export(ByVal output As String) As String
+    ''' <summary>Fills the first page, moves on, lets grid set the layer grid when given and clicks Finish; the text of the result dialog.</summary>
+    Shared Function Export(ByVal output As String, Optional ByVal grid As Action(Of ExportToGoogleWizard) = Nothing) As String
         Dim result As String = Nothing
         Using w As New ExportToGoogleWizard, t As New Timer With {.Interval = 200}
             w.Show()
@@ -39,6 +39,7 @@ Public Class KmlTests
             w.NameTextBox.Text = "Doc"
             w.DescriptionTextBox.Text = "Test"
             w.MainWizard.btnNext.PerformClick()
+            If grid IsNot Nothing Then grid(w)
             AddHandler t.Tick, Sub()
                                    Dim shown = Application.OpenForms.OfType(Of ResultDialog)().FirstOrDefault()
                                    If shown IsNot Nothing Then result = shown.lblText.Text : shown.Close()
@@ -79,6 +80,40 @@ Public Class KmlTests
         Assert.Equal(46.9535, corner(1), 4)
         Assert.Equal({"polys_n", "pts_n"}, doc.Descendants(Kml + "Style").Select(Function(s) s.Attribute("id").Value).ToArray())
         Assert.Contains("first 101 features", IO.File.ReadAllText(AppPaths.fg))
+    End Sub
+
+    <Fact>
+    Public Sub GridKeepsItsOpenListAndAChosenZFieldThroughLaterClicks()
+        Dim reader As New NetTopologySuite.IO.WKTReader
+        Dim pts As String = IO.Path.Combine(Folder, "towns.shp")
+        Shapefile.WriteAllFeatures({"Alpha", "Beta"}.Select(Function(n, i) CType(New Feature(reader.Read("POINT (8." & i & " 47)"), New AttributesTable From {{"NAME", n}, {"HEIGHT", 120.5 + i * 200}}), NetTopologySuite.Features.IFeature)), pts)
+        IO.File.WriteAllText(IO.Path.ChangeExtension(pts, ".prj"), Wgs84)
+        Map(pts, Layer("polys", Wgs84, {"POLYGON ((8 47, 8 48, 9 48, 9 47, 8 47))"}))
+        Dim kmz As String = IO.Path.Combine(Folder, "out.kmz")
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Assert.Equal("The layers were exported.", Export(kmz, Sub(w)
+            Dim row As Integer = w.ResultGrid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(0).Value) = "towns").Index
+            Dim cellClick = Sub(col As Integer) GetType(ExportToGoogleWizard).GetMethod("ResultGrid_CellClick", flags).Invoke(w, {w.ResultGrid, New DataGridViewCellEventArgs(col, row)})
+            Dim pick = Sub(item As String)
+                           w.OptionsList.SelectedItem = item
+                           GetType(ExportToGoogleWizard).GetMethod("OptionsList_Click", flags).Invoke(w, {w.OptionsList, EventArgs.Empty})
+                       End Sub
+            cellClick(1) : pick("NAME")
+            cellClick(3) : pick(g_oMsg.getMessage("unitFeet"))
+            cellClick(4) : pick("HEIGHT")
+            cellClick(2)
+            Assert.Equal("HEIGHT", w.ResultGrid(4, row).Value)
+            ' The grid's Click follows a cell click and keeps its list open; a click off the cells hides it.
+            cellClick(9)
+            Dim cell As Drawing.Rectangle = w.ResultGrid.GetCellDisplayRectangle(9, row, True)
+            GetType(ExportToGoogleWizard).GetMethod("ResultGrid_Click", flags).Invoke(w, {w.ResultGrid, New MouseEventArgs(MouseButtons.Left, 1, cell.X + 2, cell.Y + 2, 0)})
+            Assert.True(w.SymbolsList.Visible)
+            GetType(ExportToGoogleWizard).GetMethod("ResultGrid_Click", flags).Invoke(w, {w.ResultGrid, New MouseEventArgs(MouseButtons.Left, 1, w.ResultGrid.Width - 2, w.ResultGrid.Height - 2, 0)})
+            Assert.False(w.SymbolsList.Visible)
+        End Sub))
+
+        Dim placemarks = Unzip(kmz).Descendants(Kml + "Folder").Single(Function(f) f.Element(Kml + "name").Value = "towns").Elements(Kml + "Placemark")
+        Assert.Equal({"Alpha 8,47,120.5", "Beta 8.1,47,320.5"}, placemarks.Select(Function(p) p.Element(Kml + "name").Value & " " & p.Descendants(Kml + "coordinates").Single().Value).ToArray())
     End Sub
 
     <Fact>

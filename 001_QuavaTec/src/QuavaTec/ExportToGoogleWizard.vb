@@ -1150,7 +1150,8 @@ ExitLoop:
             Try
                 m_editColIndex = e.ColumnIndex
                 m_editRowIndex = e.RowIndex
-                'set defaults - transp and widths - if these are null (not set) set them to default
+                'set defaults - transp, Z value and scale - if these are null (not set) set them to default;
+                'a Z value that names the chosen numeric field (Z from the field option) is kept
                 Dim rIndex As Integer
                 For rIndex = 0 To Me.ResultGrid.RowCount - 1
                     If Not Me.ResultGrid.Rows(rIndex).Cells(2).Value Is Nothing Then
@@ -1161,7 +1162,7 @@ ExitLoop:
                         Me.ResultGrid.Rows(rIndex).Cells(2).Value = 0
                     End If
                     If Not Me.ResultGrid.Rows(rIndex).Cells(4).Value Is Nothing Then
-                        If Not IsNumeric(Me.ResultGrid.Rows(rIndex).Cells(4).Value) Then
+                        If Not IsNumeric(Me.ResultGrid.Rows(rIndex).Cells(4).Value) AndAlso Convert.ToString(Me.ResultGrid.Rows(rIndex).Cells(3).Value) <> g_oMsg.getMessage("unitFeet") Then
                             Me.ResultGrid.Rows(rIndex).Cells(4).Value = 0
                         End If
                     Else
@@ -1439,7 +1440,10 @@ ExitLoop:
         End Sub
 
         Private Sub ResultGrid_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ResultGrid.Click
-            'so if we leave the grid element as in the case of clicking outside the grid, hide the lists
+            'so if we leave the grid element as in the case of clicking outside the grid's cells, hide the lists;
+            'a click on a cell keeps the list that its CellClick has just opened
+            Dim pMouse As MouseEventArgs = TryCast(eventArgs, MouseEventArgs)
+            If pMouse IsNot Nothing AndAlso Me.ResultGrid.HitTest(pMouse.X, pMouse.Y).Type = DataGridViewHitTestType.Cell Then Exit Sub
             Me.OptionsList.Visible = False
             Me.SymbolsList.Visible = False
         End Sub
