@@ -206,7 +206,9 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Case esriFieldType.esriFieldTypeSmallInteger : Return New DbfNumericInt32Field(f.Name, 4)
                 Case esriFieldType.esriFieldTypeInteger : Return New DbfNumericInt32Field(f.Name, 9)
                 Case esriFieldType.esriFieldTypeSingle, esriFieldType.esriFieldTypeDouble
-                    Return If(f.Scale > 0 AndAlso f.Precision > f.Scale, New DbfNumericDoubleField(f.Name, f.Precision, f.Scale), New DbfNumericDoubleField(f.Name))
+                    ' The precision asked for, also with scale 0, up to 19, the widest numeric field a dbf holds; the scale stays below it.
+                    Dim width As Integer = Math.Min(f.Precision, 19)
+                    Return If(width > 0, New DbfNumericDoubleField(f.Name, width, Math.Max(0, Math.Min(f.Scale, width - 1))), New DbfNumericDoubleField(f.Name))
                 Case esriFieldType.esriFieldTypeDate : Return New DbfDateField(f.Name)
                 Case Else : Return New DbfCharacterField(f.Name, If(f.Length > 0, Math.Min(f.Length, 254), 50))
             End Select

@@ -75,14 +75,17 @@ Public Class GenerateWizardTests
     <Fact>
     Public Sub GridRowsBecomeFieldsOfTheColumnsInOrder()
         Dim fc As IFeatureClass = Nothing
-        Finish(Source(Coordinates), 8981, False, Sub(g)
+        ' y's sample has a decimal point, so y is a double of the wizard's default length, which the values outlast.
+        Dim src As String = Source(Coordinates.Select(Function(l) l.Replace("1;0;0;5", "1;0;0.5;5")).ToArray())
+        Finish(src, 8981, False, Sub(g)
                                                      g(0, 4).Value = "label"
                                                      g(1, 1).Value = StringTable.GetString(56086)
                                                  End Sub, fc)
         Dim pFields = Enumerable.Range(2, fc.Fields.FieldCount - 2).Select(Function(i) fc.Fields.Field(i).Name & " " & fc.Fields.Field(i).Type.ToString().Substring(13))
-        Assert.Equal({"id SmallInteger", "x Double", "y SmallInteger", "zm SmallInteger", "label String"}, pFields)
+        Assert.Equal({"id SmallInteger", "x Double", "y Double", "zm SmallInteger", "label String"}, pFields)
         Dim pSecond As IFeature = fc.GetFeature(1)
         Assert.Equal("2 20 B", String.Join(" ", pSecond.Value(2), pSecond.Value(3), pSecond.Value(6)))
+        Assert.Equal({0.5, 0.0}, GeoprocessingTests.Column(IO.Path.Combine(IO.Path.GetDirectoryName(src), "out.shp"), "y"))
     End Sub
 
     <Fact>

@@ -19,7 +19,11 @@ Public Class RedefineFieldsTests
         Dim input = New ESRI.ArcGIS.Geodatabase.ShapefileWorkspace(Folder).OpenFeatureClass("towns")
         Assert.Equal(2, FieldHelper.CopyWithRedefinedFields(input, Output, map).FeatureCount(Nothing))
         Assert.Equal({"Northbri", "Eastfiel"}, GeoprocessingTests.Column(Output, "TOWN"))
-        Assert.Equal({1200.0, Nothing}, GeoprocessingTests.Column(Output, "POP"))
+        Assert.Equal({1200, Nothing}, GeoprocessingTests.Column(Output, "POP"))
+        Using reader = Shapefile.OpenRead(Output)
+            Dim pop = reader.Fields.Single(Function(f) f.Name = "POP")
+            Assert.Equal({4, 0}, {pop.Length, pop.NumericScale})
+        End Using
         Assert.Equal({12.3, 0.1}, GeoprocessingTests.Column(Output, "AREA"))
         Assert.Equal({0, 1}, GeoprocessingTests.Column(Output, "54859"))
         Assert.Null(FieldHelper.CopyWithRedefinedFields(input, Output, map))
