@@ -90,13 +90,13 @@ Public Class KmlTests
         IO.File.WriteAllText(IO.Path.ChangeExtension(pts, ".prj"), Wgs84)
         Map(pts, Layer("polys", Wgs84, {"POLYGON ((8 47, 8 48, 9 48, 9 47, 8 47))"}))
         Dim kmz As String = IO.Path.Combine(Folder, "out.kmz")
-        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Assert.Equal("The layers were exported.", Export(kmz, Sub(w)
             Dim row As Integer = w.ResultGrid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(0).Value) = "towns").Index
-            Dim cellClick = Sub(col As Integer) GetType(ExportToGoogleWizard).GetMethod("ResultGrid_CellClick", flags).Invoke(w, {w.ResultGrid, New DataGridViewCellEventArgs(col, row)})
+            Dim handler = Sub(name As String, args As Object()) GetType(ExportToGoogleWizard).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(w, args)
+            Dim cellClick = Sub(col As Integer) handler("ResultGrid_CellClick", {w.ResultGrid, New DataGridViewCellEventArgs(col, row)})
             Dim pick = Sub(item As String)
                            w.OptionsList.SelectedItem = item
-                           GetType(ExportToGoogleWizard).GetMethod("OptionsList_Click", flags).Invoke(w, {w.OptionsList, EventArgs.Empty})
+                           handler("OptionsList_Click", {w.OptionsList, EventArgs.Empty})
                        End Sub
             cellClick(1) : pick("NAME")
             cellClick(3) : pick(g_oMsg.getMessage("unitFeet"))
@@ -106,9 +106,9 @@ Public Class KmlTests
             ' The grid's Click follows a cell click and keeps its list open; a click off the cells hides it.
             cellClick(9)
             Dim cell As Drawing.Rectangle = w.ResultGrid.GetCellDisplayRectangle(9, row, True)
-            GetType(ExportToGoogleWizard).GetMethod("ResultGrid_Click", flags).Invoke(w, {w.ResultGrid, New MouseEventArgs(MouseButtons.Left, 1, cell.X + 2, cell.Y + 2, 0)})
+            handler("ResultGrid_Click", {w.ResultGrid, New MouseEventArgs(MouseButtons.Left, 1, cell.X + 2, cell.Y + 2, 0)})
             Assert.True(w.SymbolsList.Visible)
-            GetType(ExportToGoogleWizard).GetMethod("ResultGrid_Click", flags).Invoke(w, {w.ResultGrid, New MouseEventArgs(MouseButtons.Left, 1, w.ResultGrid.Width - 2, w.ResultGrid.Height - 2, 0)})
+            handler("ResultGrid_Click", {w.ResultGrid, New MouseEventArgs(MouseButtons.Left, 1, w.ResultGrid.Width - 2, w.ResultGrid.Height - 2, 0)})
             Assert.False(w.SymbolsList.Visible)
         End Sub))
 
