@@ -106,8 +106,30 @@ Public Class GenerateWizardTests
         Using w As New GenerateWizard
             Assert.Equal("87081", Handler(w, "FileCtl", Source("", "", "a;b;c", "1;2;3")))
             Assert.Equal("87081", Handler(w, "FileCtl", Source("a;b;c")))
+            Assert.Equal("87081", Handler(w, "FileCtl", Source("", "a;b;c")))
             Assert.Equal("87070", Handler(w, "FileCtl", Source("", "", "")))
             Assert.Equal("", Handler(w, "GetFirstLineDC", Source("", "", ""), ""))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PickListOpensOnTheClickedRowAfterTheGridIsRebuiltWithFewerRows()
+        Using w As New GenerateWizard
+            w.Show()
+            w.txtSource.Text = Source(Coordinates)
+            w.AttachCheck.Checked = True
+            Handler(w, "AttachCheck_Click", w, EventArgs.Empty)
+            Handler(w, "FieldGrid_CellClick", w.FieldGrid, New DataGridViewCellEventArgs(1, 4))
+            Handler(w, "OptionsList_Click", w.OptionsList, EventArgs.Empty)
+            ' Another source with fewer columns, and the box checked again.
+            w.txtSource.Text = Source("id;x;y", "1;0;0")
+            Handler(w, "AttachCheck_Click", w, EventArgs.Empty)
+            Assert.Equal(3, w.FieldGrid.RowCount)
+            Handler(w, "FieldGrid_CellClick", w.FieldGrid, New DataGridViewCellEventArgs(1, 0))
+            Assert.True(w.OptionsList.Visible)
+            w.OptionsList.SelectedItem = StringTable.GetString(56086)
+            Handler(w, "OptionsList_Click", w.OptionsList, EventArgs.Empty)
+            Assert.Equal("56086", w.FieldGrid(1, 0).Value)
         End Using
     End Sub
 

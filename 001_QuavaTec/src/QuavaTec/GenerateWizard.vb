@@ -102,7 +102,7 @@ Public Class GenerateWizard
         Dim pDoc As IMxDocument = DirectCast(pApp.Document, IMxDocument)
         Dim pMap As IMap = pDoc.FocusMap
 
-        ' Any exception here is caught without a message, and the Finally still releases the
+        ' Any exception here is shown in a message box, and the Finally still releases the
         ' document and map references.
         Try
             Dim pForm As String = Me.Text
@@ -190,7 +190,8 @@ Public Class GenerateWizard
             Me.Close()
             Me.Finalize()
 
-        Catch
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, StringTable.GetString(148))
         Finally
             ' Releases the document and map COM references taken at the start of the method.
             Dim pTestObj As Object
@@ -298,7 +299,7 @@ Public Class GenerateWizard
             '
             lx = Me.MainWizard.Left + Me.FieldsPage.Left + Me.FieldGrid.Left + r.Left
             ly = Me.MainWizard.Top + Me.FieldsPage.Top + Me.FieldGrid.Top + r.Top
-            Dim pSize As System.Drawing.Size = Me.FieldGrid(m_colnum, m_rownum).Size
+            Dim pSize As System.Drawing.Size = Me.FieldGrid(e.ColumnIndex, e.RowIndex).Size
 
             w = pSize.Width
 
@@ -532,6 +533,7 @@ Public Class GenerateWizard
                         pTestLine = s.ReadLine()
                     End If
                 Next
+                s.Close()
             Else
                 Dim pRes As MsgBoxResult = MsgBox(StringTable.GetString(220146), MsgBoxStyle.OkOnly, Nothing)
                 EcBrowseDoubleCoordinateFile = ""
@@ -601,7 +603,8 @@ Public Class GenerateWizard
                 If Len(strLine) = 0 Then
                     Do While (Len(strLine) = 0 And objReader.EndOfStream = False)
                         strLine = objReader.ReadLine()
-                        If objReader.EndOfStream Then
+                        If objReader.EndOfStream And Len(strLine) = 0 Then
+                            objReader.Close()
                             Return StringTable.GetString(87070)
                         End If
                     Loop
@@ -650,6 +653,7 @@ Public Class GenerateWizard
 skip:
                     strLine = objReader.ReadLine()
                 Next
+                objReader.Close()
             Else
                 Return StringTable.GetString(87070)
             End If
@@ -698,9 +702,13 @@ skip:
                     Loop
                 End If
 
-                If Len(strLine) = 0 Then Return String.Empty
+                If Len(strLine) = 0 Then
+                    objReader.Close()
+                    Return String.Empty
+                End If
 
                 sFirstLine = objReader.ReadLine()
+                objReader.Close()
 
                 strLine = ErrorReporter.EcTrimAll(strLine)
                 sFirstLine = ErrorReporter.EcTrimAll(sFirstLine)
