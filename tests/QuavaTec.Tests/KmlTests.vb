@@ -157,4 +157,27 @@ Public Class KmlTests
         Assert.Equal("148", ErrorReporter.LastError)
         Assert.False(IO.File.Exists(output))
     End Sub
+
+    <Fact>
+    Public Sub ToolOffersTheLineColourForLinesAndReportsALayerWithoutCoordinateSystem()
+        Dim fn = New FunctionFactory().GetFunction("4975")
+        Dim params As ESRI.ArcGIS.esriSystem.IArray = fn.ParameterInfo
+        Dim param = Function(i As Integer) CType(params.Element(i), ESRI.ArcGIS.Geoprocessing.IGPParameter)
+        Dim output As String = IO.Path.Combine(Folder, "out.kml")
+        param(0).Value.SetAsText(Layer("lines", Wgs84, {"LINESTRING (8 47, 8.5 47.5)"}))
+        param(1).Value.SetAsText(output)
+        Dim env As New ESRI.ArcGIS.Geoprocessing.GPEnvironmentManager With {.OverwriteOutput = True}
+        fn.Validate(params, True, env)
+        Assert.True(param(11).Enabled)
+        Assert.False(param(12).Enabled)
+
+        ' A layer without a coordinate system ends the run before the gate, with an error.
+        Dim bare As String = Layer("bare", Wgs84, {"LINESTRING (8 47, 8.5 47.5)"})
+        IO.File.Delete(IO.Path.ChangeExtension(bare, ".prj"))
+        param(0).Value.SetAsText(bare)
+        IO.File.WriteAllText(output, "")
+        Dim messages As New ESRI.ArcGIS.Geodatabase.GPMessages
+        fn.Execute(params, New ESRI.ArcGIS.Display.CancelTracker, env, messages)
+        Assert.Equal(ESRI.ArcGIS.Geodatabase.esriGPMessageType.esriGPMessageTypeError, messages.MaxSeverity)
+    End Sub
 End Class

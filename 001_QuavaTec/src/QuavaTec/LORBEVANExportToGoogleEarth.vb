@@ -444,9 +444,9 @@ Public Class LORBEVANExportToGoogleEarth
                                 gpParameter.Enabled = True
                             ElseIf _inputFeatureClass.ShapeType = ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolyline Then
                                 Dim gpParameter As IGPParameterEdit3 = DirectCast(paramvalues.Element(11), IGPParameterEdit3)
-                                gpParameter.Enabled = False
-                                gpParameter = DirectCast(paramvalues.Element(12), IGPParameterEdit3)
                                 gpParameter.Enabled = True
+                                gpParameter = DirectCast(paramvalues.Element(12), IGPParameterEdit3)
+                                gpParameter.Enabled = False
                                 gpParameter = DirectCast(paramvalues.Element(13), IGPParameterEdit3)
                                 gpParameter.Enabled = True
                                 gpParameter = DirectCast(paramvalues.Element(14), IGPParameterEdit3)
@@ -853,9 +853,9 @@ Public Class LORBEVANExportToGoogleEarth
             ' the equator.
             _GeoCoordSysWGS84.SetFalseOriginAndUnits(-180.0, -90.0, 1000000.0)
             ' Both exits come after any existing output was deleted. A layer with no spatial
-            ' reference, or an unknown one, ends the run with no file and no message.
-            If pSpatRef Is Nothing Then Exit Sub
-            If TypeOf pSpatRef Is IUnknownCoordinateSystem Then Exit Sub
+            ' reference, or an unknown one, ends the run with no file and an error.
+            If pSpatRef Is Nothing Then message.AddError(2, StringTable.GetString(156009)) : Exit Sub
+            If TypeOf pSpatRef Is IUnknownCoordinateSystem Then message.AddError(2, StringTable.GetString(156009)) : Exit Sub
 
             ' The FactoryCode match skips CompareCoordinateSystems. A layer already in 4326 needs
             ' no transformation, so transParam stays Nothing.
@@ -934,19 +934,19 @@ Public Class LORBEVANExportToGoogleEarth
             ' Line and fill colours get the same transparency value.
             Dim lineColorHex As String = ErrorReporter.ConvertRgbColorToHex(lineColorRGB, strLayerTransparency)
             Dim circleColorHex As String = ErrorReporter.ConvertRgbColorToHex(circleColorRGB, strLayerTransparency)
-            ' The stored value is line colour hex, separator, fill colour hex, separator, scale.
+            ' The stored value is fill colour hex, separator, line colour hex, separator, scale.
             ' Polyline and polygon layers use the label scale (parameter 13) and point layers use
             ' the XY label scale (parameter 16). Multipoint layers (53988) match no branch, so
             ' they get no entry under key 63069.
             If layerType = StringTable.GetString(8981) Then
                 Dim scaleString As String = CStr(dblLayerLabelScale)
-                kmlStyleDictionary.Add(StringTable.GetString(63069), lineColorHex & StringTable.GetString(52233) & circleColorHex & StringTable.GetString(52233) & scaleString)
+                kmlStyleDictionary.Add(StringTable.GetString(63069), circleColorHex & StringTable.GetString(52233) & lineColorHex & StringTable.GetString(52233) & scaleString)
             ElseIf layerType = StringTable.GetString(16102) Then
                 Dim scaleString As String = CStr(dblLayerLXYLabelCoord)
-                kmlStyleDictionary.Add(StringTable.GetString(63069), lineColorHex & StringTable.GetString(52233) & circleColorHex & StringTable.GetString(52233) & scaleString)
+                kmlStyleDictionary.Add(StringTable.GetString(63069), circleColorHex & StringTable.GetString(52233) & lineColorHex & StringTable.GetString(52233) & scaleString)
             ElseIf layerType = StringTable.GetString(8814) Then
                 Dim scaleString As String = CStr(dblLayerLabelScale)
-                kmlStyleDictionary.Add(StringTable.GetString(63069), lineColorHex & StringTable.GetString(52233) & circleColorHex & StringTable.GetString(52233) & scaleString)
+                kmlStyleDictionary.Add(StringTable.GetString(63069), circleColorHex & StringTable.GetString(52233) & lineColorHex & StringTable.GetString(52233) & scaleString)
             End If
             stylePopupArray.styleDictionary = kmlStyleDictionary
 
