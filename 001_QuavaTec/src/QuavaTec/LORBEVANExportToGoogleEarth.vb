@@ -977,6 +977,9 @@ Public Class LORBEVANExportToGoogleEarth
     End Sub
 
     Friend Function ExportToGoogle(ByRef currentFC As IFeatureClass, kmlLayerPath As String, ByRef kmlArrays As ErrorReporter.KmlLayerSettings, intLineWidth As Integer) As Boolean
+        Dim _progressDialog As IProgressDialog2 = Nothing
+        Dim kmlXMLTextWriter As XmlTextWriter = Nothing
+        Dim kmlFeatures As IFeatureCursor = Nothing
         Try
             Dim workspacePath As String = String.Empty
             ' Only the last three characters are compared, upper-cased. A match switches to the
@@ -1019,7 +1022,6 @@ Public Class LORBEVANExportToGoogleEarth
             'Set up progress bar
             Dim _trackCancel As ITrackCancel = New CancelTracker
             _trackCancel.CheckTime = 10
-            Dim _progressDialog As IProgressDialog2
             Dim dialogFactory As IProgressDialogFactory = New ProgressDialogFactory
             ' The loop polls this local tracker. The trackcancel passed to Execute is not handed
             ' down here.
@@ -1034,7 +1036,7 @@ Public Class LORBEVANExportToGoogleEarth
 
             ' Set to False only when the user cancels.
             Dim exportSuccessful As Boolean = True
-            Dim kmlXMLTextWriter As New XmlTextWriter(kmlXMLPath, System.Text.Encoding.UTF8)
+            kmlXMLTextWriter = New XmlTextWriter(kmlXMLPath, System.Text.Encoding.UTF8)
             kmlXMLTextWriter.Formatting = Formatting.Indented
             kmlXMLTextWriter.WriteStartDocument()
             kmlXMLTextWriter.WriteStartElement(StringTable.GetString(156274))
@@ -1087,7 +1089,6 @@ Public Class LORBEVANExportToGoogleEarth
 
             ' Counts the features written so far. It is used only in the progress text.
             Dim shapeFeatureIndex As Integer = 0
-            Dim kmlFeatures As IFeatureCursor = Nothing
             ' Search(Nothing, False) visits every feature without recycling, so each NextFeature
             ' returns its own object.
             kmlFeatures = currentFC.Search(Nothing, False)
@@ -1140,10 +1141,14 @@ Public Class LORBEVANExportToGoogleEarth
             End If
 
             _progressDialog.HideDialog()
-            Return True
-        Catch
+            Return exportSuccessful
+        Catch ex As Exception
+            ErrorReporter.ShowError(StringTable.GetString(156108) & Err.Description)
+            If kmlXMLTextWriter IsNot Nothing Then kmlXMLTextWriter.Close()
+            If _progressDialog IsNot Nothing Then _progressDialog.HideDialog()
             Return False
-
+        Finally
+            ErrorReporter.ReleaseComObject(kmlFeatures)
         End Try
 
     End Function
