@@ -101,11 +101,28 @@ Public Class KmlImportTests
         Dim fc As IFeatureClass = Member(w, "createGoogleOutputShape", Folder, "113092", "doc", "16102", "", "")
         Dim pts As IPointCollection = New Multipoint
         pts.AddPoint(New ESRI.ArcGIS.Geometry.Point With {.X = 8.5, .Y = 47.3})
-        Member(w, "insertMeasureGoogleShape", fc, "16102", "a", "b", pts, Nothing, Nothing)
+        ' The two fixed text fields hold names of 100 and styles of 250 characters.
+        Dim pName As New String("a"c, 100), pStyle As New String("b"c, 250)
+        Member(w, "insertMeasureGoogleShape", fc, "16102", pName, pStyle, pts, Nothing, Nothing)
         Assert.Equal(1, fc.FeatureCount(Nothing))
-        Assert.True(IO.File.Exists(IO.Path.Combine(Folder, "doc.shp")))
+        Dim pRow = NetTopologySuite.IO.Esri.Shapefile.ReadAllFeatures(IO.Path.Combine(Folder, "doc.shp")).Single()
+        Assert.Equal({pName, pStyle}, {pRow.Attributes("222722"), pRow.Attributes("222737")})
         ' Only searchNodes raises the counter, once per placemark.
         Assert.Equal(0, CInt(Member(w, "m_iErrFeat")))
+        w.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub AFailureWhileWalkingAContainerEndsTheImport()
+        Dim w As New ImportFromGoogleWizard
+        Dim doc As New Xml.XmlDocument
+        doc.LoadXml("<kml xmlns=""http://www.opengis.net/kml/2.2""><Document><name>doc</name><Placemark><Point><coordinates>8.5,47.3</coordinates></Point></Placemark></Document></kml>")
+        Dim flags = BindingFlags.NonPublic Or BindingFlags.Instance
+        GetType(ImportFromGoogleWizard).GetField("m_xNsmg", flags).SetValue(w, doc.NameTable)
+        GetType(ImportFromGoogleWizard).GetField("m_wsGoogle", flags).SetValue(w, doc.DocumentElement.NamespaceURI)
+        ' The element paths are the table's numbers, so selecting the container's placemarks fails:
+        ' the failure reaches ImportFile, which reports it and returns False.
+        Assert.Throws(Of TargetInvocationException)(Sub() Member(w, "searchNodes", doc.DocumentElement.FirstChild, Folder, "113092"))
         w.Dispose()
     End Sub
 End Class

@@ -321,6 +321,7 @@ Public Class ImportFromGoogleWizard
                     End If
                     fname = fileNames.Next
                 Loop
+                zipWS.CloseArchive()
             Else
                 arrayFiles.Add(fileName)
             End If
@@ -426,6 +427,7 @@ Public Class ImportFromGoogleWizard
         Dim _iErrCount As Integer = 0
         Dim _iErrRows As Integer = 0
         Dim iCounter As Integer = 0
+        Dim pProgDlg As IProgressDialog2 = Nothing
         '
         searchNodes = False
         '
@@ -440,7 +442,7 @@ Public Class ImportFromGoogleWizard
             Dim pProgDlgFact As IProgressDialogFactory = New ProgressDialogFactory
             ' The dialog is bound to the cancel tracker, so its Cancel button makes Continue
             ' return False.
-            Dim pProgDlg As IProgressDialog2 = pProgDlgFact.Create(pTrackCanc, 0)
+            pProgDlg = pProgDlgFact.Create(pTrackCanc, 0)
             Dim progbartitle As String = StringTable.GetString(221569)
             With pProgDlg
                 .CancelEnabled = True
@@ -488,7 +490,7 @@ Public Class ImportFromGoogleWizard
                             Dim wsFirst As String = pXSubFolder.Attributes(StringTable.GetString(63286)).Value
                             Dim wsSecond As String = pXSubFolder.Attributes(StringTable.GetString(63327)).Value
                             ' A duplicate field name inside one schema makes Add throw and ends
-                            ' this container's search.
+                            ' the import.
                             _wsAttribTextStyle.Add(wsFirst, wsSecond)
                         End If
                     Next pXSubFolder
@@ -675,8 +677,8 @@ ExitFor:
                         End If
                     Else
                         ' The root schema must already be registered under the prefix plus this
-                        ' element name. Otherwise getPlacemarkValues throws and this container's
-                        ' search ends.
+                        ' element name. Otherwise getPlacemarkValues throws and the import
+                        ' ends.
                         wsFolderName = StringTable.GetString(58619) & pXMLFolder.Name
                         wsDictKind = StringTable.GetString(221979)
                         simpleData = Me.getPlacemarkValues(pXMLFolder)
@@ -754,6 +756,10 @@ ExitFor:
             searchNodes = True
         Catch ex As Exception
             searchNodes = False
+            If Not pProgDlg Is Nothing Then pProgDlg.HideDialog()
+            ErrorReporter.ReleaseComObject(pProgDlg)
+            ' The failure ends the import, which reports it with its message.
+            Throw
         End Try
     End Function
 
@@ -1219,7 +1225,7 @@ ExitFor:
     End Function
 
     ''' <summary>
-    ''' An existing field name returns silently. Failures are swallowed, so the field is absent and
+    ''' An existing field name returns silently. Failures are logged; the field is then absent and
     ''' its values are skipped on insert.
     ''' </summary>
     Private Sub addFieldTextbox(ByVal pGisData As IFeatureClass, ByVal textNameField As String, ByVal typeOfLen As String, ByVal len1 As Integer, ByVal Precision As Integer, ByVal defaultText As String, ByVal defaultvalue As Integer)
@@ -1237,6 +1243,7 @@ ExitFor:
                 .Name = textNameField
                 If typeOfLen = StringTable.GetString(63846) Or typeOfLen = StringTable.GetString(222754) Then
                     .Type = esriFieldType.esriFieldTypeString
+                    .Length = len1
                     .DefaultValue = defaultText
                 ElseIf typeOfLen = StringTable.GetString(63822) Or typeOfLen = StringTable.GetString(63835) Then
                     .Type = esriFieldType.esriFieldTypeDouble
@@ -1250,6 +1257,7 @@ ExitFor:
                     .DefaultValue = defaultvalue
                 Else
                     .Type = esriFieldType.esriFieldTypeString
+                    .Length = len1
                     .DefaultValue = defaultText
                 End If
             End With
@@ -1257,6 +1265,7 @@ ExitFor:
             pGisData.AddField(_pField)
 
         Catch
+            Call MessageHelper.LogAction(StringTable.GetString(52104) & Err.Description & ErrorReporter.GetErrorLocation(), StringTable.GetString(222802), False)
         End Try
     End Sub
 
