@@ -35,6 +35,15 @@ Public Class DissolveTests
         Assert.Equal({"1 2", "2 2"}, result.Select(Function(f) f.Geometry.NumGeometries & " " & f.Geometry.Area))
         Assert.Equal({"A 4 2 2 3 a b 1", "B 10 5 2 6 p q 2"}, result.Select(Function(f) String.Join(" ", f.Attributes.GetValues())))
         Assert.Null(DissolveRunner.DissolvePolygons(fc, out, New List(Of String) From {"GRP"}, stats))
+
+        ' The output now exists and overwrite is off: the run stops at that one error.
+        ErrorReporter.ClearErrors()
+        Dim again As New GPMessages
+        Dim tool As IGPFunction = New QuavaTec.FunctionFactory().GetFunction("LORBEVANDissolvePolygons")
+        tool.Execute(r.Item1, New ESRI.ArcGIS.Display.CancelTracker, New GPEnvironmentManager, again)
+        Assert.Equal(1, again.Count)
+        Assert.Equal(out & My.Resources.GPFileExistsError, again.GetMessage(0).Description)
+        Assert.Equal("", ErrorReporter.LastError)
     End Sub
 
     <Fact>

@@ -65,6 +65,22 @@ Public Class PointsToLinesTests
     End Sub
 
     <Fact>
+    Public Sub PolylineToolStopsAtAnOutputThatAppearedAfterValidation()
+        Dim pOut As String = IO.Path.Combine(Folder, "lines.shp")
+        Dim pPoints As String = Points()
+        Dim r = GeoprocessingTests.Run("2138", pPoints, pOut, "SEQ")
+        Assert.Equal(0, r.Item3.Count)
+        Assert.NotNull(TableBuilder.PBLToplPLfromFC(Open(pPoints), pOut, "SEQ", "", "8981", "", "", ""))
+        ErrorReporter.ClearErrors()
+        Dim pMessages As New GPMessages
+        Dim pTool As ESRI.ArcGIS.Geoprocessing.IGPFunction = New QuavaTec.FunctionFactory().GetFunction("2138")
+        pTool.Execute(r.Item1, New ESRI.ArcGIS.Display.CancelTracker, New ESRI.ArcGIS.Geoprocessing.GPEnvironmentManager, pMessages)
+        Assert.Equal(1, pMessages.Count)
+        Assert.Equal(pOut & "138418", pMessages.GetMessage(0).Description)
+        Assert.Equal("", ErrorReporter.LastError)
+    End Sub
+
+    <Fact>
     Public Sub ValidateRequiresTheOrderFieldAndAKnownOutputLocation()
         Dim pPoints As String = Points()
         Dim r = GeoprocessingTests.Run("2138", pPoints, IO.Path.Combine(Folder, "out.shp"), "#")

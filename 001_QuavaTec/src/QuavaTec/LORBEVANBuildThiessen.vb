@@ -337,6 +337,7 @@ Namespace QuavaTec
                         m_GPUtilities.Delete(m_GPValue)
                     Else
                         message.AddError(2, vGPString & "Layer with the same name already exists.")
+                        Return
                     End If
                 End If
 

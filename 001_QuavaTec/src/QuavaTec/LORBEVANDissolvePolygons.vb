@@ -591,6 +591,7 @@ Namespace QuavaTec
                         gp.Delete(m_inputClass)
                     Else
                         message.AddError(2, strPath + My.Resources.GPFileExistsError)
+                        Return
                     End If
                 End If
 

@@ -443,6 +443,7 @@ Public Class LORBEVANPointToPolyline
                     gpUtils.Delete(gpValue)
                 Else
                     message.AddError(2, param_I_Output & StringTable.GetString(138418))
+                    Exit Sub
                 End If
             End If
 

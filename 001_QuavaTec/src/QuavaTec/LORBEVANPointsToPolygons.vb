@@ -458,6 +458,7 @@ Public Class LORBEVANPointsToPolygons
                     v_gpUtilities.Delete(CType(v_Value, IGPValue))
                 Else
                     message.AddError(2, strOutFeatureClass & StringTable.GetString(138418))
+                    Return
                 End If
             End If
 

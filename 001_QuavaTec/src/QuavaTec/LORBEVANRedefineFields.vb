@@ -620,6 +620,7 @@ Public Class LORBEVANRedefineFields
                     gpUtils.Delete(RGS)
                 Else
                     message.AddError(2, fcName2 & StringTable.GetString(138418))
+                    Return
                 End If
             End If
 
