@@ -359,10 +359,11 @@ Namespace QuavaTec
                 Dim vArea As Double
 
                 ' When no area cap is used, vArea is 0.0; when the cap is on but the text is not
-                ' numeric, an error is added and vArea also stays 0.0.
+                ' numeric, an error is added and the run stops.
                 If vGPBoolean = True Then
                     If Not IsNumeric(m_GPValue.GetAsText) Then
                         message.AddError(2, "Area value is not a number")
+                        Return
                     Else
                         vArea = CDbl(m_GPValue.GetAsText)
                     End If
