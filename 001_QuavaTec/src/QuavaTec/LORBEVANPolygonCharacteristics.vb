@@ -194,9 +194,8 @@ Public Class LORBEVANPolygonCharacteristics
                         outValues = CType(mycopy.Clone, IGPValue)
                         outDET = m_GPUtilities.DecodeDETable(outValues)
 
-                        Dim outDETFields As IFieldsEdit = CType(outDET.Fields, IFieldsEdit)
-
                         If Not outDET Is Nothing Then
+                            Dim outDETFields As IFieldsEdit = CType(outDET.Fields, IFieldsEdit)
 
                             ' Each field is added only when FindField returns -1, so validating
                             ' the same input again never adds a field twice.
