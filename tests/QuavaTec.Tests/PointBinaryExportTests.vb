@@ -1,5 +1,7 @@
 Imports App
 Imports ESRI.ArcGIS.Geodatabase
+Imports NetTopologySuite.Features
+Imports NetTopologySuite.IO.Esri
 
 Partial Public Class GeoprocessingTests
     ''' <summary>A point binary file read back: extent (X, Y, Z of both corners), then X, Y, value per point.</summary>
@@ -36,5 +38,20 @@ Partial Public Class GeoprocessingTests
         Dim fc As IFeatureClass = New ShapefileWorkspace(Folder).OpenFeatureClass("lines")
         Assert.Equal(6, PointBinaryExport.ETM_WritePointCoords(fc, out, "116415", Nothing, 0, 100, "t", msg))
         Assert.Equal({0.0, 0, 1, 10, 10, 6, 0, 0, 1, 10, 0, 2, 0, 5, 3, 0, 10, 4, 5, 5, 5, 6, 6, 6}, PointBinary(out))
+
+        ' The second keyword writes zero for every third value, also for a multipoint.
+        Shapes("multi", "MULTIPOINT Z ((1 2 5), (4 6 7))")
+        Dim multi As IFeatureClass = New ShapefileWorkspace(Folder).OpenFeatureClass("multi")
+        Assert.Equal(2, PointBinaryExport.ETM_WritePointCoords(multi, out, "66002", Nothing, 0, 100, "t", msg))
+        Assert.Equal({1.0, 2, 5, 4, 6, 7, 1, 2, 0, 4, 6, 0}, PointBinary(out))
+    End Sub
+
+    <Fact>
+    Public Sub PointBinaryExportClosesTheFileWhenAValueFailsToConvert()
+        Dim out As String = IO.Path.Combine(Folder, "bad.bin"), msg As String = ""
+        Shapefile.WriteAllFeatures({"7", "x"}.Select(Function(v, i) CType(New Feature(New NetTopologySuite.IO.WKTReader().Read("POINT Z (" & i & " 2 5)"), New AttributesTable From {{"NAME", v}}), NetTopologySuite.Features.IFeature)), IO.Path.Combine(Folder, "named.shp"))
+        Dim fc As IFeatureClass = New ShapefileWorkspace(Folder).OpenFeatureClass("named")
+        Assert.Equal(-99, PointBinaryExport.ETM_WritePointCoords(fc, out, "NAME", Nothing, 0, 100, "t", msg))
+        Assert.Equal({0.0, 2, 5, 1, 2, 5, 0, 2, 7}, PointBinary(out))
     End Sub
 End Class

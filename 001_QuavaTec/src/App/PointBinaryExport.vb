@@ -26,8 +26,8 @@ Module PointBinaryExport
         Dim Y As Double 'y coordinate
     End Structure
     ''' <summary>
-    ''' The error handler below reports the exception and does not rethrow it. The caller then goes
-    ''' on with the next part.
+    ''' The error handler below reports the exception and rethrows it, so the caller's export ends
+    ''' with -99.
     ''' </summary>
     Public Sub ETM_WritePointColl(ByRef pColl As IPointCollection, ByVal bZZ As Boolean, ByVal bZzero As Boolean, ByVal zVal As Single, ByRef binWriter As System.IO.BinaryWriter)
         'writes X, Y and a third value for each point of a point collection into a binary file
@@ -63,6 +63,7 @@ Module PointBinaryExport
             Dim caption As String = StringTable.GetString(116378)
             Dim bLogOnly As Boolean = False
             Dim ok As Boolean = MessageHelper.LogAction(sMsg, caption, bLogOnly)
+            Throw
         End Try
     End Sub
 
@@ -464,6 +465,14 @@ Module PointBinaryExport
             bLogOnly = False
             Dim ok2 As Boolean = MessageHelper.LogAction(sMsg, caption, bLogOnly)
             ETM_WritePointCoords = -99
+            ' The file is closed here too, keeping what was written. A flush that fails again (a
+            ' full disk) still releases the file and was reported above.
+            If Not binWriter Is Nothing Then
+                Try
+                    binWriter.Close()
+                Catch
+                End Try
+            End If
         Finally
             ' Runs on every exit path, including the early exit for a missing field, so the cursor
             ' and the progressor are always released.
