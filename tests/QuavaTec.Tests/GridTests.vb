@@ -70,5 +70,7 @@ Public Class GridTests
         Assert.Null(GridExtentBuilder.CreateVectorGrid(Out("d"), Extent, Nothing, "POLYGON", 0, 0))
         Assert.Null(GridExtentBuilder.CreateVectorGrid(Out("e"), Extent, Nothing, "POLYGON", 10, -7))
         Assert.Null(GridExtentBuilder.CreateVectorGrid(Out("f"), Extent, Nothing, "POLYGON", 0.0001, 0))
+        Assert.Throws(Of OverflowException)(Function() New QuavaTec.clsGridParams(Extent, 0))
+        Assert.Throws(Of OverflowException)(Function() New QuavaTec.clsGridParams(New Envelope, 10))
     End Sub
 End Class

@@ -30,6 +30,7 @@ Public Class clsGridParams
             _upperRightX = _lowerLeftX + _width * _cellsize
             _upperRightY = _lowerLeftY + _height * _cellsize
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
