@@ -223,6 +223,9 @@ namespace BriveLia
                 bool calcvert = tmpbdel(ref tmpfal, ref tmptit, ref tmpfalse);
                 retVal = 1000099;
                 Information.Err().Clear();
+                // The file is released on this path too. A flush that fails again (a full disk)
+                // still releases it and was logged above.
+                try { bw.Close(); } catch (Exception) { }
             }
             return retVal;
         }//end wNodes
@@ -349,6 +352,9 @@ namespace BriveLia
                 bool cbastard = tmpdel(ref tmpmsg2, ref tmpcap2, ref tmpstart2);
                 retVal = 1000099;
                 Information.Err().Clear();
+                // The file is released on this path too. A flush that fails again (a full disk)
+                // still releases it and was logged above.
+                try { bw.Close(); } catch (Exception) { }
             }
             return retVal;
         }
