@@ -142,6 +142,7 @@ Public NotInheritable Class ETGWAbout
 
         ' The dialog is modal, so OnClick returns only after the about box closes.
         pETGWAbout.ShowDialog()
+        pETGWAbout.Dispose()
     End Sub
 
 End Class

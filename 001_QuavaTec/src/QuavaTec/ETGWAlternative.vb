@@ -122,6 +122,7 @@ Public NotInheritable Class ETGWAlternative
                 If (Not frmAlternative Is Nothing) And Not frmAlternative.Disposing Then
 
                     frmAlternative.ShowDialog()
+                    frmAlternative.Dispose()
 
                 End If
 

@@ -109,8 +109,8 @@ Public NotInheritable Class ETGWRequest
         Dim left As Integer, top As Integer
         Dim FLastFilesLog As String = String.Empty
         Dim FApplicationLog As String = String.Empty
-        ' Any exception from building or showing either dialog is discarded, so a click never
-        ' passes errors to the host.
+        ' Any exception from building or showing either dialog is reported through the plug-in's
+        ' error notice, so a click never passes errors to the host.
         Try
             If LicenseInfo.IsRegistered Then
                 Dim ETGWRequest As New ETGWRequest4
@@ -118,6 +118,7 @@ Public NotInheritable Class ETGWRequest
                 ' location.
                 ETGWRequest.StartPosition = FormStartPosition.Manual
                 ETGWRequest.ShowDialog()
+                ETGWRequest.Dispose()
             Else
                 Dim fET As New ETGWRequestForm
                 Dim formWidth As Integer = fET.Width
@@ -129,10 +130,12 @@ Public NotInheritable Class ETGWRequest
                     fET.Top = top
                 End If
                 Dim ret As DialogResult = fET.ShowDialog()
+                fET.Dispose()
             End If
 
 
         Catch
+            ErrorReporter.ShowError(Err.Description & ErrorReporter.GetErrorLocation())
         End Try
     End Sub
 End Class

@@ -103,6 +103,7 @@ Public NotInheritable Class ETGWSettings
             ' Modal. A fresh form is created on every click, so no state carries over between
             ' openings.
             fET.ShowDialog()
+            fET.Dispose()
         End If
     End Sub
 

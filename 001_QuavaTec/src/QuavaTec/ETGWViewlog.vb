@@ -102,6 +102,7 @@ Public NotInheritable Class ETGWViewlog
             ' Modal, so OnClick blocks until the viewer closes. A new form is created on each
             ' click.
             fET.ShowDialog()
+            fET.Dispose()
         End If
     End Sub
 
