@@ -12,6 +12,7 @@ Public Class frmAbout
         Dim pSerial As New frmVelriVanSerial
         pSerial.StartPosition = FormStartPosition.CenterParent
         pSerial.ShowDialog(Me)
+        pSerial.Dispose()
     End Sub
 End Class
 End Namespace

@@ -38,6 +38,7 @@ Public Class frmAlternative
         Try
             Dim pWizard As Form = Wizards(CStr(WizardCombo.SelectedItem))()
             If Not pWizard.IsDisposed Then pWizard.ShowDialog()
+            pWizard.Dispose()
         Catch ex As Exception
             MessageHelper.LogAction(ex.Message & ErrorReporter.GetErrorLocation(), StringTable.GetString(148), False)
         End Try
