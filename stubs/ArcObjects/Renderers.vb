@@ -100,6 +100,97 @@ Namespace ESRI.ArcGIS.Carto
         Public Property Symbol() As ISymbol Implements ISimpleRenderer.Symbol
     End Class
 
+    ''' <summary>A symbol for each listed value of the fields, the default symbol for the others.</summary>
+    Public Class UniqueValueRenderer
+        Implements IUniqueValueRenderer, ILegendInfo
+        Private ReadOnly m_fields As New Dictionary(Of Integer, String)
+        Private ReadOnly m_values As New List(Of String)
+        Private ReadOnly m_symbols As New Dictionary(Of String, ISymbol)
+        Public Property FieldCount() As Integer = 1 Implements IUniqueValueRenderer.FieldCount
+        Public Property DefaultSymbol() As ISymbol Implements IUniqueValueRenderer.DefaultSymbol
+        Public Property DefaultLabel() As String = "" Implements IUniqueValueRenderer.DefaultLabel
+
+        Public Property Field(ByVal index As Integer) As String Implements IUniqueValueRenderer.Field
+            Get
+                Return m_fields(index)
+            End Get
+            Set(ByVal value As String)
+                m_fields(index) = value
+            End Set
+        End Property
+
+        Public Sub AddValue(ByVal value As String, ByVal heading As String, ByVal symbol As ISymbol)
+            m_values.Add(value)
+            m_symbols(value) = symbol
+        End Sub
+
+        Public ReadOnly Property ValueCount() As Integer Implements IUniqueValueRenderer.ValueCount
+            Get
+                Return m_values.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property Value(ByVal index As Integer) As String Implements IUniqueValueRenderer.Value
+            Get
+                Return m_values(index)
+            End Get
+        End Property
+
+        Public ReadOnly Property Symbol(ByVal fieldValue As String) As ISymbol Implements IUniqueValueRenderer.Symbol
+            Get
+                Return m_symbols(fieldValue)
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>Classes of a field's values (optionally divided by another field), each up to its break.</summary>
+    Public Class ClassBreaksRenderer
+        Implements IClassBreaksRenderer, ILegendInfo
+        Private m_breaks As Double() = {}
+        Private m_labels As String() = {}
+        Private m_symbols As ISymbol() = {}
+        Public Property Field() As String = "" Implements IClassBreaksRenderer.Field
+        Public Property NormField() As String = "" Implements IClassBreaksRenderer.NormField
+        Public Property MinimumBreak() As Double Implements IClassBreaksRenderer.MinimumBreak
+        Public Property SortClassesAscending() As Boolean = True Implements IClassBreaksRenderer.SortClassesAscending
+
+        Public Property BreakCount() As Integer Implements IClassBreaksRenderer.BreakCount
+            Get
+                Return m_breaks.Length
+            End Get
+            Set(ByVal value As Integer)
+                ReDim Preserve m_breaks(value - 1), m_labels(value - 1), m_symbols(value - 1)
+            End Set
+        End Property
+
+        Public Property Break(ByVal index As Integer) As Double Implements IClassBreaksRenderer.Break
+            Get
+                Return m_breaks(index)
+            End Get
+            Set(ByVal value As Double)
+                m_breaks(index) = value
+            End Set
+        End Property
+
+        Public Property Label(ByVal index As Integer) As String Implements IClassBreaksRenderer.Label
+            Get
+                Return m_labels(index)
+            End Get
+            Set(ByVal value As String)
+                m_labels(index) = value
+            End Set
+        End Property
+
+        Public Property Symbol(ByVal index As Integer) As ISymbol Implements IClassBreaksRenderer.Symbol
+            Get
+                Return m_symbols(index)
+            End Get
+            Set(ByVal value As ISymbol)
+                m_symbols(index) = value
+            End Set
+        End Property
+    End Class
+
     Public Interface IGeoFeatureLayer
         Inherits IFeatureLayer
         Property Renderer() As IFeatureRenderer
