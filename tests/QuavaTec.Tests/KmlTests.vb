@@ -120,6 +120,51 @@ Public Class KmlTests
     Public Sub WizardReportsAnExportItCannotWrite()
         Map(Layer("pts", Wgs84, {"POINT (8 47)"}))
         Assert.Equal("The export did not complete; see the log.", Export(IO.Path.Combine(Folder, "missing", "out.kmz")))
+        ' A layer drawn by the values of a field it lacks cannot have its features sorted by style.
+        Dim uv As New ESRI.ArcGIS.Carto.UniqueValueRenderer With {.DefaultSymbol = New ESRI.ArcGIS.Display.SimpleMarkerSymbol}
+        uv.Field(0) = "KIND"
+        Map(Layer("pts", Wgs84, {"POINT (8 47)"}))
+        CType(CType(ApplicationHost.ArcApplication.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument).FocusMap.Layer(0), ESRI.ArcGIS.Carto.IGeoFeatureLayer).Renderer = uv
+        Assert.Equal("The export did not complete; see the log.", Export(IO.Path.Combine(Folder, "out.kmz")))
+    End Sub
+
+    <Fact>
+    Public Sub WizardWritesEachStyleOfAVisibleLayerInItsOwnFolder()
+        Dim reader As New NetTopologySuite.IO.WKTReader
+        Dim points = Function(name As String, field As String, values As Object()) As String
+                         Dim path As String = IO.Path.Combine(Folder, name & ".shp")
+                         Shapefile.WriteAllFeatures(values.Select(Function(v, i) CType(New Feature(reader.Read("POINT (8." & i & " 47)"), New AttributesTable From {{"NAME", name & i}, {field, v}}), NetTopologySuite.Features.IFeature)), path)
+                         IO.File.WriteAllText(IO.Path.ChangeExtension(path, ".prj"), Wgs84)
+                         Return path
+                     End Function
+        Map(points("north-towns", "KIND", {"B", "A", "C", "A", "A"}), points("depths", "DEPTH", {5.0, 15.0, 50.0, Nothing}), points("zones", "KIND", {"A"}))
+        Dim focus As ESRI.ArcGIS.Carto.IMap = CType(ApplicationHost.ArcApplication.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument).FocusMap
+        CType(focus, ESRI.ArcGIS.Carto.IActiveView).Extent = New ESRI.ArcGIS.Geometry.Envelope With {.XMin = 7, .YMin = 46, .XMax = 8.35, .YMax = 48}
+        Dim uv As New ESRI.ArcGIS.Carto.UniqueValueRenderer With {.DefaultSymbol = New ESRI.ArcGIS.Display.SimpleMarkerSymbol}
+        uv.Field(0) = "KIND"
+        uv.AddValue("A", "A", New ESRI.ArcGIS.Display.SimpleMarkerSymbol)
+        uv.AddValue("B", "B", New ESRI.ArcGIS.Display.SimpleMarkerSymbol)
+        Dim cb As New ESRI.ArcGIS.Carto.ClassBreaksRenderer With {.Field = "DEPTH", .BreakCount = 2}
+        cb.Break(0) = 10 : cb.Label(0) = "low" : cb.Symbol(0) = New ESRI.ArcGIS.Display.SimpleMarkerSymbol
+        cb.Break(1) = 20 : cb.Label(1) = "high" : cb.Symbol(1) = New ESRI.ArcGIS.Display.SimpleMarkerSymbol
+        ' Unique values of two fields are not exported: that layer is left out and the others are written.
+        Dim uv2 As New ESRI.ArcGIS.Carto.UniqueValueRenderer With {.FieldCount = 2}
+        Dim renderers As New Dictionary(Of String, ESRI.ArcGIS.Carto.IFeatureRenderer) From {{"north-towns", uv}, {"depths", cb}, {"zones", uv2}}
+        For i As Integer = 0 To 2
+            CType(focus.Layer(i), ESRI.ArcGIS.Carto.IGeoFeatureLayer).Renderer = renderers(focus.Layer(i).Name)
+        Next
+        Dim kmz As String = IO.Path.Combine(Folder, "out.kmz")
+        Dim logged As Integer = If(IO.File.Exists(AppPaths.fg), IO.File.ReadAllText(AppPaths.fg).Length, 0)
+        Assert.Equal("The layers were exported.", Export(kmz, Sub(w) w.VisibleOption.Checked = True))
+
+        Dim text = Function(f As XElement) f.Element(Kml + "name").Value & ":" & String.Join(",", f.Elements(Kml + "Placemark").Select(Function(p) p.Element(Kml + "name").Value))
+        Dim layers = Unzip(kmz).Root.Element(Kml + "Document").Elements(Kml + "Folder").ToList()
+        Assert.Equal({"depths:depths3,depths2", "north-towns:"}, layers.Select(text).ToArray())
+        ' The last feature of north-towns lies outside the view; a value without its own symbol takes the default one.
+        Assert.Equal({"A:north-towns1,north-towns3", "B:north-towns0", "Default:north-towns2"}, layers(1).Elements(Kml + "Folder").Select(text).ToArray())
+        ' Depths outside the classes (none, and above the last break) are written straight into the layer's folder.
+        Assert.Equal({"low:depths0", "high:depths1"}, layers(0).Elements(Kml + "Folder").Select(text).ToArray())
+        Assert.DoesNotContain(g_oMsg.getMessage("toGoogleWizard79"), IO.File.ReadAllText(AppPaths.fg).Substring(logged))
     End Sub
 
     <Fact>

@@ -470,6 +470,7 @@ ExitLoop:
             pMap = pDocument.FocusMap
             Dim sxmlFileName As String 'file
             Dim sFolder As String 'folder
+            Dim writer As XmlTextWriter = Nothing
             Dim stmBegin As Double = DateAndTime.Timer
             sFolder = String.Empty
             Try
@@ -514,7 +515,7 @@ ExitLoop:
                     .Animation = esriProgressAnimationTypes.esriProgressSpiral
                 End With
                 'use a system.XML.XMLTextWriter to write the file
-                Dim writer As New XmlTextWriter(sxmlFileName, System.Text.Encoding.UTF8)
+                writer = New XmlTextWriter(sxmlFileName, System.Text.Encoding.UTF8)
                 writer.Formatting = Formatting.Indented
                 'Start the document
                 writer.WriteStartDocument()
@@ -630,6 +631,9 @@ ExitLoop:
                     ' A layer with no features in scope is reported and gets no folder at all.
                     If numLayerFeatures = 0 Then 'no features at all
                         Dim bRet As Boolean = MessageHelper.LogAction(g_oMsg.getMessage("exportShape240"), g_oMsg.getMessage("vb221"), False)
+                    ElseIf Not cLayerDef.styleDictionary.ContainsKey(g_oMsg.getMessage("style0")) Then
+                        ' A renderer getStyleDictionary does not turn into styles (unique values of
+                        ' several fields, or another type) gives no style0 header: the layer is left out.
                     Else
                         'sort by attribute  
                         pFeatCursor = Nothing
@@ -701,6 +705,7 @@ ExitLoop:
                         ' Arguments are positional: zOptions arrives in subExportLayer as
                         ' zExtrude, zMode as bExtrude, and sOption as zMode.
                         Call subExportLayer(cLayerDef, pFeatCursor, numLayerFeatures, writer, graphicSize, zPresent, zOptions, zMode, sOption, layerlabelCoords)
+                        ErrorReporter.ReleaseComObject(pFeatCursor)
                     End If
                 Next
                 m_progDlg.HideDialog()
@@ -736,8 +741,9 @@ ExitLoop:
                 Me.Name = sSource
                 Return False
             Finally
-                ' The progress dialog is hidden on every path, errors included.
+                ' The progress dialog is hidden and the output file closed on every path, errors included.
                 m_progDlg.HideDialog()
+                If writer IsNot Nothing Then writer.Close()
             End Try
 
             Return bSuccess
@@ -963,7 +969,7 @@ ExitLoop:
                     End If
                     sStyleName = sLayerName & g_oMsg.getMessage("commonCharDash") & sStyleKey
                 ElseIf sStyleType = g_oMsg.getMessage("style3") Then
-                    If pFeature.Value(iFieldIndex) Is Nothing Then
+                    If pFeature.Value(iFieldIndex) Is Nothing OrElse IsDBNull(pFeature.Value(iFieldIndex)) Then
                         Return String.Empty
                     End If
                     dValue = CDbl(pFeature.Value(iFieldIndex))
@@ -991,7 +997,7 @@ ExitLoop:
                             dMinBreak = CDbl(Split(sStyleInfo, g_oMsg.getMessage("styleSplitLabel"))(4))
                             dMaxBreak = CDbl(Split(sStyleInfo, g_oMsg.getMessage("styleSplitLabel"))(5))
                             If bNormalize Then
-                                If pFeature.Value(iNormIndex) Is Nothing Then
+                                If pFeature.Value(iNormIndex) Is Nothing OrElse IsDBNull(pFeature.Value(iNormIndex)) Then
                                     Return String.Empty
                                 End If
                                 dNormValue = CDbl(pFeature.Value(iNormIndex))
@@ -1528,19 +1534,23 @@ ExitLoop:
                         'get style and symbolization
                         labelString = getStyleName(nextFeature, cLayerDef.layerName, cLayerDef.styleDictionary)
                         ' labelString is the layer name, the commonCharDash text and the style
-                        ' key, so element 1 is the style key and becomes the subfolder name.
-                        styleLayerName = Split(labelString, g_oMsg.getMessage("commonCharDash"))(1)
+                        ' key, so the text after the layer name and the dash is the style key and
+                        ' becomes the subfolder name. An empty style name gives an empty key.
+                        styleLayerName = Mid(labelString, Len(cLayerDef.layerName & g_oMsg.getMessage("commonCharDash")) + 1)
                         ' A new style key closes the previous style folder (none is open before
-                        ' the first feature) and opens one named after the key. With the sorted
+                        ' the first feature) and opens one named after the key. A feature with an
+                        ' empty key is written straight into the layer folder. With the sorted
                         ' cursor, each key gets a single folder.
                         If Not styleLayerName = sCurrentFolder Then
                             If Not sCurrentFolder = String.Empty Then
                                 writer.WriteEndElement()
                             End If
                             sCurrentFolder = styleLayerName
-                            writer.WriteStartElement("Folder")
-                            writer.WriteElementString(g_oMsg.getMessage("results1"), sCurrentFolder)
-                            writer.WriteElementString("visibility", g_oMsg.getMessage("vb112"))
+                            If Not sCurrentFolder = String.Empty Then
+                                writer.WriteStartElement("Folder")
+                                writer.WriteElementString(g_oMsg.getMessage("results1"), sCurrentFolder)
+                                writer.WriteElementString("visibility", g_oMsg.getMessage("vb112"))
+                            End If
                         End If
                     End If
 
@@ -1567,14 +1577,16 @@ ExitLoop:
 
                 Loop
                 pStepProg.Hide()
-                ' Only a styled layer has a style folder still open here. Simple layers wrote
+                ' Only a styled layer can have a style folder still open here. Simple layers wrote
                 ' their features straight into the layer folder.
-                If Not styleField = g_oMsg.getMessage("style1") Then
+                If Not sCurrentFolder = String.Empty Then
                     writer.WriteEndElement()
                 End If
                 ''close layer
                 writer.WriteEndElement()
             Catch ex As Exception
+                ' exportOutput's handler logs the error and reports the export as not completed.
+                Throw
             End Try
         End Sub
 
