@@ -36,6 +36,9 @@ Public Class CleanPseudoTests
         Lines("lines", {"LINESTRING (0 0, 10 0)", "a", 1.0, 0.0, 0.0})
         Assert.Equal(0, GeoprocessingTests.Run("2391", Path("lines"), Path("out")).Item3.Count)
         Assert.Equal("148", ErrorReporter.LastError)
+        ' Two pair rules on one partner field also come to the gate.
+        Assert.Equal(0, GeoprocessingTests.Run("2391", Path("lines"), Path("out"), "NAME", "POP 171461 TOV;FROMV 171461 TOV").Item3.Count)
+        Assert.Equal("148", ErrorReporter.LastError)
         Assert.False(IO.File.Exists(Path("out")))
     End Sub
 

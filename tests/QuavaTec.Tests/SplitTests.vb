@@ -53,6 +53,11 @@ Public Class SplitTests
         Assert.Equal("LORBEVANSplitPolylines", ErrorReporter.LastError)
         Assert.Equal(0, GeoprocessingTests.Run("3467", Path("lines"), Path("lines"), Path("out2"), "1").Item3.Count)
         Assert.Equal("148", ErrorReporter.LastError)
+        ' Two pair rules on one partner field also come to the gates.
+        Assert.Equal(0, GeoprocessingTests.Run("ET_GeoWizards_SplitPolylines", Path("lines"), Path("out1"), "104976", "5", "POP 171461 TOV;FROMV 171461 TOV").Item3.Count)
+        Assert.Equal("LORBEVANSplitPolylines", ErrorReporter.LastError)
+        Assert.Equal(0, GeoprocessingTests.Run("3467", Path("lines"), Path("lines"), Path("out2"), "1", "POP 171461 TOV;FROMV 171461 TOV").Item3.Count)
+        Assert.Equal("148", ErrorReporter.LastError)
         Assert.False(IO.File.Exists(Path("out1")) OrElse IO.File.Exists(Path("out2")))
     End Sub
 

@@ -784,7 +784,7 @@ Namespace QuavaTec
                                             clscal = clscal & StringTable.GetString(52233) & cleanField
                                             If cref.ContainsKey(cfielsdName) Then
                                                 cref(cfielsdName) = clscal
-                                                cl123.Add(cleanField, StringTable.GetString(105176))
+                                                cl123(cleanField) = StringTable.GetString(105176)
                                                 If cref.ContainsKey(cleanField) Then
                                                     cref.Remove(cleanField)
                                                 End If

@@ -602,7 +602,7 @@ Namespace QuavaTec
                       fieldsStr = fieldsStr & StringTable.GetString(52233) & destField
                       If sFieldsDic.ContainsKey(sfieldName) Then
                         sFieldsDic(sfieldName) = fieldsStr
-                        fieldsDic.Add(destField, StringTable.GetString(105176))
+                        fieldsDic(destField) = StringTable.GetString(105176)
                         If sFieldsDic.ContainsKey(destField) Then
                           sFieldsDic.Remove(destField)
                         End If

@@ -704,7 +704,7 @@ Namespace QuavaTec
                                             pFieldVals = pFieldVals & StringTable.GetString(52233) & pFieldVal
                                             If pDictSNCopyCollection.ContainsKey(pfieldName) Then
                                                 pDictSNCopyCollection(pfieldName) = pFieldVals
-                                                pDictSNCopyPath.Add(pFieldVal, StringTable.GetString(105176))
+                                                pDictSNCopyPath(pFieldVal) = StringTable.GetString(105176)
                                                 If pDictSNCopyCollection.ContainsKey(pFieldVal) Then pDictSNCopyCollection.Remove(pFieldVal)
                                             End If
                                         End If
