@@ -682,13 +682,14 @@ Namespace QuavaTec
                 Dim gpSet As IGeoProcessorSettings = envMgr
 
                 ' An existing output is deleted only when the environment allows overwriting.
-                ' Otherwise an error is added to the messages.
+                ' Otherwise an error is added to the messages and the run ends.
                 If m_gpUtilities.Exists(ipTOCLayerParameter) Then
                     If gpSet.OverwriteOutput = True Then
                         message.AddWarning(cleanstr3 & StringTable.GetString(138355))
                         m_gpUtilities.Delete(ipTOCLayerParameter)
                     Else
                         message.AddError(2, cleanstr3 & StringTable.GetString(138418))
+                        Exit Sub
                     End If
                 End If
 

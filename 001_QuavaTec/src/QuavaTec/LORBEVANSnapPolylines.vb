@@ -373,6 +373,7 @@ Public Class LORBEVANSnapPolylines
                     m_GPUtilities1.Delete(m_gpValue)
                 Else
                     message.AddError(2, pOutputPolylinesName + StringTable.GetString(138418))
+                    Exit Sub
                 End If
             End If
 

@@ -525,6 +525,7 @@ Namespace QuavaTec
             m_GPUtilities.Delete(m_value)
           Else
             message.AddError(2, outworkspace & StringTable.GetString(138418))
+            Exit Sub
           End If
         End If
 

@@ -611,13 +611,14 @@ Namespace QuavaTec
 
                 Dim pGPSettings As IGeoProcessorSettings = envMgr
                 ' If the output already exists, it is deleted when overwrite output is on.
-                ' Otherwise an error is added to the messages.
+                ' Otherwise an error is added to the messages and the run ends.
                 If m_GPUtil.Exists(m_inputValue) Then
                     If pGPSettings.OverwriteOutput = True Then
                         message.AddWarning(pOutFCName & StringTable.GetString(138355))
                         m_GPUtil.Delete(m_inputValue)
                     Else
                         message.AddError(2, pOutFCName & StringTable.GetString(138418))
+                        Exit Try
                     End If
                 End If
 
