@@ -75,6 +75,22 @@ Public Class CleanPseudoTests
     End Sub
 
     <Fact>
+    Public Sub WizardReportsAFinishThatFails()
+        Dim app As New ESRI.ArcGIS.ArcMapUI.MxApplication
+        LayerLookup.AddFeatureClassToMap(Lines("lines", {"LINESTRING (0 0, 10 0)", "a", 1.0, 0.0, 0.0}), CType(app.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument).FocusMap)
+        ApplicationHost.MxApplication = app
+        ErrorReporter.ClearErrors()
+        Using w As New QuavaTec.CleanPseudoWizard
+        w.Show()
+        ' Finish is on from the first page, before a layer is picked.
+        w.MainWizard.btnFinish.PerformClick()
+        Assert.False(w.IsDisposed)
+        End Using
+        Assert.NotEmpty(ErrorReporter.LastError)
+        Assert.False(IO.File.Exists(Path("out")))
+    End Sub
+
+    <Fact>
     Public Sub WizardRefusesALayerOverItsUnregisteredLimit()
         Using w = Wizard(Lines("lines", Enumerable.Range(0, 101).Select(Function(i) New Object() {"LINESTRING (" & i & " 0, " & i + 1 & " 0)", "a", 1.0, 0.0, 0.0}).ToArray()), New ESRI.ArcGIS.ArcMapUI.MxApplication)
         Do While w.AvailableFieldsList.Items.Count > 0

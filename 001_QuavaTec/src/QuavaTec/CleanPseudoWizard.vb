@@ -288,7 +288,7 @@ Public Class CleanPseudoWizard
             Me.Close()
             Me.Finalize()
         Catch ex As Exception
-
+            ErrorReporter.ShowError(ex.Message)
         Finally
             ' Document and map references are released on every path, including the early Exit Sub
             ' returns.
