@@ -36,6 +36,9 @@ Public Class CleanPseudoTests
         Lines("lines", {"LINESTRING (0 0, 10 0)", "a", 1.0, 0.0, 0.0})
         Assert.Equal(0, GeoprocessingTests.Run("2391", Path("lines"), Path("out")).Item3.Count)
         Assert.Equal("148", ErrorReporter.LastError)
+        ' Two pair rules on one partner field also come to the gate.
+        Assert.Equal(0, GeoprocessingTests.Run("2391", Path("lines"), Path("out"), "NAME", "POP 171461 TOV;FROMV 171461 TOV").Item3.Count)
+        Assert.Equal("148", ErrorReporter.LastError)
         Assert.False(IO.File.Exists(Path("out")))
     End Sub
 
@@ -69,6 +72,22 @@ Public Class CleanPseudoTests
         Assert.Equal({"MULTILINESTRING ((0 0, 10 0, 20 0))"}, Data.Shapes("out"))
         Assert.Equal({3.0}, GeoprocessingTests.Column(Path("out"), "POP"))
         Assert.Equal("out", CType(app.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument).FocusMap.Layer(0).Name)
+    End Sub
+
+    <Fact>
+    Public Sub WizardReportsAFinishThatFails()
+        Dim app As New ESRI.ArcGIS.ArcMapUI.MxApplication
+        LayerLookup.AddFeatureClassToMap(Lines("lines", {"LINESTRING (0 0, 10 0)", "a", 1.0, 0.0, 0.0}), CType(app.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument).FocusMap)
+        ApplicationHost.MxApplication = app
+        ErrorReporter.ClearErrors()
+        Using w As New QuavaTec.CleanPseudoWizard
+        w.Show()
+        ' Finish is on from the first page, before a layer is picked.
+        w.MainWizard.btnFinish.PerformClick()
+        Assert.False(w.IsDisposed)
+        End Using
+        Assert.NotEmpty(ErrorReporter.LastError)
+        Assert.False(IO.File.Exists(Path("out")))
     End Sub
 
     <Fact>

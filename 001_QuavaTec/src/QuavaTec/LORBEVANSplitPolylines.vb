@@ -525,6 +525,7 @@ Namespace QuavaTec
             m_GPUtilities.Delete(m_value)
           Else
             message.AddError(2, outworkspace & StringTable.GetString(138418))
+            Exit Sub
           End If
         End If
 
@@ -602,7 +603,7 @@ Namespace QuavaTec
                       fieldsStr = fieldsStr & StringTable.GetString(52233) & destField
                       If sFieldsDic.ContainsKey(sfieldName) Then
                         sFieldsDic(sfieldName) = fieldsStr
-                        fieldsDic.Add(destField, StringTable.GetString(105176))
+                        fieldsDic(destField) = StringTable.GetString(105176)
                         If sFieldsDic.ContainsKey(destField) Then
                           sFieldsDic.Remove(destField)
                         End If
