@@ -93,7 +93,7 @@ Public NotInheritable Class ETGWRegister
 
     Public Overrides Sub OnClick()
         Dim x, y As Integer
-        ' Errors from either branch are discarded without any message to the user.
+        ' Errors from either branch are reported through the plug-in's error notice.
         Try
             ' A message appears only when an admin object exists and ReleaseLicense returns True.
             ' Otherwise nothing is shown.
@@ -117,8 +117,10 @@ Public NotInheritable Class ETGWRegister
 
                 ' The dialog result is not acted on after the dialog closes.
                 Dim dialRes As DialogResult = frmSerial.ShowDialog
+                frmSerial.Dispose()
             End If
         Catch ex As Exception
+            ErrorReporter.ShowError(Err.Description & ErrorReporter.GetErrorLocation())
         End Try
     End Sub
 
