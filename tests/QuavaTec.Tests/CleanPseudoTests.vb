@@ -81,10 +81,10 @@ Public Class CleanPseudoTests
         ApplicationHost.MxApplication = app
         ErrorReporter.ClearErrors()
         Using w As New QuavaTec.CleanPseudoWizard
-        w.Show()
-        ' Finish is on from the first page, before a layer is picked.
-        w.MainWizard.btnFinish.PerformClick()
-        Assert.False(w.IsDisposed)
+            w.Show()
+            ' Finish is on from the first page, before a layer is picked.
+            w.MainWizard.btnFinish.PerformClick()
+            Assert.False(w.IsDisposed)
         End Using
         Assert.NotEmpty(ErrorReporter.LastError)
         Assert.False(IO.File.Exists(Path("out")))
