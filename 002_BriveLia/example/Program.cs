@@ -14,7 +14,7 @@ class Program
         string dir = Path.GetTempPath();
         var tin = new clsTin(x, y, z);
         Console.WriteLine("wNodes: " + tin.wNodes(Path.Combine(dir, "nodes.bin"), false, false, ref noProgress));
-        Console.WriteLine("wEdges: " + tin.wEdges(Path.Combine(dir, "edges.bin"), ML_MA.loglevel.GetString("LS"), ref noProgress));
+        Console.WriteLine("wEdges: " + tin.wEdges(Path.Combine(dir, "edges.bin"), ML_MA.edgeOptions.GetString("LS"), ref noProgress));
         Console.WriteLine("wConcaveHull: " + tin.wConcaveHull(6.0, Path.Combine(dir, "hull.bin"), ref noProgress));
     }
 }

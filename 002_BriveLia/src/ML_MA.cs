@@ -31,7 +31,7 @@ namespace BriveLia
         });
 
         // Values of wEdges' sOption.
-        public static readonly tTable loglevel = new tTable(new Dictionary<string, string>
+        public static readonly tTable edgeOptions = new tTable(new Dictionary<string, string>
         {
             { "LS", "SMOOTHEDGES" },
             { "LE", "ELEVATIONIZEDEDGES" },

@@ -1,10 +1,7 @@
 using System;
 using System.Collections.Generic;
-using Microsoft.VisualBasic;
 using System.IO;
 using System.Windows.Forms;
-using BriveLia;
-using System.Text;
 
 namespace BriveLia
 {
@@ -23,9 +20,7 @@ namespace BriveLia
             shpType = 0;
             bool goodProg = false;
             int retVal;
-            double prec;
             int num;
-            Exception ex;
             try
             {
                 if (frmProg != null) goodProg = true;
@@ -36,8 +31,6 @@ namespace BriveLia
                     frmProg.Show();
                     Application.DoEvents();
                 }
-                // This is computed from the vertex count but is not read anywhere below.
-                prec = Math.Floor(Math.Log10(checked(this._vList.Count - 4.0)));
                 for (num = 0; num <= checked(_vList.Count - 1); num++) //Var is vertex counter
                 {
                     if (goodProg)
@@ -49,9 +42,8 @@ namespace BriveLia
                         {
                             if ((frmProg.cancelPressed))
                             {
-                                tCommon.logDel tmpddel = tCommon.ET_WriteLogEntry;
-                                var tmpa = ML_MA.messages.GetString("MA0248"); var tmpb = ML_MA.messages.GetString("MA0038"); var tmpc = false;
-                                bool calcexp = tmpddel(ref tmpa, ref tmpb, ref tmpc);
+                                var message = ML_MA.messages.GetString("MA0248"); var caption = ML_MA.messages.GetString("MA0038"); var flag = false;
+                                tCommon.ET_WriteLogEntry(ref message, ref caption, ref flag);
                                 // 1000001 means cancelled and 1000099 means an exception. Success
                                 // returns the negated point count, so callers can tell the three
                                 // cases apart by sign and value.
@@ -214,15 +206,12 @@ namespace BriveLia
                 // value means success.
                 retVal = checked(0 - rkkk);
             }
-            catch (Exception ex7)
+            catch (Exception ex)
             {
-                ex = ex7;
-                tCommon.logDel tmpbdel = tCommon.ET_WriteLogEntry;
-                var tmpfal = ML_MA.messages.GetString("MA0099") + ex.Message + (tCommon.ET_GetVerString());
-                var tmptit = ML_MA.messages.GetString("MA0038"); var tmpfalse = false;
-                bool calcvert = tmpbdel(ref tmpfal, ref tmptit, ref tmpfalse);
+                var message = ML_MA.messages.GetString("MA0099") + ex.Message + tCommon.ET_GetVerString();
+                var caption = ML_MA.messages.GetString("MA0038"); var flag = false;
+                tCommon.ET_WriteLogEntry(ref message, ref caption, ref flag);
                 retVal = 1000099;
-                Information.Err().Clear();
                 // The file is released on this path too. A flush that fails again (a full disk)
                 // still releases it and was logged above.
                 try { bw.Close(); } catch (Exception) { }
@@ -237,18 +226,14 @@ namespace BriveLia
         public int wEdges(string outFileName, string sOption, ref frmRun frmProg)//Save on gx and gy to save shapefile
         {
             int iOption = default;
-            bool percentThere;
             BinaryWriter bw = new BinaryWriter(File.Open(outFileName, FileMode.Create));
             bool goodProg;
             clsHEdge he;
             clsTriangle tri;
             int cnt = 0;
             goodProg = false;
-            percentThere = false;
             int retVal;
-            double sang;
             int ik;
-            Exception ex;
             try
             {
                 if (frmProg != null)
@@ -260,33 +245,29 @@ namespace BriveLia
                     
                     Application.DoEvents();
                 }
-                sang = Math.Floor(Math.Log10(checked(_tList.Count - 4.0)));
                     // If sOption matches none of the three keys, iOption stays 0. In that case
                     // only edges whose edgeType is 0 pass the filter below.
-                    if (Strings.StrComp(sOption, ML_MA.loglevel.GetString("LS"), CompareMethod.Binary) == 0)
+                    if (sOption == ML_MA.edgeOptions.GetString("LS"))
                         iOption = 0; //gL string for SMOOTHEDGES
-                    else if (Strings.StrComp(sOption, ML_MA.loglevel.GetString("LE"), CompareMethod.Binary) == 0)
+                    else if (sOption == ML_MA.edgeOptions.GetString("LE"))
                         iOption = 1; //gL string for ELEVATIONIZEDEDGES 
-                    else if (Strings.StrComp(sOption, ML_MA.loglevel.GetString("LET"), CompareMethod.Binary) == 0)
+                    else if (sOption == ML_MA.edgeOptions.GetString("LET"))
                         iOption = 2; //gL string for ELEVATIONIZEDTRIANGLES
 
                     int val_ik = _tList.Count-1;
                     for (ik = 0; ik <= val_ik; ik++)
                     {
                         tri = _tList[ik];
-                        percentThere = false;
                         if ((tri.inDA != 0))
                         {
                             he = tri.he;
                             // The "LS" option writes every edge regardless of edgeType. The other
                             // options write only edges whose edgeType equals iOption.
-                            bool or = (Strings.StrComp(sOption, ML_MA.loglevel.GetString("LS"), CompareMethod.Binary) == 0 || he.edgeType == iOption);
                             // index 0 marks an edge not yet written. Both half-edges are set to -1
                             // afterwards, so an edge shared by two kept triangles is written only
                             // once. These marks stay on the mesh after the call, so a second call
                             // over the same mesh writes only edges still marked 0.
-                            bool and = (he.index == 0 & or);
-                            if (and)
+                            if (he.index == 0 && (sOption == ML_MA.edgeOptions.GetString("LS") || he.edgeType == iOption))
                             {
                                 // Each record is the option as an int, then the start vertex (the
                                 // twin's v2) and the end vertex (he.v2) as x, y and z doubles.
@@ -304,9 +285,7 @@ namespace BriveLia
                             // The three blocks cover the three half-edges of the triangle in
                             // nextHE order.
                             he = he.nextHE;
-                            bool or1 = (Strings.StrComp(sOption, ML_MA.loglevel.GetString("LS"), CompareMethod.Binary) == 0 || he.edgeType == iOption);
-                            bool and1 = (he.index == 0 & or1);
-                            if (and1)
+                            if (he.index == 0 && (sOption == ML_MA.edgeOptions.GetString("LS") || he.edgeType == iOption))
                             {
                                 bw.Write(iOption);
                                 bw.Write((_vList[checked((he.twinHE.v2 - 1))].x));
@@ -320,9 +299,7 @@ namespace BriveLia
                                 cnt = checked(cnt + 1);
                             }
                             he = he.nextHE;
-                            bool or2 = (Strings.StrComp(sOption, ML_MA.loglevel.GetString("LS"), CompareMethod.Binary) == 0 || he.edgeType == iOption);
-                            bool and2 = (he.index == 0 & or2);
-                            if (and2)
+                            if (he.index == 0 && (sOption == ML_MA.edgeOptions.GetString("LS") || he.edgeType == iOption))
                             {
                                 bw.Write(iOption);
                                 bw.Write((_vList[checked((he.twinHE.v2 - 1))].x));
@@ -343,15 +320,12 @@ namespace BriveLia
                 bw.Close();
                 retVal = checked(0 - cnt);
             }
-            catch (Exception ex7)
+            catch (Exception ex)
             {
-                ex = ex7;
-                tCommon.logDel tmpdel = tCommon.ET_WriteLogEntry;
-                var tmpmsg2 = ML_MA.messages.GetString("MA0099") + ex.Message + (tCommon.ET_GetVerString());
-                var tmpcap2 = ML_MA.messages.GetString("MA0039"); var tmpstart2 = false;
-                bool cbastard = tmpdel(ref tmpmsg2, ref tmpcap2, ref tmpstart2);
+                var message = ML_MA.messages.GetString("MA0099") + ex.Message + tCommon.ET_GetVerString();
+                var caption = ML_MA.messages.GetString("MA0039"); var flag = false;
+                tCommon.ET_WriteLogEntry(ref message, ref caption, ref flag);
                 retVal = 1000099;
-                Information.Err().Clear();
                 // The file is released on this path too. A flush that fails again (a full disk)
                 // still releases it and was logged above.
                 try { bw.Close(); } catch (Exception) { }
@@ -385,11 +359,10 @@ namespace BriveLia
             clsHEdge nextHedge3;
             clsEdge tempfEdgeSortStack;
             bool boolQueue;
-            Exception ex;
             int val;
-            string tmpmsg;
-            string tmpcap;
-            bool tmpstart;
+            string message;
+            string caption;
+            bool flag;
             try
             {
 
@@ -476,9 +449,8 @@ namespace BriveLia
                 {
                     if ((frmProg.cancelPressed))
                     {
-                        tCommon.logDel tmpdel = tCommon.ET_WriteLogEntry;
-                        tmpmsg = ML_MA.messages.GetString("MA0248"); tmpcap = ML_MA.messages.GetString("MA0040"); tmpstart = false;
-                        bool cbastard = tmpdel(ref tmpmsg, ref tmpcap, ref tmpstart);
+                        message = ML_MA.messages.GetString("MA0248"); caption = ML_MA.messages.GetString("MA0040"); flag = false;
+                        tCommon.ET_WriteLogEntry(ref message, ref caption, ref flag);
                         retVal = 1000001;
                         return retVal;
                     }
@@ -580,11 +552,10 @@ namespace BriveLia
                 {
                     if ((frmProg.cancelPressed))
                     {
-                        tCommon.logDel tmpdel = tCommon.ET_WriteLogEntry;
-                        tmpcap = ML_MA.messages.GetString("MA0040");
-                        tmpmsg = ML_MA.messages.GetString("MA0248");
-                        tmpstart = false;
-                        bool cbastard = tmpdel(ref tmpmsg, ref tmpcap, ref tmpstart);
+                        caption = ML_MA.messages.GetString("MA0040");
+                        message = ML_MA.messages.GetString("MA0248");
+                        flag = false;
+                        tCommon.ET_WriteLogEntry(ref message, ref caption, ref flag);
                         retVal = 1000001;
                         return retVal;
                     }
@@ -651,15 +622,12 @@ namespace BriveLia
                     frmProg.Hide();
                 retVal = checked(0 - cnt);
             }
-            catch (Exception ex4)
+            catch (Exception ex)
             {
-                ex = ex4;
-                tCommon.logDel tmpddel = tCommon.ET_WriteLogEntry;
-                var tmpmsg2 = ML_MA.messages.GetString("MA0099") + ex.Message + (tCommon.ET_GetVerString());
-                var tmpcap2 = ML_MA.messages.GetString("MA0040"); var tmpstart2 = false;
-                bool creset = tmpddel(ref tmpmsg2, ref tmpcap2, ref tmpstart2);
+                message = ML_MA.messages.GetString("MA0099") + ex.Message + tCommon.ET_GetVerString();
+                caption = ML_MA.messages.GetString("MA0040"); flag = false;
+                tCommon.ET_WriteLogEntry(ref message, ref caption, ref flag);
                 retVal = 1000099;
-                Information.Err().Clear();
             }
             return retVal;
         }

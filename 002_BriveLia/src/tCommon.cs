@@ -6,8 +6,6 @@ namespace BriveLia
 {
     public static class tCommon
     {
-        public delegate bool logDel(ref string message, ref string caption, ref bool flag);
-
         // Progress range and check interval for nodes items.
         public static void dz(ref int nodes, ref int max, ref int step)
         {

@@ -54,7 +54,7 @@ public class TinTests : IDisposable
     {
         string f = Path.Combine(dir, "edges.bin");
         var tin = Tin();
-        int n = tin.wEdges(f, ML_MA.loglevel.GetString("LS"), ref noProg);
+        int n = tin.wEdges(f, ML_MA.edgeOptions.GetString("LS"), ref noProg);
         var edges = Records(f, 0, 6);
         Assert.Equal(52 * edges.Count, new FileInfo(f).Length);
         // 12 points, 4 of them on the convex hull: 3 * 12 - 3 - 4 edges.
