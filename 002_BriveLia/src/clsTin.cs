@@ -9,36 +9,36 @@ namespace BriveLia
     {
         public int wNodes(string outFileName, bool bType, bool bNoFlat, ref frmRun frmProg)//Save node shapefile
         {
-            int dna = default, dcon = default;
-            bool boolFound;
-            bool boolVert;
+            int progressMax = default, progressStep = default;
+            bool done;
+            bool writeVertex;
             BinaryWriter bw = new BinaryWriter(File.Open(outFileName, FileMode.Create));
 
-            int shpType;
-            int rkkk = 0;
+            int nodeType;
+            int pointCount = 0;
 
-            shpType = 0;
-            bool goodProg = false;
+            nodeType = 0;
+            bool hasProgress = false;
             int retVal;
             int num;
             try
             {
-                if (frmProg != null) goodProg = true;
-                if (goodProg)
+                if (frmProg != null) hasProgress = true;
+                if (hasProgress)
                 {
-                    tCommon.dz(ref _dnodes, ref dna, ref dcon);
-                    frmProg.initStep(ML_MA.messages.GetString("MA0038"), "", 0, dna, dcon);
+                    tCommon.progressRange(ref _dnodes, ref progressMax, ref progressStep);
+                    frmProg.initStep(ML_MA.messages.GetString("MA0038"), "", 0, progressMax, progressStep);
                     frmProg.Show();
                     Application.DoEvents();
                 }
-                for (num = 0; num <= checked(_vList.Count - 1); num++) //Var is vertex counter
+                for (num = 0; num < _vList.Count; num++) //Var is vertex counter
                 {
-                    if (goodProg)
+                    if (hasProgress)
                     {
-                        // Cancel and progress are checked every dcon written points, not every
-                        // dcon vertices visited. While rkkk does not change, the same test
-                        // repeats.
-                        if ((rkkk % dcon) == (0))
+                        // Cancel and progress are checked every progressStep written points, not
+                        // every progressStep vertices visited. While pointCount does not change, the
+                        // same test repeats.
+                        if ((pointCount % progressStep) == (0))
                         {
                             if ((frmProg.cancelPressed))
                             {
@@ -53,7 +53,7 @@ namespace BriveLia
                             }
                             else
                             {
-                                frmProg.updateProgress("", "", (rkkk));
+                                frmProg.updateProgress("", "", (pointCount));
                             }
                         }
                     }
@@ -61,14 +61,14 @@ namespace BriveLia
                     // up are tested.
                     if (num > 3)
                     {
-                        boolFound = false;
-                        boolVert = false;
+                        done = false;
+                        writeVertex = false;
 
                         var he = this._vList[num].he;
                         clsVertex pVert = null;
-                        clsHEdge testShed = he;
-                        bool firstHedge = true;
-                        bool boolMinCheck = true;
+                        clsHEdge ringHedge = he;
+                        bool isMax = true;
+                        bool isMin = true;
                         if (this._vList[num].z != _zNAN)
                         {
                             // This walks the ring of half-edges around the vertex with
@@ -77,18 +77,18 @@ namespace BriveLia
                             // needs a complete twin chain.
                             do
                             {
-                                // In min/max mode, boolMinCheck stays true only while no neighbour
-                                // is lower, and firstHedge stays true only while no neighbour is
+                                // In min/max mode, isMin stays true only while no neighbour
+                                // is lower, and isMax stays true only while no neighbour is
                                 // higher. Neighbours with a z of _zNAN are ignored.
                                 if (bType)
                                 {
                                     // Only edges that touch at least one kept triangle (inDA != 0)
                                     // count as neighbours.
-                                    if ((testShed.triangle.inDA != 0 | testShed.twinHE.triangle.inDA != 0))
+                                    if ((ringHedge.triangle.inDA != 0 | ringHedge.twinHE.triangle.inDA != 0))
                                     {
                                         // Vertex indices stored in v2 are 1-based, so 1 is
                                         // subtracted to index _vList.
-                                        pVert = this._vList[checked(testShed.twinHE.v2 - 1)];
+                                        pVert = this._vList[ringHedge.twinHE.v2 - 1];
                                         // With bNoFlat set, a neighbour at equal height clears
                                         // both flags, so a vertex on a flat patch is never
                                         // reported as a minimum or maximum.
@@ -98,25 +98,25 @@ namespace BriveLia
                                             {
                                                 if ((this._vList[num].z > pVert.z))
                                                 {
-                                                    boolMinCheck = false;
+                                                    isMin = false;
                                                 }
                                                 else if ((this._vList[num].z < pVert.z))
                                                 {
-                                                    firstHedge = false;
+                                                    isMax = false;
                                                 }
                                                 else if ((this._vList[num].z == pVert.z))
                                                 {
-                                                    boolMinCheck = false;
-                                                    firstHedge = false;
+                                                    isMin = false;
+                                                    isMax = false;
                                                 }
                                             }
                                             // Once the vertex has both a lower and a higher
                                             // neighbour it cannot be an extremum, so the walk
-                                            // stops early with boolVert false.
-                                            if ((!firstHedge & !boolMinCheck))
+                                            // stops early with writeVertex false.
+                                            if ((!isMax & !isMin))
                                             {
-                                                boolVert = false;
-                                                boolFound = true;
+                                                writeVertex = false;
+                                                done = true;
                                             }
                                         }
                                         else
@@ -125,86 +125,86 @@ namespace BriveLia
                                             {
                                                 if ((this._vList[num].z > pVert.z))
                                                 {
-                                                    boolMinCheck = false;
+                                                    isMin = false;
                                                 }
                                                 else if ((this._vList[num].z < pVert.z))
                                                 {
-                                                    firstHedge = false;
+                                                    isMax = false;
                                                 }
                                             }
-                                            if ((!firstHedge & !boolMinCheck))
+                                            if ((!isMax & !isMin))
                                             {
-                                                boolVert = false;
-                                                boolFound = true;
+                                                writeVertex = false;
+                                                done = true;
                                             }
                                         }
                                     }
-                                    testShed = testShed.nextHE.twinHE;
-                                    if (ReferenceEquals(testShed, he))
+                                    ringHedge = ringHedge.nextHE.twinHE;
+                                    if (ReferenceEquals(ringHedge, he))
                                     {
                                         // After a full turn, the vertex is kept if it was never
                                         // exceeded on one side. For example, neighbours at 5, 7
-                                        // and 9 around a vertex at 4 leave boolMinCheck true, so
+                                        // and 9 around a vertex at 4 leave isMin true, so
                                         // the vertex is written as a minimum.
-                                        boolVert = (firstHedge | boolMinCheck);
-                                        boolFound = true;
+                                        writeVertex = (isMax | isMin);
+                                        done = true;
                                     }
                                 }
                                 else
                                 {
                                     // Outside min/max mode, a vertex is written as soon as any
-                                    // triangle in its ring is kept, and shpType stays 0 for every
+                                    // triangle in its ring is kept, and nodeType stays 0 for every
                                     // record.
-                                    if ((testShed.triangle.inDA != 0))
+                                    if ((ringHedge.triangle.inDA != 0))
                                     {
-                                        boolVert = true;
-                                        boolFound = true;
+                                        writeVertex = true;
+                                        done = true;
                                     }
                                     else
                                     {
-                                        testShed = testShed.nextHE.twinHE;
+                                        ringHedge = ringHedge.nextHE.twinHE;
                                     }
                                     // If no kept triangle is found after a full turn, the walk
                                     // stops without writing the vertex.
-                                    if (ReferenceEquals(testShed, he))
+                                    if (ReferenceEquals(ringHedge, he))
                                     {
-                                        boolFound = true;
+                                        done = true;
                                     }
                                 }
 
-                            } while (!boolFound);
+                            } while (!done);
                         }
-                        if ((boolVert))
+                        if ((writeVertex))
                         {
                             if ((bType))
                             {
                                 // A minimum takes priority. If every kept neighbour was at _zNAN,
                                 // both flags stay true and the vertex is written as type 1.
-                                if ((boolMinCheck))
+                                if ((isMin))
                                 {
-                                    shpType = 1; //this is a minimum vertex
+                                    nodeType = 1; //this is a minimum vertex
                                 }
-                                else if ((firstHedge))
+                                else if ((isMax))
                                 {
-                                    shpType = 2; //this is a maximum vertex
+                                    nodeType = 2; //this is a maximum vertex
                                 }
                             }
                             // Each record is an int type followed by the x, y and z doubles. The
                             // reader has to use the same layout and order.
-                            bw.Write(shpType);
+                            bw.Write(nodeType);
                             bw.Write(_vList[num].x);
                             bw.Write(_vList[num].y);
                             bw.Write(_vList[num].z);
-                            rkkk = checked(rkkk + 1);
+                            pointCount = pointCount + 1;
                         }
                     }
                 }
-                if (goodProg)
+                if (hasProgress)
                     frmProg.Hide();
                 bw.Close();
                 // The point count is negated, so 0 means nothing was written and any negative
                 // value means success.
-                retVal = checked(0 - rkkk);
+                retVal = 0 - pointCount;
             }
             catch (Exception ex)
             {
@@ -227,18 +227,18 @@ namespace BriveLia
         {
             int iOption = default;
             BinaryWriter bw = new BinaryWriter(File.Open(outFileName, FileMode.Create));
-            bool goodProg;
+            bool hasProgress;
             clsHEdge he;
             clsTriangle tri;
             int cnt = 0;
-            goodProg = false;
+            hasProgress = false;
             int retVal;
             int ik;
             try
             {
                 if (frmProg != null)
-                    goodProg = true;
-                if (goodProg)
+                    hasProgress = true;
+                if (hasProgress)
                 {
                     frmProg.initStep(ML_MA.messages.GetString("MA0034"), ML_MA.messages.GetString("MA0039"), 1, 2, 1);
                     frmProg.Show();
@@ -254,8 +254,7 @@ namespace BriveLia
                     else if (sOption == ML_MA.edgeOptions.GetString("LET"))
                         iOption = 2; //gL string for ELEVATIONIZEDTRIANGLES
 
-                    int val_ik = _tList.Count-1;
-                    for (ik = 0; ik <= val_ik; ik++)
+                    for (ik = 0; ik < _tList.Count; ik++)
                     {
                         tri = _tList[ik];
                         if ((tri.inDA != 0))
@@ -272,15 +271,15 @@ namespace BriveLia
                                 // Each record is the option as an int, then the start vertex (the
                                 // twin's v2) and the end vertex (he.v2) as x, y and z doubles.
                                 bw.Write(iOption);
-                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].x));
-                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].y));
-                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].z));
-                                bw.Write((_vList[checked((he.v2 - 1))].x));
-                                bw.Write((_vList[checked((he.v2 - 1))].y));
-                                bw.Write((_vList[checked((he.v2 - 1))].z));
+                                bw.Write(_vList[he.twinHE.v2 - 1].x);
+                                bw.Write(_vList[he.twinHE.v2 - 1].y);
+                                bw.Write(_vList[he.twinHE.v2 - 1].z);
+                                bw.Write(_vList[he.v2 - 1].x);
+                                bw.Write(_vList[he.v2 - 1].y);
+                                bw.Write(_vList[he.v2 - 1].z);
                                 he.index = -1;
                                 he.twinHE.index = -1;
-                                cnt = checked(cnt + 1);
+                                cnt = cnt + 1;
                             }
                             // The three blocks cover the three half-edges of the triangle in
                             // nextHE order.
@@ -288,37 +287,37 @@ namespace BriveLia
                             if (he.index == 0 && (sOption == ML_MA.edgeOptions.GetString("LS") || he.edgeType == iOption))
                             {
                                 bw.Write(iOption);
-                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].x));
-                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].y));
-                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].z));
-                                bw.Write((_vList[checked((he.v2 - 1))].x));
-                                bw.Write((_vList[checked((he.v2 - 1))].y));
-                                bw.Write((_vList[checked((he.v2 - 1))].z));
+                                bw.Write(_vList[he.twinHE.v2 - 1].x);
+                                bw.Write(_vList[he.twinHE.v2 - 1].y);
+                                bw.Write(_vList[he.twinHE.v2 - 1].z);
+                                bw.Write(_vList[he.v2 - 1].x);
+                                bw.Write(_vList[he.v2 - 1].y);
+                                bw.Write(_vList[he.v2 - 1].z);
                                 he.index = -1;
                                 he.twinHE.index = -1;
-                                cnt = checked(cnt + 1);
+                                cnt = cnt + 1;
                             }
                             he = he.nextHE;
                             if (he.index == 0 && (sOption == ML_MA.edgeOptions.GetString("LS") || he.edgeType == iOption))
                             {
                                 bw.Write(iOption);
-                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].x));
-                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].y));
-                                bw.Write((_vList[checked((he.twinHE.v2 - 1))].z));
-                                bw.Write((_vList[checked((he.v2 - 1))].x));
-                                bw.Write((_vList[checked((he.v2 - 1))].y));
-                                bw.Write((_vList[checked((he.v2 - 1))].z));
+                                bw.Write(_vList[he.twinHE.v2 - 1].x);
+                                bw.Write(_vList[he.twinHE.v2 - 1].y);
+                                bw.Write(_vList[he.twinHE.v2 - 1].z);
+                                bw.Write(_vList[he.v2 - 1].x);
+                                bw.Write(_vList[he.v2 - 1].y);
+                                bw.Write(_vList[he.v2 - 1].z);
                                 he.index = -1;
                                 he.twinHE.index = -1;
 
-                                cnt = checked(cnt + 1);
+                                cnt = cnt + 1;
                             }
                         }
                     }
-                if (goodProg)
+                if (hasProgress)
                     frmProg.Hide();
                 bw.Close();
-                retVal = checked(0 - cnt);
+                retVal = 0 - cnt;
             }
             catch (Exception ex)
             {
@@ -336,30 +335,26 @@ namespace BriveLia
         //Dummy point concave hull
         public int wConcaveHull(double dDist,string outFileName, ref frmRun frmProg)//Save on gx and gy to save shapefile
         {
-            bool percentThere;
+            bool hasProgress;
             List<clsHEdge> boundaryHEdgeList = new List<clsHEdge>();
             int cnt;
             List<clsEdge> edgeSortStack = new List<clsEdge>();
 
             cnt = 0;
-            percentThere = false;
+            hasProgress = false;
             int retVal;
             int nextIndex, hes;
-            bool firstHedge, boolMinCheck, foundNext;
+            bool closed, onBoundary, foundNext;
             double dis;
-            int ijj, ijk, ijl;
             clsHEdge he;
             clsVertex v;
             clsHEdge nextHedge;
             clsEdge tempEdge;
             bool added;
-            bool boolInserted;
             clsHEdge nextHedge1, nextHedge2;
             int index;
-            clsHEdge nextHedge3;
-            clsEdge tempfEdgeSortStack;
-            bool boolQueue;
-            int val;
+            clsHEdge boundaryHedge;
+            bool turned;
             string message;
             string caption;
             bool flag;
@@ -367,8 +362,8 @@ namespace BriveLia
             {
 
                 if (frmProg != null)
-                    percentThere = true;
-                if (percentThere)
+                    hasProgress = true;
+                if (hasProgress)
                 {
                     frmProg.initStep(ML_MA.messages.GetString("MA0040"), ML_MA.messages.GetString("MA0039"), 1, 3, 1);
                     frmProg.Show();
@@ -405,47 +400,46 @@ namespace BriveLia
                     tempEdge.edgeLength = dis;
                     edgeSortStack.Add(tempEdge); //add first edge
                 }
-                firstHedge = false;
-                nextHedge3 = he.twinHE;
+                closed = false;
+                boundaryHedge = he.twinHE;
                 // This walks the boundary by turning around each end vertex until the next
                 // outside/inside half-edge is found. It stops when the walk returns to vertex hes.
-                while (!firstHedge)
+                while (!closed)
                 {
                     do
                     {
-                        nextHedge3 = nextHedge3.twinHE.nextHE.nextHE;
-                    } while (!((nextHedge3.triangle.inDA == 0) && (nextHedge3.twinHE.triangle.inDA > 0)));
+                        boundaryHedge = boundaryHedge.twinHE.nextHE.nextHE;
+                    } while (!((boundaryHedge.triangle.inDA == 0) && (boundaryHedge.twinHE.triangle.inDA > 0)));
                     
-                    if ((nextHedge3.v2 == hes)) { firstHedge = true; break; }
-                    dis = calculateLength(ref nextHedge3);
+                    if ((boundaryHedge.v2 == hes)) { closed = true; break; }
+                    dis = calculateLength(ref boundaryHedge);
                     if ((dis > dDist))
                     {
-                            tempfEdgeSortStack = new clsEdge(nextHedge3.twinHE);
-                            tempfEdgeSortStack.edgeLength = dis;
+                            tempEdge = new clsEdge(boundaryHedge.twinHE);
+                            tempEdge.edgeLength = dis;
                         added = false;
-                        val = checked(edgeSortStack.Count - 1);
                         // The list is kept in descending order of length. A new edge goes before
                         // the first shorter one, so edges of equal length keep the order they
                         // arrived in. For example, inserting 7 into [9, 7, 3] gives [9, 7, 7, 3].
-                        for (ijj = 0; ijj <= val; ijj++)
+                        for (int i = 0; i < edgeSortStack.Count; i++)
                         {
-                            if (((tempfEdgeSortStack.edgeLength) > edgeSortStack[ijj].edgeLength))
+                            if (((tempEdge.edgeLength) > edgeSortStack[i].edgeLength))
                             {
-                                edgeSortStack.Insert(ijj, tempfEdgeSortStack);
+                                edgeSortStack.Insert(i, tempEdge);
                                 added = true;
                                 break;
                             }
                         }
                         if ((added == false))
                         {
-                            edgeSortStack.Add(tempfEdgeSortStack);
+                            edgeSortStack.Add(tempEdge);
                         }
                     }
-                    nextHedge3 = nextHedge3.twinHE;
+                    boundaryHedge = boundaryHedge.twinHE;
                 }
 
                 // Cancel is checked only between the phases, not inside the loops.
-                if ((percentThere))
+                if ((hasProgress))
                 {
                     if ((frmProg.cancelPressed))
                     {
@@ -467,30 +461,30 @@ namespace BriveLia
                     index = nextHedge.nextHE.v2;
                     nextHedge1 = nextHedge.nextHE; //check vertex status of hedge
 
-                    boolMinCheck = false;
-                    boolQueue = false;
+                    onBoundary = false;
+                    turned = false;
                     // If any triangle around the opposite vertex is already outside, that vertex
                     // already sits on the boundary. Removing this triangle would pinch the outline
                     // there, so the edge is dropped instead.
                     if (nextHedge1.triangle.inDA <= 0)
                     {
-                        boolMinCheck = true;
-                        boolQueue = true;
+                        onBoundary = true;
+                        turned = true;
                     }
-                    while (!boolQueue)
+                    while (!turned)
                     {
                         nextHedge1 = nextHedge1.twinHE.nextHE.nextHE;
                         if ((ReferenceEquals(nextHedge1, nextHedge.nextHE)))
                         {
-                            boolQueue = true;
+                            turned = true;
                         }
                         else if (nextHedge1.triangle.inDA <= 0)
                         {
-                            boolMinCheck = true;
-                            boolQueue = true;
+                            onBoundary = true;
+                            turned = true;
                         }
                     }
-                    if ((boolMinCheck == true))
+                    if ((onBoundary == true))
                     {
                         edgeSortStack.RemoveAt(0);
                     }
@@ -509,12 +503,11 @@ namespace BriveLia
                             tempEdge = new clsEdge(nextHedge1);
                             tempEdge.edgeLength = dis;
                             added = false;
-                            val = checked(edgeSortStack.Count - 1);
-                            for (ijk = 0; ijk <= val; ijk++)
+                            for (int i = 0; i < edgeSortStack.Count; i++)
                             {
-                                if (((tempEdge.edgeLength) > edgeSortStack[ijk].edgeLength))
+                                if (((tempEdge.edgeLength) > edgeSortStack[i].edgeLength))
                                 {
-                                    edgeSortStack.Insert(ijk, tempEdge);
+                                    edgeSortStack.Insert(i, tempEdge);
                                     added = true;
                                     break;
                                 }
@@ -530,25 +523,24 @@ namespace BriveLia
                         {
                             tempEdge = new clsEdge(nextHedge2);
                             tempEdge.edgeLength = dis;
-                            boolInserted = false;
-                            val = checked(edgeSortStack.Count - 1);
-                            for (ijl = 0; ijl <= val; ijl++)
+                            added = false;
+                            for (int i = 0; i < edgeSortStack.Count; i++)
                             {
-                                if (((tempEdge.edgeLength) > edgeSortStack[ijl].edgeLength))
+                                if (((tempEdge.edgeLength) > edgeSortStack[i].edgeLength))
                                 {
-                                    edgeSortStack.Insert(ijl, tempEdge);
-                                    boolInserted = true;
+                                    edgeSortStack.Insert(i, tempEdge);
+                                    added = true;
                                     break;
                                 }
                             }
-                            if ((boolInserted == false))
+                            if ((added == false))
                             {
                                 edgeSortStack.Add(tempEdge);
                             }
                         }
                     }
                 }//end while
-                if ((percentThere))
+                if ((hasProgress))
                 {
                     if ((frmProg.cancelPressed))
                     {
@@ -565,7 +557,7 @@ namespace BriveLia
                     }
                 }
                 //Now arrange edges to polygon points
-                v = _vList[checked((hes - 1))]; //New start point
+                v = _vList[hes - 1]; //New start point
                 he = v.he;
                 // If the vertex's own half-edge is not a boundary edge, the search turns around
                 // the vertex until it reaches one.
@@ -578,49 +570,48 @@ namespace BriveLia
                 }
                 // first boundary hedge found
                 boundaryHEdgeList.Add(he);
-                nextHedge3 = he.twinHE;
-                firstHedge = false;
+                boundaryHedge = he.twinHE;
+                closed = false;
                 // This collects the ordered boundary half-edges, one polygon vertex (its v2) per
                 // edge, until the walk returns to hes.
-                while (!firstHedge)
+                while (!closed)
                 {
                     do
                     {
-                        nextHedge3 = nextHedge3.twinHE.nextHE.nextHE;
-                    } while (!(nextHedge3.triangle.inDA == 0 && nextHedge3.twinHE.triangle.inDA > 0));
+                        boundaryHedge = boundaryHedge.twinHE.nextHE.nextHE;
+                    } while (!(boundaryHedge.triangle.inDA == 0 && boundaryHedge.twinHE.triangle.inDA > 0));
 
-                    nextIndex = nextHedge3.v2;
+                    nextIndex = boundaryHedge.v2;
                     if ((nextIndex == hes))
                     {
-                        firstHedge = true; break;
+                        closed = true; break;
                     }
-                    boundaryHEdgeList.Add(nextHedge3);
-                    nextHedge3 = nextHedge3.twinHE;
+                    boundaryHEdgeList.Add(boundaryHedge);
+                    boundaryHedge = boundaryHedge.twinHE;
                 }
 
                 //SOrt out edges into polygon
-                BinaryWriter bw111 = new BinaryWriter(File.Open(outFileName, FileMode.Create));
+                BinaryWriter bw = new BinaryWriter(File.Open(outFileName, FileMode.Create));
 
                 // The header count is the number of points plus 2, to cover the four trailing
                 // _dZero doubles written after the coordinates.
-                bw111.Write(checked((boundaryHEdgeList.Count + 2)));
-                var val2 = checked((boundaryHEdgeList.Count - 1));
-                for (ijj = 0; ijj <= val2; ijj++)
+                bw.Write(boundaryHEdgeList.Count + 2);
+                for (int i = 0; i < boundaryHEdgeList.Count; i++)
                 {
                     // Only x and y are written for each point. z is not stored in the hull file.
-                    bw111.Write((_vList[checked((boundaryHEdgeList[ijj].v2 - 1))].x));
-                    bw111.Write((_vList[checked((boundaryHEdgeList[ijj].v2 - 1))].y));
+                    bw.Write(_vList[boundaryHEdgeList[i].v2 - 1].x);
+                    bw.Write(_vList[boundaryHEdgeList[i].v2 - 1].y);
                 }
-                bw111.Write((this._dZero));
-                bw111.Write((this._dZero));
-                bw111.Write((this._dZero));
-                bw111.Write((this._dZero));
+                bw.Write(this._dZero);
+                bw.Write(this._dZero);
+                bw.Write(this._dZero);
+                bw.Write(this._dZero);
                 // A single polygon is produced, so the result is -1 on success.
-                cnt = checked(cnt + 1); //return polyline cnt
-                bw111.Close();
-                if ((percentThere))
+                cnt = cnt + 1; //return polyline cnt
+                bw.Close();
+                if ((hasProgress))
                     frmProg.Hide();
-                retVal = checked(0 - cnt);
+                retVal = 0 - cnt;
             }
             catch (Exception ex)
             {

@@ -7,7 +7,7 @@ namespace BriveLia
     public static class tCommon
     {
         // Progress range and check interval for nodes items.
-        public static void dz(ref int nodes, ref int max, ref int step)
+        public static void progressRange(ref int nodes, ref int max, ref int step)
         {
             max = nodes;
             step = Math.Max(1, nodes / 100);
