@@ -352,7 +352,6 @@ namespace BriveLia
             clsEdge tempEdge;
             bool added;
             clsHEdge nextHedge1, nextHedge2;
-            int index;
             clsHEdge boundaryHedge;
             bool turned;
             string message;
@@ -458,7 +457,6 @@ namespace BriveLia
                 while ((edgeSortStack.Count > 0))
                 { //Starts with biggest hedge edge > tolerance
                     nextHedge = edgeSortStack[0].hEdge;
-                    index = nextHedge.nextHE.v2;
                     nextHedge1 = nextHedge.nextHE; //check vertex status of hedge
 
                     onBoundary = false;
