@@ -7,13 +7,11 @@ Namespace QuavaTec
 ''' </summary>
 Public Class frmAlternative
     ''' <summary>
-    ''' The wizards the panel offers, by caption, each with the function that makes it. A wizard
-    ''' adds one line in Shared Sub New as it comes into the build.
+    ''' The wizards the panel offers, by caption, each with the function that makes it.
     ''' </summary>
     Public Shared ReadOnly Wizards As New Dictionary(Of String, Func(Of Form))
 
     Shared Sub New()
-        ' e.g. Wizards.Add(caption, Function() New GenerateWizard)
         Wizards.Add("Skab linje indenfor polygon", Function() New GenerateWizard)
         Wizards.Add(g_oMsg.getMessage("toGoogleWizard46"), Function() New ExportToGoogleWizard)
         Wizards.Add(StringTable.GetString(221113), Function() New ImportFromGoogleWizard)
