@@ -61,9 +61,9 @@ Partial Public Class Wizard
     ''' Shows a change of the page's flags (the buttons) or of its help text, if it is the current
     ''' page. Flags leave the description alone, so a message put there stays.
     ''' </summary>
-    Friend Sub RefreshPage(ByVal page As WizardPage, ByVal helpText As Boolean)
+    Friend Sub RefreshPage(ByVal page As WizardPage, ByVal helpChanged As Boolean)
         If page IsNot CurrentPage Then Return
-        If helpText Then labDescription.Text = page.HelpText
+        If helpChanged Then labDescription.Text = page.HelpText
         btnBack.Enabled = m_index > 0 AndAlso page.BackEnabled
         btnNext.Enabled = m_index < Pages.Count - 1 AndAlso page.NextEnabled
         btnFinish.Enabled = page.FinishEnabled

@@ -51,9 +51,9 @@ Public Class WizardPage
         End Set
     End Property
 
-    Private Sub Changed(ByVal helpText As Boolean)
+    Private Sub Changed(ByVal helpChanged As Boolean)
         Dim pWizard As Wizard = TryCast(Parent, Wizard)
-        If pWizard IsNot Nothing Then pWizard.RefreshPage(Me, helpText)
+        If pWizard IsNot Nothing Then pWizard.RefreshPage(Me, helpChanged)
     End Sub
 End Class
 End Namespace
