@@ -107,18 +107,16 @@ Public NotInheritable Class ETGWRequest
     Public Overrides Sub OnClick()
 
         Dim left As Integer, top As Integer
-        Dim FLastFilesLog As String = String.Empty
-        Dim FApplicationLog As String = String.Empty
         ' Any exception from building or showing either dialog is reported through the plug-in's
         ' error notice, so a click never passes errors to the host.
         Try
             If LicenseInfo.IsRegistered Then
-                Dim ETGWRequest As New ETGWRequest4
+                Dim fRequest As New ETGWRequest4
                 ' Manual start position with no Left or Top set, so the form opens at its designer
                 ' location.
-                ETGWRequest.StartPosition = FormStartPosition.Manual
-                ETGWRequest.ShowDialog()
-                ETGWRequest.Dispose()
+                fRequest.StartPosition = FormStartPosition.Manual
+                fRequest.ShowDialog()
+                fRequest.Dispose()
             Else
                 Dim fET As New ETGWRequestForm
                 Dim formWidth As Integer = fET.Width
