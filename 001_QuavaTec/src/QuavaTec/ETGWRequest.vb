@@ -111,7 +111,7 @@ Public NotInheritable Class ETGWRequest
         ' error notice, so a click never passes errors to the host.
         Try
             If LicenseInfo.IsRegistered Then
-                Dim fRequest As New ETGWRequest4
+                Dim fRequest As New ETGWRegisteredRequestForm
                 ' Manual start position with no Left or Top set, so the form opens at its designer
                 ' location.
                 fRequest.StartPosition = FormStartPosition.Manual
