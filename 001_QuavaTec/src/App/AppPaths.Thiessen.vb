@@ -24,7 +24,7 @@ Partial Module AppPaths
             Loop
             If pGroups.Count = 0 Then Throw New ArgumentException("the input holds no point")
 
-            ' Choice: the polygons are clipped to the points' extent enlarged by a tenth of its
+            ' The polygons are clipped to the points' extent enlarged by a tenth of its
             ' larger side (by 1 around a single location).
             Dim pSites As New ESRI.ArcGIS.Geometry.MultipointClass
             For Each pKey In pGroups.Keys
@@ -61,7 +61,7 @@ Partial Module AppPaths
                 Dim pCell As ESRI.ArcGIS.Geometry.IGeometry = pCells.Geometry(n)
                 n += 1
                 If maxArea > 0 Then
-                    ' Choice: the cap is a 64-sided polygon of that area around the location.
+                    ' The cap is a 64-sided polygon of that area around the location.
                     Dim pCircle As ESRI.ArcGIS.Geometry.IPointCollection = New ESRI.ArcGIS.Geometry.PolygonClass
                     Dim pRadius As Double = Math.Sqrt(maxArea / Math.PI)
                     For k As Integer = 0 To 63

@@ -7,7 +7,7 @@ Public Module FeatureClassBuilder2
     ''' file sourceFile and returns it; Nothing on failure or when the file holds no rows. Blank lines
     ''' are skipped, the first line is the header, and columns are split on the separator of
     ''' separatorCode as the wizard's BuildFieldMap splits them (87070: 53933, 87081: 54618, else 62870).
-    ''' Choices, as the wizard fixes none of this: column 1 holds the feature id, columns 2 and 3 X and Y,
+    ''' Column 1 holds the feature id, columns 2 and 3 X and Y,
     ''' column 4 Z (Z types) or M (M types); the rows of one id, in file order, are the vertices of one
     ''' feature, and each row is a feature of a point type. Types: 8981 polyline, 8814 polygon, 16102
     ''' point as elsewhere in the plug-in; 85519 multipoint; 85526, 85421, 85459 point, polyline,

@@ -46,9 +46,9 @@ Partial Public Module FieldHelper
     ''' fields the preview gives the output's kind (GetFeatureClassFields for string 53541, else
     ''' PrepareFields), each field of the map renamed and resized (its value: new name, length or
     ''' precision, scale, joined by string 52233, split from the right), and an Integer field 54859
-    ''' holding the source OID (choice). Every feature is copied: texts cut to the new length,
+    ''' holding the source OID. Every feature is copied: texts cut to the new length,
     ''' numbers rounded to the new scale; a number the new precision cannot hold becomes null
-    ''' (choice; a precision of 0 sets no limit). Nothing on failure, also when outPath exists.
+    ''' (a precision of 0 sets no limit). Nothing on failure, also when outPath exists.
     ''' </summary>
     Public Function CopyWithRedefinedFields(ByVal input As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByVal outPath As String, ByVal fieldMap As Dictionary(Of String, String)) As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Try

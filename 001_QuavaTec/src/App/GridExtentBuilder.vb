@@ -9,8 +9,8 @@ Public Module GridExtentBuilder
     ''' <summary>
     ''' A lattice of points over the extent at cellX by cellY, with the fields the point grid tool
     ''' previews: 71238 (geometry), 54859 (Integer), 107318 (Double). Columns and rows are whole
-    ''' cells from the lower-left corner, as clsGridParams counts them. The code names the three grid
-    ''' types only, so their layouts are a choice: 64397 a point at each cell centre; 74549 the same
+    ''' cells from the lower-left corner, as clsGridParams counts them. The layouts
+    ''' of the three grid types: 64397 a point at each cell centre; 74549 the same
     ''' with every second row shifted by half a cell in X; 64626 with every second column shifted by
     ''' half a cell in Y. Points more than half a cell outside the extent are dropped. 54859 numbers
     ''' the points from 1, row by row from the lower left; 107318 is the area each point stands for,
@@ -33,8 +33,7 @@ Public Module GridExtentBuilder
     ''' <summary>
     ''' A grid of snap-sized square cells over the extent enlarged by buffer on every side, its
     ''' corners moved outwards to multiples of snap from the origin (0, 0): one square polygon per
-    ''' cell for "POLYGON", one point at each cell centre for "POINT" (a choice; one feature for the
-    ''' whole snapped extent would fit the tool's labels too). Fields as the vector grid tool
+    ''' cell for "POLYGON", one point at each cell centre for "POINT". Fields as the vector grid tool
     ''' previews them: Value (SmallInteger) the row and Label (SmallInteger) the column, both from 1
     ''' at the lower left; area (Double) snap². Nothing without an extent, for a zero snap, when the
     ''' buffer turns the extent inside out, for more rows or columns than a SmallInteger holds, or on

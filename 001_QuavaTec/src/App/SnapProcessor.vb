@@ -6,8 +6,7 @@ Public Module SnapProcessor
     ''' Copies the input lines into a new class at outPath, with the fields the tool previews (Integer
     ''' field 54859 holding the source OID), moving the end points of each path onto the nearest
     ''' snap-to feature within the tolerance (ties: lower OID; a self-snap skips the line itself). The
-    ''' caller fixes only the options' names and wiring; their meanings here are choices:
-    ''' snapType 71596 snaps to vertices only, any other to the nearest point anywhere (on a polygon's
+    ''' options: snapType 71596 snaps to vertices only, any other to the nearest point anywhere (on a polygon's
     ''' boundary); snapUnjoinedOnly moves only ends where no other input line has a vertex;
     ''' moveConnected moves the other input lines' vertices at a moved end's place with it, so they
     ''' stay joined; oneSide moves at most one end per line, the one nearest its target;

@@ -24,8 +24,8 @@ Partial Public Module TableBuilder
     ''' partField (no field: one group); each part is ordered by orderField (numbers by value, text
     ''' ordinal, nulls first, ties by OID). A path needs 2 distinct points, a ring 3; a feature with
     ''' no such part is left out. Z and M come from the field of that name, or from the point itself
-    ''' for token 71206. Choices: features in the order of their first point, attributes of their
-    ''' first point, PointCount the number of points in the polygon's rings. Nothing on failure.
+    ''' for token 71206. Features are in the order of their first point, with the attributes of their
+    ''' first point; PointCount is the number of points in the polygon's rings. Nothing on failure.
     ''' </summary>
     Private Function BuildFromPoints(ByVal points As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByVal outPath As String, ByVal orderField As String, ByVal partField As String, ByVal geometryToken As String, ByVal zSource As String, ByVal mSource As String, ByVal featureField As String) As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Try
