@@ -5,7 +5,7 @@ Partial Module AppPaths
     ''' Makes and shows a progress dialog with its step progressor (range 0 to max) and cancel
     ''' tracker, handing all three back. False when they could not be set up.
     ''' </summary>
-    Public Function fv(ByRef dlg As ESRI.ArcGIS.Framework.IProgressDialog2, ByRef stepProg As ESRI.ArcGIS.esriSystem.IStepProgressor, ByRef track As ESRI.ArcGIS.esriSystem.ITrackCancel, ByVal max As Integer, ByVal stepSize As Integer, ByVal title As String, ByVal label As String, ByVal cancelEnabled As Boolean) As Boolean
+    Public Function ShowProgressDialog(ByRef dlg As ESRI.ArcGIS.Framework.IProgressDialog2, ByRef stepProg As ESRI.ArcGIS.esriSystem.IStepProgressor, ByRef track As ESRI.ArcGIS.esriSystem.ITrackCancel, ByVal max As Integer, ByVal stepSize As Integer, ByVal title As String, ByVal label As String, ByVal cancelEnabled As Boolean) As Boolean
         Try
             track = New ESRI.ArcGIS.Display.CancelTracker
             dlg = New ESRI.ArcGIS.Framework.ProgressDialogFactory().Create(track, 0)
@@ -24,8 +24,8 @@ Partial Module AppPaths
         End Try
     End Function
 
-    ''' <summary>Hides the progress dialog of fv and lets go of the three objects (any may be Nothing).</summary>
-    Public Function fw(ByRef dlg As ESRI.ArcGIS.Framework.IProgressDialog2, ByRef stepProg As ESRI.ArcGIS.esriSystem.IStepProgressor, ByRef track As ESRI.ArcGIS.esriSystem.ITrackCancel) As Boolean
+    ''' <summary>Hides the progress dialog of ShowProgressDialog and lets go of the three objects (any may be Nothing).</summary>
+    Public Function HideProgressDialog(ByRef dlg As ESRI.ArcGIS.Framework.IProgressDialog2, ByRef stepProg As ESRI.ArcGIS.esriSystem.IStepProgressor, ByRef track As ESRI.ArcGIS.esriSystem.ITrackCancel) As Boolean
         If dlg IsNot Nothing Then dlg.HideDialog()
         dlg = Nothing
         stepProg = Nothing

@@ -2,7 +2,7 @@ Namespace App
 
 Public Module GeometryChecks
     ''' <summary>Whether the point's Z can be used: it holds a Z value (not NaN).</summary>
-    Public Function apv(ByVal pt As ESRI.ArcGIS.Geometry.IPoint, ByVal flag As Boolean) As Boolean
+    Public Function HasZValue(ByVal pt As ESRI.ArcGIS.Geometry.IPoint, ByVal flag As Boolean) As Boolean
         Return Not Double.IsNaN(pt.Z)
     End Function
 End Module

@@ -46,7 +46,7 @@ Module PointBinaryExport
                         ' bZzero takes effect only together with bZZ. The caller sets both for the
                         ' ZZ keyword.
                         zVal = 0
-                    ElseIf GeometryChecks.apv(pPoint, True) Then
+                    ElseIf GeometryChecks.HasZValue(pPoint, True) Then
                         zVal = CSng(pPoint.Z)
                     Else
                         zVal = 0
@@ -170,7 +170,7 @@ Module PointBinaryExport
                 End If
             End If
             numFeatures = pInFeatureClass.FeatureCount(Nothing)
-            iSize = ErrorReporter.fc(numFeatures)
+            iSize = ErrorReporter.ProgressStepSize(numFeatures)
             bBBOK = True
             ' The point limit aP is enforced only when this check returns False.
             bBBOK = LicenseChecker.IsLicensed()
@@ -179,7 +179,7 @@ Module PointBinaryExport
             ' ok starts out as the progressor setup result, and only the cancel checks change it
             ' later. If the setup reports failure, the function returns -1 just as it does for a
             ' cancel.
-            ok = AppPaths.fv(pProgressDlg, pStepProgressor, pTrackCancel, numFeatures, iSize, sTit, sTasklabel, True)
+            ok = AppPaths.ShowProgressDialog(pProgressDlg, pStepProgressor, pTrackCancel, numFeatures, iSize, sTit, sTasklabel, True)
             'open output binary file for writing
             binWriter = New System.IO.BinaryWriter(System.IO.File.Open(outFName, System.IO.FileMode.Create))
             'write the extent to the output file
@@ -373,7 +373,7 @@ Module PointBinaryExport
                             pPoint = pPointColl.Point(currentParts)
                             If bZZ Then
                                 ' When this check fails, zero is written instead of the point's Z.
-                                If Not bZzero AndAlso GeometryChecks.apv(pPoint, True) Then
+                                If Not bZzero AndAlso GeometryChecks.HasZValue(pPoint, True) Then
                                     zVal = CSng(pPoint.Z)
                                 Else
                                     zVal = 0
@@ -423,7 +423,7 @@ Module PointBinaryExport
                         If bZzero Then
                             zVal = 0
                         ElseIf bZZ Then
-                            If GeometryChecks.apv(pPoint, True) Then
+                            If GeometryChecks.HasZValue(pPoint, True) Then
                                 zVal = CSng(pPoint.Z)
                             Else
                                 zVal = 0
@@ -479,7 +479,7 @@ Module PointBinaryExport
             oCursor = pFeatureCursor
             ErrorReporter.ReleaseComObject(oCursor)
             'clean up the progressor
-            ok = AppPaths.fw(pProgressDlg, pStepProgressor, pTrackCancel)
+            ok = AppPaths.HideProgressDialog(pProgressDlg, pStepProgressor, pTrackCancel)
         End Try
     End Function
 
