@@ -59,10 +59,7 @@ Module PointBinaryExport
                 binWriter.Write(zVal)
             Next
         Catch ex As Exception
-            Dim sMsg As String = Err.Description & ErrorReporter.GetErrorLocation()
-            Dim caption As String = StringTable.GetString(116378)
-            Dim bLogOnly As Boolean = False
-            Dim ok As Boolean = MessageHelper.LogAction(sMsg, caption, bLogOnly)
+            MessageHelper.LogAction(Err.Description & ErrorReporter.GetErrorLocation(), StringTable.GetString(116378), False)
             Throw
         End Try
     End Sub
@@ -122,9 +119,6 @@ Module PointBinaryExport
         Dim xMax As Double
         Dim yMax As Double
         Dim zMax As Single
-        Dim sMsg As String
-        Dim caption As String
-        Dim bLogOnly As Boolean
         Dim oCursor As Object
         Try
             'get input feature class extents
@@ -161,10 +155,7 @@ Module PointBinaryExport
                 ' This check runs before the progressor and the output file are set up, so no file
                 ' is created. The Finally block still runs on Exit Function.
                 If elfIndex < 0 Then
-                    sMsg = StringTable.GetString(116450)
-                    caption = StringTable.GetString(116511)
-                    bLogOnly = False
-                    Dim ok1 As Boolean = MessageHelper.LogAction(sMsg, caption, bLogOnly)
+                    MessageHelper.LogAction(StringTable.GetString(116450), StringTable.GetString(116511), False)
                     ETM_WritePointCoords = 0
                     Exit Function
                 End If
@@ -448,10 +439,7 @@ Module PointBinaryExport
             ' the partial file stays on disk.
             binWriter.Close()
             If Not ok Then
-                sMsg = StringTable.GetString(55787)
-                caption = StringTable.GetString(116511)
-                bLogOnly = False
-                MessageHelper.LogAction(sMsg, caption, bLogOnly)
+                MessageHelper.LogAction(StringTable.GetString(55787), StringTable.GetString(116511), False)
                 ' -1 tells a cancel apart from an error or an exceeded limit, which both return
                 ' -99.
                 ETM_WritePointCoords = -1
@@ -460,10 +448,7 @@ Module PointBinaryExport
                 ETM_WritePointCoords = totalPoints
             End If
         Catch ex As Exception
-            sMsg = Err.Description & ErrorReporter.GetErrorLocation()
-            caption = StringTable.GetString(116511)
-            bLogOnly = False
-            Dim ok2 As Boolean = MessageHelper.LogAction(sMsg, caption, bLogOnly)
+            MessageHelper.LogAction(Err.Description & ErrorReporter.GetErrorLocation(), StringTable.GetString(116511), False)
             ETM_WritePointCoords = -99
             ' The file is closed here too, keeping what was written. A flush that fails again (a
             ' full disk) still releases the file and was reported above.
