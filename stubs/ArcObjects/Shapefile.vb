@@ -129,7 +129,7 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Next
                 While reader.Read()
                     Dim row As New ShapeRow With {.OID = Rows.Count, .Shape = If(reader.Geometry Is Nothing OrElse reader.Geometry.IsEmpty, Nothing, GeometryBridge.FromNts(reader.Geometry, ShapeType))}
-                    If row.Shape IsNot Nothing Then CType(row.Shape, IGeometry).SpatialReference = m_geometryDef.SpatialReference
+                    If row.Shape IsNot Nothing Then row.Shape.SpatialReference = m_geometryDef.SpatialReference
                     row.Values.AddRange({Nothing, Nothing})
                     For Each f As DbfField In reader.Fields
                         row.Values.Add(If(f.Value Is Nothing, DBNull.Value, ToFieldType(f.Value, Schema.Field(row.Values.Count).Type)))
