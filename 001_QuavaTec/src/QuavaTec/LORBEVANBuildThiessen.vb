@@ -25,7 +25,7 @@ Namespace QuavaTec
 
         Private ReadOnly Property FullName() As IName Implements IGPFunction.FullName
             Get
-                Return CType(NameFactory.CreateFunctionName(19), IName)
+                Return NameFactory.CreateFunctionName(19)
             End Get
         End Property
 

@@ -40,7 +40,7 @@ Public Class LORBEVANCalculate
 
     Private ReadOnly Property IGPFunction_FullName As IName Implements IGPFunction.FullName
         Get
-            Return CType(NameFactory.CreateFunctionName(2), IName)
+            Return NameFactory.CreateFunctionName(2)
         End Get
     End Property
 
@@ -179,7 +179,7 @@ Public Class LORBEVANCalculate
             Dim intemp As String = String.Empty
             Dim fltfc As IGPValue = Nothing
             If pargs Is Nothing Then pargs = ParameterInfo
-            msgs = CType(m_cGP, IGPUtilities3).InternalValidate(pargs, paramvalues, updateValues, True, envMgr)
+            msgs = m_cGP.InternalValidate(pargs, paramvalues, updateValues, True, envMgr)
 
 
             ' Index 0 must be handled before index 1, because intemp and fltfc are set at index 0
@@ -189,7 +189,7 @@ Public Class LORBEVANCalculate
                 cin = paramvalues.Element(inn)
 
                 'obtain tool parameter    
-                input_fc_input = CType(m_cGP, IGPUtilities3).UnpackGPValue(cin)
+                input_fc_input = m_cGP.UnpackGPValue(cin)
 
 
                 ' This is the message InternalValidate produced for this parameter. The
@@ -205,12 +205,12 @@ Public Class LORBEVANCalculate
                         ' Otherwise the value is read as a data element. If it is not an
                         ' IDEFeatureClass, the cast throws and the Catch turns that into an error
                         ' message.
-                        If CType(m_cGP, IGPUtilities3).Exists(input_fc_input) Then
+                        If m_cGP.Exists(input_fc_input) Then
                             sela = input_fc_input.GetAsText()
                             If sela.Contains(StringTable.GetString(51533)) Then
                                 sela = TextNormalizer.FromLayerObjectToStringPath(sela)
                             End If
-                            CType(m_cGP, IGPUtilities3).DecodeFeatureLayer(input_fc_input, condworkspace, Nothing)
+                            m_cGP.DecodeFeatureLayer(input_fc_input, condworkspace, Nothing)
                             ' Any shape type other than these three leaves intemp unchanged.
                             If condworkspace.ShapeType = esriGeometryType.esriGeometryPolyline Then
                                 intemp = StringTable.GetString(8981)
@@ -266,7 +266,7 @@ Public Class LORBEVANCalculate
                             ' the copy and not to the value held by the input parameter.
                             Dim fltfc_clone As IClone = fltfc
                             Dim fltfcval As IGPValue = fltfc_clone.Clone
-                            Dim lyr As IDETable = CType(m_cGP, IGPUtilities3).DecodeDETable(fltfcval)
+                            Dim lyr As IDETable = m_cGP.DecodeDETable(fltfcval)
                             ficfds = lyr.Fields
                             If Not lyr Is Nothing Then
                                 Select Case sela
@@ -403,7 +403,7 @@ Public Class LORBEVANCalculate
                                 ' Index 2 is taken to be the derived output parameter.
                                 sic = paramvalues.Element(2)
 
-                                CType(m_cGP, IGPUtilities3).PackGPValue(fltfcval, sic)
+                                m_cGP.PackGPValue(fltfcval, sic)
 
                             End If
                         End If
@@ -442,13 +442,13 @@ Public Class LORBEVANCalculate
             ' A parameter may hold an IGPVariable. It is unpacked to its underlying value, and any
             ' other value is used as it is.
             If TypeOf input_fc_input Is IGPVariable Then
-                input_fc_input = CType(m_cGP, IGPUtilities3).UnpackGPValue(input_fc_input)
+                input_fc_input = m_cGP.UnpackGPValue(input_fc_input)
             End If
 
 
             ' CondWorkspace receives the feature class behind the layer, and FeatureValidator.gk
             ' checks it later.
-            CType(m_cGP, IGPUtilities3).DecodeFeatureLayer(input_fc_input, CondWorkspace, Nothing)
+            m_cGP.DecodeFeatureLayer(input_fc_input, CondWorkspace, Nothing)
 
             'obtain the output
             Cv1 = paramvalues.Element(1)
@@ -456,7 +456,7 @@ Public Class LORBEVANCalculate
             ' with the feature class.
             input_fc_input = Cv1.Value
             If TypeOf input_fc_input Is IGPVariable Then
-                input_fc_input = CType(m_cGP, IGPUtilities3).UnpackGPValue(input_fc_input)
+                input_fc_input = m_cGP.UnpackGPValue(input_fc_input)
             End If
 
             confc1 = input_fc_input.GetAsText()

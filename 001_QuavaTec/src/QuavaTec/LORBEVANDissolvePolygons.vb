@@ -46,7 +46,7 @@ Namespace QuavaTec
 
         ReadOnly Property FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
             Get
-                Return CType(NameFactory.CreateFunctionName(136), ESRI.ArcGIS.esriSystem.IName)
+                Return NameFactory.CreateFunctionName(136)
             End Get
         End Property
 
@@ -215,12 +215,12 @@ Namespace QuavaTec
                     compositeDomain = New GPCompositeDomain
 
                     ' Add the field domains and statistics type domain to the composite domain.
-                    compositeDomain.AddDomain(CType(sumFieldDomain, IGPDomain))
+                    compositeDomain.AddDomain(sumFieldDomain)
                     ' The statistic codes are the same resource strings that Validate and Execute
                     ' compare against, so renaming a resource changes both the offered choices and
                     ' the accepted values.
-                    compositeDomain.AddDomain(CType(codeValueDomain, IGPDomain))
-                    compositeDomain.AddDomain(CType(countFieldDomain, IGPDomain))
+                    compositeDomain.AddDomain(codeValueDomain)
+                    compositeDomain.AddDomain(countFieldDomain)
 
                     pVT = New GPValueTableType
                     pFieldType = New FieldType
@@ -373,7 +373,7 @@ Namespace QuavaTec
                                     Dim Field4 As IFieldEdit = New Field
                                     Field4.Name = "SymbolNum"
                                     Field4.Type = esriFieldType.esriFieldTypeInteger
-                                    outFields1.AddField(CType(Field4, IField))
+                                    outFields1.AddField(Field4)
                                 End If
 
                                 ' The output value is cloned rather than edited in place. The
@@ -383,7 +383,7 @@ Namespace QuavaTec
                                 inGPValue = CType(clone2.Clone, IGPValue)
                                 Dim inputFCX As IDEFeatureClass = CType(inGPValue, IDEFeatureClass)
                                 inputFCX.ShapeType = inputEFC.ShapeType
-                                inputFC = CType(inputFCX, IDETable)
+                                inputFC = inputFCX
                                 inputFC.Fields = outFields1
                                 inGPValue = inputFC
 
@@ -480,7 +480,7 @@ Namespace QuavaTec
                                                     ' value, so this split depends on the order of that
                                                     ' enum. Types at or below 3 get Max when no
                                                     ' statistic is chosen, and all other types get Sum.
-                                                    If infield1.Type <= 3 Then
+                                                    If infield1.Type <= esriFieldType.esriFieldTypeDouble Then
                                                         fieldDist.Value = My.Resources.MaxField
                                                     Else
                                                         fieldDist.Value = My.Resources.SumField
@@ -498,7 +498,7 @@ Namespace QuavaTec
                                                     ' For example, a type-2 field set to Sum is reset to
                                                     ' Max, and a type-5 field set to Mean is reset to
                                                     ' Sum.
-                                                    If infield1.Type <= 3 Then
+                                                    If infield1.Type <= esriFieldType.esriFieldTypeDouble Then
                                                         If newString <> My.Resources.MaxField And newString <> My.Resources.MeanField And newString <> My.Resources.CountField Then
                                                             fieldDist.Value = My.Resources.MaxField
                                                             recordset.SetValue(j, 1, fieldDist)

@@ -485,7 +485,7 @@ Public Class LORBEVANExportToGoogleEarth
                         directoryInfo = directoryInfo.Parent
                         If directoryInfo.Exists Then
                             ' This tests only the ReadOnly bit of the folder attributes.
-                            If (CInt(directoryInfo.Attributes) And FileAttributes.ReadOnly) > 0 Then
+                            If (directoryInfo.Attributes And FileAttributes.ReadOnly) > 0 Then
                                 _gpMessages.ReplaceError(index, 2, _gpParameter.DisplayName & StringTable.GetString(144600) & directoryInfo.Name & StringTable.GetString(155589))
                                 ' Exit For stops checking the remaining parameters. Their enabled
                                 ' states are not updated in this pass until the folder problem is
@@ -847,7 +847,7 @@ Public Class LORBEVANExportToGoogleEarth
             stylePopupArray.spatialReference = pSpatRef
             Dim _environment As ISpatialReferenceEnvironment = New SpatialReferenceEnvironment
             Dim _GeoSRWGS84 As IGeographicCoordinateSystem = _environment.CreateGeographicCoordinateSystem(4326)
-            Dim _GeoCoordSysWGS84 As ISpatialReference2 = CType(_GeoSRWGS84, ISpatialReference2)
+            Dim _GeoCoordSysWGS84 As ISpatialReference2 = _GeoSRWGS84
             ' Origin (-180, -90) makes every longitude and latitude non-negative on the grid.
             ' 1,000,000 units per degree gives a resolution of 0.000001 degree, roughly 0.11 m at
             ' the equator.
@@ -897,7 +897,7 @@ Public Class LORBEVANExportToGoogleEarth
                     ' In esriFieldType the numeric types are 0 to 3 (SmallInteger, Integer,
                     ' Single, Double). Only those also go into numFields. String and the remaining
                     ' types stay only in layerFields.
-                    If currentField.Type < 4 Then
+                    If currentField.Type <= esriFieldType.esriFieldTypeDouble Then
                         stylePopupArray.numFields.Add(currentField.Name)
                     End If
                 End If
@@ -1016,7 +1016,7 @@ Public Class LORBEVANExportToGoogleEarth
 
             Dim pEnvironment As ISpatialReferenceEnvironment = New SpatialReferenceEnvironment
             Dim pGeoSRWGS84 As IGeographicCoordinateSystem = pEnvironment.CreateGeographicCoordinateSystem(4326)
-            Dim pGeoCoordSysWGS84 As ISpatialReference2 = CType(pGeoSRWGS84, ISpatialReference2)
+            Dim pGeoCoordSysWGS84 As ISpatialReference2 = pGeoSRWGS84
             pGeoCoordSysWGS84.SetFalseOriginAndUnits(-180.0, -90.0, 1000000.0)
 
             'Set up progress bar

@@ -45,7 +45,7 @@ Public Class LORBEVANPointGridExtents
     Private ReadOnly Property FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
             Dim functionId As Int32 = 63
-            Return CType(NameFactory.CreateFunctionName(functionId), ESRI.ArcGIS.esriSystem.IName)
+            Return NameFactory.CreateFunctionName(functionId)
         End Get
     End Property
 

@@ -35,7 +35,7 @@ Public Class LORBEVANPointToPolyline
 
     Private ReadOnly Property IGPFunction_FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Return CType(NameFactory.CreateFunctionName(3), IName)
+            Return NameFactory.CreateFunctionName(3)
         End Get
     End Property
 
@@ -109,7 +109,7 @@ Public Class LORBEVANPointToPolyline
                 Param.Enabled = True
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
 
-                Params.Add(CType(Param, IGPParameter))
+                Params.Add(Param)
 
                 Param = New ESRI.ArcGIS.Geoprocessing.GPParameter
                 ' The output schema is left empty here. Validate fills it from the input fields.
@@ -121,7 +121,7 @@ Public Class LORBEVANPointToPolyline
                 Param.Name = StringTable.GetString(138982)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
 
-                Params.Add(CType(Param, IGPParameter))
+                Params.Add(Param)
 
                 Param = New ESRI.ArcGIS.Geoprocessing.GPParameter
                 Param.DataType = New ESRI.ArcGIS.Geodatabase.FieldType
@@ -143,7 +143,7 @@ Public Class LORBEVANPointToPolyline
                 Param.Name = StringTable.GetString(146861)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
                 Param.ControlCLSID = uid_field
-                Params.Add(CType(Param, IGPParameter))
+                Params.Add(Param)
 
                 Param = New ESRI.ArcGIS.Geoprocessing.GPParameter
                 Param.DataType = New ESRI.ArcGIS.Geodatabase.FieldType
@@ -164,7 +164,7 @@ Public Class LORBEVANPointToPolyline
                 Param.Name = StringTable.GetString(146116)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeOptional
                 Param.ControlCLSID = uid_field
-                Params.Add(CType(Param, IGPParameter))
+                Params.Add(Param)
 
                 Param = New ESRI.ArcGIS.Geoprocessing.GPParameter
                 Param.DataType = New ESRI.ArcGIS.Geodatabase.FieldType
@@ -183,7 +183,7 @@ Public Class LORBEVANPointToPolyline
                 Param.Name = StringTable.GetString(146275)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeOptional
                 Param.ControlCLSID = uid_field
-                Params.Add(CType(Param, IGPParameter))
+                Params.Add(Param)
 
                 Param = New ESRI.ArcGIS.Geoprocessing.GPParameter
                 Param.DataType = New ESRI.ArcGIS.Geodatabase.FieldType
@@ -202,7 +202,7 @@ Public Class LORBEVANPointToPolyline
                 Param.Name = StringTable.GetString(146325)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeOptional
                 Param.ControlCLSID = uid_field
-                Params.Add(CType(Param, IGPParameter))
+                Params.Add(Param)
 
                 Param = New ESRI.ArcGIS.Geoprocessing.GPParameter
                 Param.DataType = New ESRI.ArcGIS.Geodatabase.FieldType
@@ -222,7 +222,7 @@ Public Class LORBEVANPointToPolyline
                 Param.Name = StringTable.GetString(146369)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeOptional
                 Param.ControlCLSID = uid_field
-                Params.Add(CType(Param, IGPParameter))
+                Params.Add(Param)
                 Return Params
             Catch
                 Return Nothing
@@ -343,7 +343,7 @@ Public Class LORBEVANPointToPolyline
                                 pNewField = New Field
                                 pNewField.Name_2 = "OBJECTID"
                                 pNewField.Type_2 = esriFieldType.esriFieldTypeOID
-                                newFields.AddField(CType(pNewField, IField))
+                                newFields.AddField(pNewField)
                             End If
                             ' The output value is cloned, changed and packed back, rather than
                             ' edited in place.

@@ -37,7 +37,7 @@ Public Class LORBEVANPointsToPolygons
       Implements IGPFunction.FullName
         Get
             ' Must stay in step with Name below.
-            Return CType(NameFactory.CreateFunctionName(17), IName)
+            Return NameFactory.CreateFunctionName(17)
         End Get
     End Property
 
@@ -267,7 +267,7 @@ Public Class LORBEVANPointsToPolygons
             ErrorReporter.ClearErrors()
 
             ' First get the messages from the original validate.
-            If v_paramvalues Is Nothing Then v_paramvalues = CType(IGPFunction_ParameterInfo, IArray)
+            If v_paramvalues Is Nothing Then v_paramvalues = IGPFunction_ParameterInfo
 
             ' Returns one message per parameter, in parameter order, so GetMessage(ikj) in the
             ' loop refers to the same parameter.
@@ -293,7 +293,7 @@ Public Class LORBEVANPointsToPolygons
                 Dim pMSG As IGPMessage = pMessages.GetMessage(ikj)
 
                 ' Empty parameters are skipped, so an unset output adds no errors here.
-                If CType(v_Value.IsEmpty(), Boolean) = False Then
+                If v_Value.IsEmpty() = False Then
                     If (ikj) = 0 Then   'Input Feature Class
                         If (v_gpUtilities.Exists(v_Value)) Then
                             Dim outFeaturename As String = v_Value.GetAsText
@@ -318,7 +318,7 @@ Public Class LORBEVANPointsToPolygons
                             Dim pPGPParameter As IGPParameter = paramvalues.Element(0)
                             pPGPValue = v_gpUtilities.UnpackGPValue(pPGPParameter)
                             ' The output schema starts from the input table's fields.
-                            pTable = CType(v_gpUtilities.DecodeDETable(pPGPValue), IDETable)
+                            pTable = v_gpUtilities.DecodeDETable(pPGPValue)
 
                             ' If the input cannot be decoded as a table, the loop stops and the
                             ' messages gathered so far are returned.
@@ -392,7 +392,7 @@ Public Class LORBEVANPointsToPolygons
                                 pNewFeatureClass.HasM = False
                             End If
 
-                            pTable = CType(pNewFeatureClass, IDETable)
+                            pTable = pNewFeatureClass
                             pTable.Fields = pNewFieldsEdit
                             pOutputFeatureClass = CType(pTable, IGPValue)
                             v_gpUtilities.PackGPValue(pOutputFeatureClass, pGpParam2)
@@ -451,11 +451,11 @@ Public Class LORBEVANPointsToPolygons
             ' The output is deleted here, before the checks further down. If a later check returns
             ' early, the old output is already gone.
             If v_gpUtilities.Exists(v_Value) Then
-                If CType(pEnvmgr.OverwriteOutput, Boolean) = True Then
+                If pEnvmgr.OverwriteOutput = True Then
                     message.AddWarning(strOutFeatureClass & StringTable.GetString(138355))
                     ' Deletion only happens when the environment's OverwriteOutput is set, and a
                     ' warning is logged first.
-                    v_gpUtilities.Delete(CType(v_Value, IGPValue))
+                    v_gpUtilities.Delete(v_Value)
                 Else
                     message.AddError(2, strOutFeatureClass & StringTable.GetString(138418))
                     Return
