@@ -251,14 +251,14 @@ Public Class LORBEVANPointToPolyline
 
 
             ' Access parameters
-            Dim gpParam_I_AddSortField As IGPParameter = CType(paramvalues.Element(3), IGPParameter)
+            Dim gpParam_I_ShapeField As IGPParameter = CType(paramvalues.Element(3), IGPParameter)
             ' Elements 3 and 4 are read by position. Their field names later decide HasZ (element
             ' 3) and HasM (element 4) of the output, as Execute passes them as Z and M sources.
-            Dim gpValue_I_AddSortField As IGPValue = gpUtils.UnpackGPValue(gpParam_I_AddSortField)
-            Dim param_I_AddSortField As String = gpValue_I_AddSortField.GetAsText()
-            Dim gpParam_I_AddLineIDField As IGPParameter = CType(paramvalues.Element(4), IGPParameter)
-            Dim gpValue_I_AddLineIDField As IGPValue = gpUtils.UnpackGPValue(gpParam_I_AddLineIDField)
-            Dim param_I_AddLineIDField As String = gpValue_I_AddLineIDField.GetAsText()
+            Dim gpValue_I_ShapeField As IGPValue = gpUtils.UnpackGPValue(gpParam_I_ShapeField)
+            Dim param_I_ShapeField As String = gpValue_I_ShapeField.GetAsText()
+            Dim gpParam_I_ShapeMField As IGPParameter = CType(paramvalues.Element(4), IGPParameter)
+            Dim gpValue_I_ShapeMField As IGPValue = gpUtils.UnpackGPValue(gpParam_I_ShapeMField)
+            Dim param_I_ShapeMField As String = gpValue_I_ShapeMField.GetAsText()
 
             ' Assumes paramvalues has at least as many elements as parameterInfoArray.
             For i As Integer = 0 To parameterInfoArray.Count - 1
@@ -305,8 +305,8 @@ Public Class LORBEVANPointToPolyline
                             Dim newFields As IFieldsEdit = clone.Clone
                             ' FindField returns -1 when the name is absent, including when the
                             ' parameter is empty.
-                            Dim fldIndex As Integer = newFields.FindField(param_I_AddSortField)
-                            Dim fldIndex2 As Integer = newFields.FindField(param_I_AddLineIDField)
+                            Dim fldIndex As Integer = newFields.FindField(param_I_ShapeField)
+                            Dim fldMIndex As Integer = newFields.FindField(param_I_ShapeMField)
 
                             Dim gpFields As IFields = Nothing
                             ' Picks the field rules by workspace kind. Any other kind is reported
@@ -358,7 +358,7 @@ Public Class LORBEVANPointToPolyline
                                 t.HasZ = False
                             End If
                             ' M is enabled only when the element 4 field exists in the input.
-                            If Not fldIndex2 = -1 Then
+                            If Not fldMIndex = -1 Then
                                 t.HasM = True
                             Else
                                 t.HasM = False
