@@ -262,14 +262,14 @@ Namespace QuavaTec
         End Property
 
         Function Validate(ByVal paramvalues As ESRI.ArcGIS.esriSystem.IArray, ByVal updateValues As Boolean, ByVal envMgr As ESRI.ArcGIS.Geoprocessing.IGPEnvironmentManager) As ESRI.ArcGIS.Geodatabase.IGPMessages Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Validate
-            Dim [error] As String = String.Empty
+            Dim outputKind As String = String.Empty
             Dim InFeatureClass As IGPValue
             Dim message As IGPMessages = New GPMessages
             Dim inParam As IGPParameter, inParam1 As IGPParameter, paramvar As IGPParameter, inFeatureParam As IGPParameter
             Dim inputFC As IDETable
             Dim inGPValue As IGPValue
             Dim dirErrmsg As String
-            Dim fieldErrorDesc As String
+            Dim outputName As String
 
             Try
                 ErrorReporter.ClearErrors()
@@ -306,7 +306,7 @@ Namespace QuavaTec
                             If fileName.Contains(My.Resources.vbSemiColon) Then
                                 fileName = TextNormalizer.FromLayerObjectToStringPath(fileName)
                             End If
-                            [error] = FieldHelper.ValidateOutputFilePaths(fileName)
+                            outputKind = FieldHelper.ValidateOutputFilePaths(fileName)
                             ' The output's parent directory must exist and must not carry the
                             ' ReadOnly attribute. Either failure sets an error and leaves the
                             ' loop, so the dissolve-field and statistics rows are not checked in
@@ -325,7 +325,7 @@ Namespace QuavaTec
                             ' A non-empty extension result means the output schema is rebuilt. The
                             ' new schema is the input fields plus the fields for that extension
                             ' plus SymbolNum, and it is packed into the output parameter value.
-                            If [error] <> String.Empty Then
+                            If outputKind <> String.Empty Then
                                 inFeatureParam = paramvalues.Element(0)
                                 InFeatureClass = gp.UnpackGPValue(inFeatureParam)
                                 inputFC = gp.DecodeDETable(InFeatureClass)
@@ -341,9 +341,9 @@ Namespace QuavaTec
                                 ' Each recognised extension adds its own field set. Any other
                                 ' extension is reported as a wrong output type, and validation
                                 ' stops.
-                                If [error] = StringTable.GetString(53541) Then
+                                If outputKind = StringTable.GetString(53541) Then
                                     outFields2 = FieldHelper.GetFeatureClassFields(outFields1, Nothing)
-                                ElseIf [error] = StringTable.GetString(53651) Or [error] = StringTable.GetString(53743) Then
+                                ElseIf outputKind = StringTable.GetString(53651) Or outputKind = StringTable.GetString(53743) Then
                                     Dim nextbool As Boolean = True
 
                                     ' The helper sets nextbool by reference. An error is raised
@@ -397,9 +397,9 @@ Namespace QuavaTec
                             inParam1 = paramvalues.Element(1)
                             InFeatureClass = gp.UnpackGPValue(paramvar)
                             inGPValue = gp.UnpackGPValue(inParam1)
-                            fieldErrorDesc = inGPValue.GetAsText
-                            If fieldErrorDesc.Contains(My.Resources.vbSemiColon) Then fieldErrorDesc = TextNormalizer.FromLayerObjectToStringPath(fieldErrorDesc)
-                            dirErrmsg = FieldHelper.ValidateOutputFilePaths(fieldErrorDesc)
+                            outputName = inGPValue.GetAsText
+                            If outputName.Contains(My.Resources.vbSemiColon) Then outputName = TextNormalizer.FromLayerObjectToStringPath(outputName)
+                            dirErrmsg = FieldHelper.ValidateOutputFilePaths(outputName)
 
                             inputFC = gp.DecodeDETable(InFeatureClass)
                             If inputFC Is Nothing Then Exit For
@@ -441,9 +441,9 @@ Namespace QuavaTec
                             inParam1 = paramvalues.Element(1)
                             InFeatureClass = gp.UnpackGPValue(paramvar)
                             inGPValue = gp.UnpackGPValue(inParam1)
-                            fieldErrorDesc = inGPValue.GetAsText
-                            If fieldErrorDesc.Contains(My.Resources.vbSemiColon) Then fieldErrorDesc = TextNormalizer.FromLayerObjectToStringPath(fieldErrorDesc)
-                            dirErrmsg = FieldHelper.ValidateOutputFilePaths(fieldErrorDesc)
+                            outputName = inGPValue.GetAsText
+                            If outputName.Contains(My.Resources.vbSemiColon) Then outputName = TextNormalizer.FromLayerObjectToStringPath(outputName)
+                            dirErrmsg = FieldHelper.ValidateOutputFilePaths(outputName)
 
                             inputFC = gp.DecodeDETable(InFeatureClass)
 
