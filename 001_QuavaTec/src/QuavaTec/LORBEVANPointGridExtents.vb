@@ -351,7 +351,7 @@ Public Class LORBEVANPointGridExtents
 
     Private Sub Execute(ByVal paramvalues As IArray, ByVal trackcancel As ESRI.ArcGIS.esriSystem.ITrackCancel, ByVal envMgr As IGPEnvironmentManager, ByVal message As ESRI.ArcGIS.Geodatabase.IGPMessages) Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Execute
 
-        Dim JSON_filename2 As String = Nothing
+        Dim outputPath As String = Nothing
 
         Dim cellXStr As Double
         Dim cellYStr As Double
@@ -373,7 +373,7 @@ Public Class LORBEVANPointGridExtents
             If TypeOf ptParam Is IGPVariable Then
                 ptParam = gpUtilities2.UnpackGPValue(ptParam)
             End If
-            JSON_filename2 = ptParam.GetAsText()
+            outputPath = ptParam.GetAsText()
 
             'Environment variables
             Dim gpEnvSet As IGeoProcessorSettings = CType(envMgr, IGeoProcessorSettings)
@@ -383,10 +383,10 @@ Public Class LORBEVANPointGridExtents
             If (gpUtilities2.Exists(ptParam)) Then
 
                 If gpEnvSet.OverwriteOutput = True Then
-                    message.AddWarning(JSON_filename2 & StringTable.GetString(138355))
+                    message.AddWarning(outputPath & StringTable.GetString(138355))
                     gpUtilities2.Delete(ptParam)
                 Else
-                    message.AddError(2, JSON_filename2 & StringTable.GetString(138418))
+                    message.AddError(2, outputPath & StringTable.GetString(138418))
                     Exit Sub
                 End If
 
@@ -497,11 +497,11 @@ Public Class LORBEVANPointGridExtents
             MessageHelper.LogAction(startTag, optionalTag, True)
 
             '***************************************************        
-            Dim JSondata As IFeatureClass = GridExtentBuilder.CreatePointGrid(JSON_filename2, extent, outCS, gTypeStr, cellXStr, cellYStr)
+            Dim pointGrid As IFeatureClass = GridExtentBuilder.CreatePointGrid(outputPath, extent, outCS, gTypeStr, cellXStr, cellYStr)
 
             ' A Nothing result counts as failure. The builder reports no other error to this
             ' method.
-            If JSondata Is Nothing Then
+            If pointGrid Is Nothing Then
                 message.AddError(2, StringTable.GetString(138649) & optionalTag & endTag)
                 Dim startTag3 As String = StringTable.GetString(138684)
                 MessageHelper.LogAction(startTag3, optionalTag, True)
