@@ -462,9 +462,9 @@ Public Class LORBEVANExportToGoogleEarth
                                 ' Points and multipoints force parameter 14 to True and lock it.
                                 ' The index 14 branch later in this same pass then sees True and
                                 ' enables parameters 15 and 16.
-                                Dim extrudeValue As IGPBoolean = New GPBoolean
-                                extrudeValue.Value = True
-                                etUtilities.PackGPValue(extrudeValue, DirectCast(paramvalues.Element(14), IGPParameter))
+                                Dim xyLabelValue As IGPBoolean = New GPBoolean
+                                xyLabelValue.Value = True
+                                etUtilities.PackGPValue(xyLabelValue, DirectCast(paramvalues.Element(14), IGPParameter))
                                 gpParameter.Enabled = False
                             End If
                             ' isCurve is kept in a field and read by the index 5 check in this
@@ -579,8 +579,8 @@ Public Class LORBEVANExportToGoogleEarth
                     ElseIf index = 14 Then
                         ' Parameter 14 (add XY label) drives parameters 15 and 16. Those start
                         ' disabled in ParameterInfo and stay so until this is True.
-                        Dim extrudeValue As IGPBoolean = output
-                        Dim boolValue As Boolean = extrudeValue.Value
+                        Dim xyLabelValue As IGPBoolean = output
+                        Dim boolValue As Boolean = xyLabelValue.Value
                         If boolValue Then
                             Dim gpParameter As IGPParameterEdit3 = DirectCast(paramvalues.Element(15), IGPParameterEdit3)
                             gpParameter.Enabled = True
@@ -750,11 +750,11 @@ Public Class LORBEVANExportToGoogleEarth
             If TypeOf output Is IGPVariable Then
                 output = etUtilities.UnpackGPValue(output)
             End If
-            Dim strLayerLabel As String = output.GetAsText
+            Dim strLineColor As String = output.GetAsText
             ' An empty line colour becomes 155106, which GetRGBColorFromString maps to RGB(0, 0,
             ' 255).
-            If strLayerLabel = String.Empty Then
-                strLayerLabel = StringTable.GetString(155106)
+            If strLineColor = String.Empty Then
+                strLineColor = StringTable.GetString(155106)
             End If
 
             gpParameter = DirectCast(paramvalues.Element(12), IGPParameter)
@@ -762,10 +762,10 @@ Public Class LORBEVANExportToGoogleEarth
             If TypeOf output Is IGPVariable Then
                 output = etUtilities.UnpackGPValue(output)
             End If
-            Dim strLayerLabelSymbol As String = output.GetAsText
+            Dim strFillColor As String = output.GetAsText
             ' An empty fill colour becomes 155159, which maps to grey (128, 128, 128).
-            If strLayerLabelSymbol = String.Empty Then
-                strLayerLabelSymbol = StringTable.GetString(155159)
+            If strFillColor = String.Empty Then
+                strFillColor = StringTable.GetString(155159)
             End If
 
 
@@ -857,7 +857,7 @@ Public Class LORBEVANExportToGoogleEarth
             If pSpatRef Is Nothing Then message.AddError(2, StringTable.GetString(156009)) : Exit Sub
             If TypeOf pSpatRef Is IUnknownCoordinateSystem Then message.AddError(2, StringTable.GetString(156009)) : Exit Sub
 
-            ' The FactoryCode match skips CompareCoordinateSystems. A layer already in 4326 needs
+            ' The FactoryCode match skips AreSpatialReferencesEqual. A layer already in 4326 needs
             ' no transformation, so transParam stays Nothing.
             If pSpatRef.FactoryCode = _GeoCoordSysWGS84.FactoryCode Then
                 stylePopupArray.transParam = Nothing
@@ -929,24 +929,24 @@ Public Class LORBEVANExportToGoogleEarth
             Dim kmlStyleDictionary As New Dictionary(Of String, String)
             kmlStyleDictionary.Add(StringTable.GetString(63026), StringTable.GetString(63069))
             ' Unknown or empty colour codes come back as grey.
-            Dim lineColorRGB As IColor = GetRGBColorFromString(strLayerLabel)
-            Dim circleColorRGB As IColor = GetRGBColorFromString(strLayerLabelSymbol)
+            Dim lineColorRGB As IColor = GetRGBColorFromString(strLineColor)
+            Dim fillColorRGB As IColor = GetRGBColorFromString(strFillColor)
             ' Line and fill colours get the same transparency value.
             Dim lineColorHex As String = ErrorReporter.ConvertRgbColorToHex(lineColorRGB, strLayerTransparency)
-            Dim circleColorHex As String = ErrorReporter.ConvertRgbColorToHex(circleColorRGB, strLayerTransparency)
+            Dim fillColorHex As String = ErrorReporter.ConvertRgbColorToHex(fillColorRGB, strLayerTransparency)
             ' The stored value is fill colour hex, separator, line colour hex, separator, scale.
             ' Polyline and polygon layers use the label scale (parameter 13) and point layers use
             ' the XY label scale (parameter 16). Multipoint layers (53988) match no branch, so
             ' they get no entry under key 63069.
             If layerType = StringTable.GetString(8981) Then
                 Dim scaleString As String = CStr(dblLayerLabelScale)
-                kmlStyleDictionary.Add(StringTable.GetString(63069), circleColorHex & StringTable.GetString(52233) & lineColorHex & StringTable.GetString(52233) & scaleString)
+                kmlStyleDictionary.Add(StringTable.GetString(63069), fillColorHex & StringTable.GetString(52233) & lineColorHex & StringTable.GetString(52233) & scaleString)
             ElseIf layerType = StringTable.GetString(16102) Then
                 Dim scaleString As String = CStr(dblLayerLXYLabelCoord)
-                kmlStyleDictionary.Add(StringTable.GetString(63069), circleColorHex & StringTable.GetString(52233) & lineColorHex & StringTable.GetString(52233) & scaleString)
+                kmlStyleDictionary.Add(StringTable.GetString(63069), fillColorHex & StringTable.GetString(52233) & lineColorHex & StringTable.GetString(52233) & scaleString)
             ElseIf layerType = StringTable.GetString(8814) Then
                 Dim scaleString As String = CStr(dblLayerLabelScale)
-                kmlStyleDictionary.Add(StringTable.GetString(63069), circleColorHex & StringTable.GetString(52233) & lineColorHex & StringTable.GetString(52233) & scaleString)
+                kmlStyleDictionary.Add(StringTable.GetString(63069), fillColorHex & StringTable.GetString(52233) & lineColorHex & StringTable.GetString(52233) & scaleString)
             End If
             stylePopupArray.styleDictionary = kmlStyleDictionary
 
