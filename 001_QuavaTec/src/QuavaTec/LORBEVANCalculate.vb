@@ -168,7 +168,7 @@ Public Class LORBEVANCalculate
     ''' </summary>
     Private Function IGPFunction_Validate(ByVal paramvalues As IArray, ByVal updateValues As Boolean, ByVal envMgr As IGPEnvironmentManager) As IGPMessages Implements IGPFunction.Validate
         Dim msgs As IGPMessages = New GPMessagesClass
-        Dim condworkspace As IFeatureClass = Nothing
+        Dim inputClass As IFeatureClass = Nothing
         Try
             ErrorReporter.ClearErrors()
             Dim ica, cin As IGPParameter
@@ -176,13 +176,13 @@ Public Class LORBEVANCalculate
             Dim icat As IGPMessage
             Dim sic As IGPParameter
             Dim ficfds As IFieldsEdit
-            Dim intemp As String = String.Empty
+            Dim shapeKey As String = String.Empty
             Dim fltfc As IGPValue = Nothing
             If pargs Is Nothing Then pargs = ParameterInfo
             msgs = m_cGP.InternalValidate(pargs, paramvalues, updateValues, True, envMgr)
 
 
-            ' Index 0 must be handled before index 1, because intemp and fltfc are set at index 0
+            ' Index 0 must be handled before index 1, because shapeKey and fltfc are set at index 0
             ' and read at index 1.
             For inn As Integer = 0 To pargs.Count - 1
                 ica = pargs.Element(inn)
@@ -210,24 +210,24 @@ Public Class LORBEVANCalculate
                             If sela.Contains(StringTable.GetString(51533)) Then
                                 sela = TextNormalizer.FromLayerObjectToStringPath(sela)
                             End If
-                            m_cGP.DecodeFeatureLayer(input_fc_input, condworkspace, Nothing)
-                            ' Any shape type other than these three leaves intemp unchanged.
-                            If condworkspace.ShapeType = esriGeometryType.esriGeometryPolyline Then
-                                intemp = StringTable.GetString(8981)
-                            ElseIf condworkspace.ShapeType = esriGeometryType.esriGeometryPolygon Then
-                                intemp = StringTable.GetString(8814)
-                            ElseIf condworkspace.ShapeType = esriGeometryType.esriGeometryPoint Then
-                                intemp = StringTable.GetString(16102)
+                            m_cGP.DecodeFeatureLayer(input_fc_input, inputClass, Nothing)
+                            ' Any shape type other than these three leaves shapeKey unchanged.
+                            If inputClass.ShapeType = esriGeometryType.esriGeometryPolyline Then
+                                shapeKey = StringTable.GetString(8981)
+                            ElseIf inputClass.ShapeType = esriGeometryType.esriGeometryPolygon Then
+                                shapeKey = StringTable.GetString(8814)
+                            ElseIf inputClass.ShapeType = esriGeometryType.esriGeometryPoint Then
+                                shapeKey = StringTable.GetString(16102)
                             End If
                         Else
                             Dim inputFeatureClass As IDEFeatureClass = input_fc_input
 
                             If inputFeatureClass.ShapeType = esriGeometryType.esriGeometryPolyline Then
-                                intemp = StringTable.GetString(8981)
+                                shapeKey = StringTable.GetString(8981)
                             ElseIf inputFeatureClass.ShapeType = esriGeometryType.esriGeometryPolygon Then
-                                intemp = StringTable.GetString(8814)
+                                shapeKey = StringTable.GetString(8814)
                             ElseIf inputFeatureClass.ShapeType = esriGeometryType.esriGeometryPoint Then
-                                intemp = StringTable.GetString(16102)
+                                shapeKey = StringTable.GetString(16102)
                             End If
                         End If
                     ElseIf inn = 1 Then
@@ -236,7 +236,7 @@ Public Class LORBEVANCalculate
                         ' four, and polygons accept seven. The polygon list contains the four
                         ' polyline keywords plus three more. The point keywords appear in neither
                         ' of the other lists.
-                        Select Case intemp
+                        Select Case shapeKey
                             Case StringTable.GetString(16102)
                                 Select Case sela
                                     Case StringTable.GetString(68686), StringTable.GetString(63510), StringTable.GetString(68815)
@@ -430,10 +430,10 @@ Public Class LORBEVANCalculate
     ''' messages are sent at the start and at the end.
     ''' </summary>
     Private Sub IGPFunction_Execute(ByVal paramvalues As IArray, ByVal trackcancel As ITrackCancel, ByVal envMgr As IGPEnvironmentManager, ByVal message As IGPMessages) Implements IGPFunction.Execute
-        Dim CondWorkspace As IFeatureClass = Nothing
+        Dim inputClass As IFeatureClass = Nothing
         Try
             pargs = paramvalues
-            Dim confc1, featureName As String
+            Dim keyword, featureName As String
             Dim ensys As Boolean
 
             'obtain the input layer
@@ -446,20 +446,20 @@ Public Class LORBEVANCalculate
             End If
 
 
-            ' CondWorkspace receives the feature class behind the layer, and FeatureValidator.gk
+            ' inputClass receives the feature class behind the layer, and FeatureValidator.gk
             ' checks it later.
-            m_cGP.DecodeFeatureLayer(input_fc_input, CondWorkspace, Nothing)
+            m_cGP.DecodeFeatureLayer(input_fc_input, inputClass, Nothing)
 
             'obtain the output
             Cv1 = paramvalues.Element(1)
-            ' Index 1 is the measurement keyword parameter. confc1 holds its text and is passed on
+            ' Index 1 is the measurement keyword parameter. keyword holds its text and is passed on
             ' with the feature class.
             input_fc_input = Cv1.Value
             If TypeOf input_fc_input Is IGPVariable Then
                 input_fc_input = m_cGP.UnpackGPValue(input_fc_input)
             End If
 
-            confc1 = input_fc_input.GetAsText()
+            keyword = input_fc_input.GetAsText()
             ' ensys is True unless the weighted ShapeCodes expression equals 10. When it is True,
             ' Execute reports and exits before any progress message is sent.
             ensys = Not (2 * ToolConfig.ShapeCodes(5) + ToolConfig.ShapeCodes(2) + ToolConfig.ShapeCodes(9) = 10)
@@ -477,7 +477,7 @@ Public Class LORBEVANCalculate
             ' When gk returns False, an error is added, the failure message is shown, and the
             ' closing message is still sent before exiting. Both paths end with the same closing
             ' message.
-            If FeatureValidator.gk(CondWorkspace, confc1) = False Then
+            If FeatureValidator.gk(inputClass, keyword) = False Then
                 message.AddError(2, StringTable.GetString(138649) & dispName & featureName)
                 MessageHelper.LogAction(StringTable.GetString(138684), dispName, True)
                 MessageHelper.LogAction(StringTable.GetString(138699), "", False)
