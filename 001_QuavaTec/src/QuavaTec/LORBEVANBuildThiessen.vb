@@ -162,7 +162,7 @@ Namespace QuavaTec
                 Dim i As Integer
                 Dim vPointInputLayer As String
                 Dim vOutputPolygons As String
-                Dim vGPBoolStatus As String
+                Dim vOutputKind As String
                 Dim pValue As IGPValue
 
                 Dim pDEClass As IDEFeatureClass
@@ -201,12 +201,12 @@ Namespace QuavaTec
                                 vOutputPolygons = TextNormalizer.FromLayerObjectToStringPath(vOutputPolygons)
                             End If
 
-                            vGPBoolStatus = FieldHelper.ValidateOutputFilePaths(vOutputPolygons)
+                            vOutputKind = FieldHelper.ValidateOutputFilePaths(vOutputPolygons)
 
-                            ' The output schema is built only when GetOutputStatus returns a
+                            ' The output schema is built only when ValidateOutputFilePaths returns a
                             ' non-empty string; otherwise the output value is left as the user
                             ' entered it.
-                            If vGPBoolStatus <> String.Empty Then
+                            If vOutputKind <> String.Empty Then
                                 pGPValue1 = m_GPUtilities.UnpackGPValue(paramvalues.Element(4))
                                 pGPBoolean = pGPValue1
                                 If pGPBoolean.Value = True Then
@@ -313,8 +313,8 @@ Namespace QuavaTec
                 If TypeOf m_GPValue Is IGPVariable Then
                     m_GPValue = m_GPUtilities.UnpackGPValue(m_GPValue)
                 End If
-                Dim pQueryFilter1 As IQueryFilter = Nothing
-                m_GPUtilities.DecodeFeatureLayer(m_GPValue, pIFeatClss, pQueryFilter1)
+                Dim pQueryFilter As IQueryFilter = Nothing
+                m_GPUtilities.DecodeFeatureLayer(m_GPValue, pIFeatClss, pQueryFilter)
 
                 'Gather input parameter values
 
@@ -400,7 +400,7 @@ Namespace QuavaTec
                 MessageHelper.LogAction(StringTable.GetString(85648), vShape, True)
 
                 'Run Routine
-                Dim pFClass As IFeatureClass = AppPaths.CreateThiessen(pIFeatClss, pQueryFilter1, vGPString, vArea, pBoolean, vPoint)
+                Dim pFClass As IFeatureClass = AppPaths.CreateThiessen(pIFeatClss, pQueryFilter, vGPString, vArea, pBoolean, vPoint)
 
                 ' A Nothing result means no output was produced; the error message names the shape
                 ' type followed by vPoint.
