@@ -332,9 +332,9 @@ Namespace QuavaTec
 
                                 Dim pFieldsEdit2 As IFields = Nothing
 
-                                ' GetDatabases classifies the output location. One kind builds
-                                ' fields with CreatePoint, two kinds build them with
-                                ' CreatePolygon, and any other location is rejected with an error.
+                                ' ValidateOutputFilePaths classifies the output location. One kind
+                                ' builds fields with GetFeatureClassFields, two kinds build them with
+                                ' PrepareFields, and any other location is rejected with an error.
                                 If cleanlst = StringTable.GetString(53541) Then
                                     pFieldsEdit3 = newFieldsEdit
                                     pFieldsEdit2 = FieldHelper.GetFeatureClassFields(pFieldsEdit3, Nothing)
@@ -342,9 +342,9 @@ Namespace QuavaTec
                                 ElseIf cleanlst = StringTable.GetString(53651) _
                                 Or cleanlst = StringTable.GetString(53743) Then
                                     Dim bdd As Boolean = True
-                                    ' DatasetExists returns whether the target dataset was found
-                                    ' and sets bdd by reference. Only a dataset that exists with
-                                    ' bdd False is an error.
+                                    ' IsFileGeodatabaseFeatureClass returns whether the output is in
+                                    ' a geodatabase and sets bdd by reference. Only such an output
+                                    ' with bdd False is an error.
                                     Dim bcl As Boolean = FieldHelper.IsFileGeodatabaseFeatureClass(cleanstr, bdd)
 
                                     If bcl Then
@@ -724,7 +724,7 @@ Namespace QuavaTec
 
                 ' Every editable input field starts with the 99286 rule. Rows from the rule table
                 ' then override it per field name; rows naming fields not in cref are ignored,
-                ' except in the weighted branch at 698.
+                ' except in the weighted branch below.
                 Dim cref As New Dictionary(Of String, String)
 
                 Dim cfields2 As IFields = pIResultTable.Fields
