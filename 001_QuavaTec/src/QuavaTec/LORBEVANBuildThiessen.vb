@@ -18,8 +18,7 @@ Namespace QuavaTec
 
         Private ReadOnly Property DisplayName() As String Implements IGPFunction.DisplayName
             Get
-                Dim fb As String = "ET_GeoWizards Thiessen Polygons"
-                Return fb
+                Return "ET_GeoWizards Thiessen Polygons"
             End Get
         End Property
 

@@ -28,8 +28,7 @@ Namespace QuavaTec
 
         Private ReadOnly Property FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
             Get
-                Dim intTIH As Integer = 10
-                Return NameFactory.CreateFunctionName(intTIH)
+                Return NameFactory.CreateFunctionName(10)
             End Get
         End Property
 
@@ -834,10 +833,8 @@ Namespace QuavaTec
 
                 Dim c2000sdescrip As String = StringTable.GetString(139729)
                 Dim cName As String = DisplayName
-                Dim c3000DesError As String = StringTable.GetString(139784)
 
-                Dim c3000DesError2 As Boolean = True
-                MessageHelper.LogAction(c3000DesError, cName, c3000DesError2)
+                MessageHelper.LogAction(StringTable.GetString(139784), cName, True)
 
                 ' The input class, output path, field list and rule map are handed to the builder.
                 ' A result of Nothing is treated as failure and reported as an error.
@@ -847,29 +844,16 @@ Namespace QuavaTec
                 If pIResultFeatureClass Is Nothing Then
                     message.AddError(2, StringTable.GetString(138649) & cName & c2000sdescrip)
 
-                    Dim c2000sInfomation As String = StringTable.GetString(138684)
-                    Dim c2000Infomation As Boolean = True
-                    MessageHelper.LogAction(c2000sInfomation, cName, c2000Infomation)
+                    MessageHelper.LogAction(StringTable.GetString(138684), cName, True)
 
-                    Dim c2000sInfomation2 As String = StringTable.GetString(138699)
-                    Dim c2000Infomation2 As String = String.Empty
-                    Dim c2000Infomation3 As Boolean = False
-                    Dim c20001 As Boolean
-                    c20001 = MessageHelper.LogAction(c2000sInfomation2, c2000Infomation2, c2000Infomation3)
+                    MessageHelper.LogAction(StringTable.GetString(138699), String.Empty, False)
 
                     Exit Sub
                 End If
 
-                Dim c2000sInfomation3 As String = StringTable.GetString(138790)
-                Dim c2000Infomation4 As Boolean = True
-                MessageHelper.LogAction(c2000sInfomation3, cName, c2000Infomation4)
+                MessageHelper.LogAction(StringTable.GetString(138790), cName, True)
 
-                Dim c2000sInfomation4 As String = StringTable.GetString(138699)
-                Dim c2000Infomation5 As String = String.Empty
-                Dim c2000Infomation6 As Boolean = False
-                Dim c20004 As Boolean
-
-                c20004 = MessageHelper.LogAction(c2000sInfomation4, c2000Infomation5, c2000Infomation6)
+                MessageHelper.LogAction(StringTable.GetString(138699), String.Empty, False)
 
             Catch ex As Exception
 

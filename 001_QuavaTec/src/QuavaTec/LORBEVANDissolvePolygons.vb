@@ -249,8 +249,6 @@ Namespace QuavaTec
                     ' Set the composite domain on the statistics parameter.
                     param.Domain = compositeDomain
                     [paramarray].Add(param)
-
-                    [paramarray] = [paramarray]
                 Catch
 
                     [paramarray] = Nothing
@@ -667,8 +665,7 @@ Namespace QuavaTec
 
                 Dim symbType As String = My.Resources.ETSimplifyPolygons
                 Dim functioname As String = DisplayName()
-                Dim geowizOK As Boolean = True
-                MessageHelper.LogAction("Creating the new feature class", functioname, geowizOK)
+                MessageHelper.LogAction("Creating the new feature class", functioname, True)
 
                 ' A Nothing result signals failure: an error is added, and the progressor shows
                 ' the error before it is hidden.

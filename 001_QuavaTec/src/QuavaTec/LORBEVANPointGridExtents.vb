@@ -44,8 +44,7 @@ Public Class LORBEVANPointGridExtents
 
     Private ReadOnly Property FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Dim functionId As Int32 = 63
-            Return NameFactory.CreateFunctionName(functionId)
+            Return NameFactory.CreateFunctionName(63)
         End Get
     End Property
 
@@ -58,8 +57,7 @@ Public Class LORBEVANPointGridExtents
 #Region "Help File Implementation"
     Private ReadOnly Property HelpFile() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.HelpFile
         Get
-            Dim path As String = My.Application.Info.DirectoryPath & StringTable.GetString(112642)
-            Return path
+            Return My.Application.Info.DirectoryPath & StringTable.GetString(112642)
         End Get
     End Property
 #End Region
@@ -503,17 +501,11 @@ Public Class LORBEVANPointGridExtents
             ' method.
             If pointGrid Is Nothing Then
                 message.AddError(2, StringTable.GetString(138649) & optionalTag & endTag)
-                Dim startTag3 As String = StringTable.GetString(138684)
-                MessageHelper.LogAction(startTag3, optionalTag, True)
-                Dim endTag3 As String = StringTable.GetString(138699)
-                Dim optionalTag3 As String = ""
-                MessageHelper.LogAction(endTag3, optionalTag3, False)
+                MessageHelper.LogAction(StringTable.GetString(138684), optionalTag, True)
+                MessageHelper.LogAction(StringTable.GetString(138699), "", False)
             Else
-                Dim startTag2 As String = StringTable.GetString(138790)
-                MessageHelper.LogAction(startTag2, optionalTag, True)
-                Dim endTag2 As String = StringTable.GetString(138699)
-                Dim optionalTag2 As String = ""
-                MessageHelper.LogAction(endTag2, optionalTag2, False)
+                MessageHelper.LogAction(StringTable.GetString(138790), optionalTag, True)
+                MessageHelper.LogAction(StringTable.GetString(138699), "", False)
             End If
         Catch ex As Exception
             ' Any exception during the run becomes a tool error, and the closing messages above

@@ -528,11 +528,9 @@ Public Class LORBEVANPointToPolyline
             End If
             Dim sFrom As String = StringTable.GetString(139729)
             Dim sTitre As String = DisplayName
-            Dim sToolNameKey As String = StringTable.GetString(139784)
-            Dim bool As Boolean = True
             ' A status is shown before building. Both exit paths below close it with the 138699
             ' call.
-            MessageHelper.LogAction(sToolNameKey, sTitre, bool)
+            MessageHelper.LogAction(StringTable.GetString(139784), sTitre, True)
             ' Argument order must match TableBuilder.PBLToplPLfromFC. The geometry token
             ' replacements above travel in the shape field slots.
             pFeC = TableBuilder.PBLToplPLfromFC(inputFC, param_I_Output, param_I_AddSortField, param_I_AddLineIDField, StringTable.GetString(8981), param_I_ShapeField, param_I_ShapeMField, param_I_AddPolygonIDField)

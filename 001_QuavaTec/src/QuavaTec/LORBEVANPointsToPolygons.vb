@@ -76,8 +76,7 @@ Public Class LORBEVANPointsToPolygons
     Private ReadOnly Property IGPFunction_DialogCLSID() As UID _
      Implements IGPFunction.DialogCLSID
         Get
-            Dim AppROT As UID = Nothing
-            Return AppROT ' Null is valid and says to use the default built-in dialog.
+            Return Nothing ' Null is valid and says to use the default built-in dialog.
         End Get
     End Property
 
