@@ -351,8 +351,8 @@ Public Class LORBEVANPointGridExtents
 
         Dim outputPath As String = Nothing
 
-        Dim cellXStr As Double
-        Dim cellYStr As Double
+        Dim cellX As Double
+        Dim cellY As Double
 
         Dim outCS As ISpatialReference = Nothing
 
@@ -443,7 +443,7 @@ Public Class LORBEVANPointGridExtents
                 ptParam = gpUtilities2.UnpackGPValue(ptParam)
             End If
             ' The X size is required. CDbl converts the text using the current culture.
-            cellXStr = CDbl(ptParam.GetAsText())
+            cellX = CDbl(ptParam.GetAsText())
 
             pOutDeFcEnv2 = paramList.Element(6)
             ptParam = pOutDeFcEnv2.Value
@@ -453,9 +453,9 @@ Public Class LORBEVANPointGridExtents
             ' With the Y size empty, the spacing is square. For example, X = 250 gives a 250 by
             ' 250 grid.
             If Not ptParam.IsEmpty() Then
-                cellYStr = CDbl(ptParam.GetAsText())
+                cellY = CDbl(ptParam.GetAsText())
             Else
-                cellYStr = cellXStr
+                cellY = cellX
             End If
 
 
@@ -495,7 +495,7 @@ Public Class LORBEVANPointGridExtents
             MessageHelper.LogAction(startTag, optionalTag, True)
 
             '***************************************************        
-            Dim pointGrid As IFeatureClass = GridExtentBuilder.CreatePointGrid(outputPath, extent, outCS, gTypeStr, cellXStr, cellYStr)
+            Dim pointGrid As IFeatureClass = GridExtentBuilder.CreatePointGrid(outputPath, extent, outCS, gTypeStr, cellX, cellY)
 
             ' A Nothing result counts as failure. The builder reports no other error to this
             ' method.
