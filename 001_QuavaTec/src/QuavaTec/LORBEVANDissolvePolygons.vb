@@ -46,7 +46,7 @@ Namespace QuavaTec
 
         ReadOnly Property FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
             Get
-                Return CType(NameFactory.CreateFunctionName(136), ESRI.ArcGIS.esriSystem.IName)
+                Return NameFactory.CreateFunctionName(136)
             End Get
         End Property
 
@@ -215,12 +215,12 @@ Namespace QuavaTec
                     compositeDomain = New GPCompositeDomain
 
                     ' Add the field domains and statistics type domain to the composite domain.
-                    compositeDomain.AddDomain(CType(sumFieldDomain, IGPDomain))
+                    compositeDomain.AddDomain(sumFieldDomain)
                     ' The statistic codes are the same resource strings that Validate and Execute
                     ' compare against, so renaming a resource changes both the offered choices and
                     ' the accepted values.
-                    compositeDomain.AddDomain(CType(codeValueDomain, IGPDomain))
-                    compositeDomain.AddDomain(CType(countFieldDomain, IGPDomain))
+                    compositeDomain.AddDomain(codeValueDomain)
+                    compositeDomain.AddDomain(countFieldDomain)
 
                     pVT = New GPValueTableType
                     pFieldType = New FieldType
@@ -249,8 +249,6 @@ Namespace QuavaTec
                     ' Set the composite domain on the statistics parameter.
                     param.Domain = compositeDomain
                     [paramarray].Add(param)
-
-                    [paramarray] = [paramarray]
                 Catch
 
                     [paramarray] = Nothing
@@ -262,14 +260,14 @@ Namespace QuavaTec
         End Property
 
         Function Validate(ByVal paramvalues As ESRI.ArcGIS.esriSystem.IArray, ByVal updateValues As Boolean, ByVal envMgr As ESRI.ArcGIS.Geoprocessing.IGPEnvironmentManager) As ESRI.ArcGIS.Geodatabase.IGPMessages Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Validate
-            Dim [error] As String = String.Empty
+            Dim outputKind As String = String.Empty
             Dim InFeatureClass As IGPValue
             Dim message As IGPMessages = New GPMessages
             Dim inParam As IGPParameter, inParam1 As IGPParameter, paramvar As IGPParameter, inFeatureParam As IGPParameter
             Dim inputFC As IDETable
             Dim inGPValue As IGPValue
             Dim dirErrmsg As String
-            Dim fieldErrorDesc As String
+            Dim outputName As String
 
             Try
                 ErrorReporter.ClearErrors()
@@ -306,7 +304,7 @@ Namespace QuavaTec
                             If fileName.Contains(My.Resources.vbSemiColon) Then
                                 fileName = TextNormalizer.FromLayerObjectToStringPath(fileName)
                             End If
-                            [error] = FieldHelper.ValidateOutputFilePaths(fileName)
+                            outputKind = FieldHelper.ValidateOutputFilePaths(fileName)
                             ' The output's parent directory must exist and must not carry the
                             ' ReadOnly attribute. Either failure sets an error and leaves the
                             ' loop, so the dissolve-field and statistics rows are not checked in
@@ -325,7 +323,7 @@ Namespace QuavaTec
                             ' A non-empty extension result means the output schema is rebuilt. The
                             ' new schema is the input fields plus the fields for that extension
                             ' plus SymbolNum, and it is packed into the output parameter value.
-                            If [error] <> String.Empty Then
+                            If outputKind <> String.Empty Then
                                 inFeatureParam = paramvalues.Element(0)
                                 InFeatureClass = gp.UnpackGPValue(inFeatureParam)
                                 inputFC = gp.DecodeDETable(InFeatureClass)
@@ -341,9 +339,9 @@ Namespace QuavaTec
                                 ' Each recognised extension adds its own field set. Any other
                                 ' extension is reported as a wrong output type, and validation
                                 ' stops.
-                                If [error] = StringTable.GetString(53541) Then
+                                If outputKind = StringTable.GetString(53541) Then
                                     outFields2 = FieldHelper.GetFeatureClassFields(outFields1, Nothing)
-                                ElseIf [error] = StringTable.GetString(53651) Or [error] = StringTable.GetString(53743) Then
+                                ElseIf outputKind = StringTable.GetString(53651) Or outputKind = StringTable.GetString(53743) Then
                                     Dim nextbool As Boolean = True
 
                                     ' The helper sets nextbool by reference. An error is raised
@@ -373,7 +371,7 @@ Namespace QuavaTec
                                     Dim Field4 As IFieldEdit = New Field
                                     Field4.Name = "SymbolNum"
                                     Field4.Type = esriFieldType.esriFieldTypeInteger
-                                    outFields1.AddField(CType(Field4, IField))
+                                    outFields1.AddField(Field4)
                                 End If
 
                                 ' The output value is cloned rather than edited in place. The
@@ -383,7 +381,7 @@ Namespace QuavaTec
                                 inGPValue = CType(clone2.Clone, IGPValue)
                                 Dim inputFCX As IDEFeatureClass = CType(inGPValue, IDEFeatureClass)
                                 inputFCX.ShapeType = inputEFC.ShapeType
-                                inputFC = CType(inputFCX, IDETable)
+                                inputFC = inputFCX
                                 inputFC.Fields = outFields1
                                 inGPValue = inputFC
 
@@ -397,9 +395,9 @@ Namespace QuavaTec
                             inParam1 = paramvalues.Element(1)
                             InFeatureClass = gp.UnpackGPValue(paramvar)
                             inGPValue = gp.UnpackGPValue(inParam1)
-                            fieldErrorDesc = inGPValue.GetAsText
-                            If fieldErrorDesc.Contains(My.Resources.vbSemiColon) Then fieldErrorDesc = TextNormalizer.FromLayerObjectToStringPath(fieldErrorDesc)
-                            dirErrmsg = FieldHelper.ValidateOutputFilePaths(fieldErrorDesc)
+                            outputName = inGPValue.GetAsText
+                            If outputName.Contains(My.Resources.vbSemiColon) Then outputName = TextNormalizer.FromLayerObjectToStringPath(outputName)
+                            dirErrmsg = FieldHelper.ValidateOutputFilePaths(outputName)
 
                             inputFC = gp.DecodeDETable(InFeatureClass)
                             If inputFC Is Nothing Then Exit For
@@ -441,9 +439,9 @@ Namespace QuavaTec
                             inParam1 = paramvalues.Element(1)
                             InFeatureClass = gp.UnpackGPValue(paramvar)
                             inGPValue = gp.UnpackGPValue(inParam1)
-                            fieldErrorDesc = inGPValue.GetAsText
-                            If fieldErrorDesc.Contains(My.Resources.vbSemiColon) Then fieldErrorDesc = TextNormalizer.FromLayerObjectToStringPath(fieldErrorDesc)
-                            dirErrmsg = FieldHelper.ValidateOutputFilePaths(fieldErrorDesc)
+                            outputName = inGPValue.GetAsText
+                            If outputName.Contains(My.Resources.vbSemiColon) Then outputName = TextNormalizer.FromLayerObjectToStringPath(outputName)
+                            dirErrmsg = FieldHelper.ValidateOutputFilePaths(outputName)
 
                             inputFC = gp.DecodeDETable(InFeatureClass)
 
@@ -480,7 +478,7 @@ Namespace QuavaTec
                                                     ' value, so this split depends on the order of that
                                                     ' enum. Types at or below 3 get Max when no
                                                     ' statistic is chosen, and all other types get Sum.
-                                                    If infield1.Type <= 3 Then
+                                                    If infield1.Type <= esriFieldType.esriFieldTypeDouble Then
                                                         fieldDist.Value = My.Resources.MaxField
                                                     Else
                                                         fieldDist.Value = My.Resources.SumField
@@ -498,7 +496,7 @@ Namespace QuavaTec
                                                     ' For example, a type-2 field set to Sum is reset to
                                                     ' Max, and a type-5 field set to Mean is reset to
                                                     ' Sum.
-                                                    If infield1.Type <= 3 Then
+                                                    If infield1.Type <= esriFieldType.esriFieldTypeDouble Then
                                                         If newString <> My.Resources.MaxField And newString <> My.Resources.MeanField And newString <> My.Resources.CountField Then
                                                             fieldDist.Value = My.Resources.MaxField
                                                             recordset.SetValue(j, 1, fieldDist)
@@ -667,8 +665,7 @@ Namespace QuavaTec
 
                 Dim symbType As String = My.Resources.ETSimplifyPolygons
                 Dim functioname As String = DisplayName()
-                Dim geowizOK As Boolean = True
-                MessageHelper.LogAction("Creating the new feature class", functioname, geowizOK)
+                MessageHelper.LogAction("Creating the new feature class", functioname, True)
 
                 ' A Nothing result signals failure: an error is added, and the progressor shows
                 ' the error before it is hidden.

@@ -44,8 +44,7 @@ Public Class LORBEVANPointGridExtents
 
     Private ReadOnly Property FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Dim functionId As Int32 = 63
-            Return CType(NameFactory.CreateFunctionName(functionId), ESRI.ArcGIS.esriSystem.IName)
+            Return NameFactory.CreateFunctionName(63)
         End Get
     End Property
 
@@ -58,8 +57,7 @@ Public Class LORBEVANPointGridExtents
 #Region "Help File Implementation"
     Private ReadOnly Property HelpFile() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.HelpFile
         Get
-            Dim path As String = My.Application.Info.DirectoryPath & StringTable.GetString(112642)
-            Return path
+            Return My.Application.Info.DirectoryPath & StringTable.GetString(112642)
         End Get
     End Property
 #End Region
@@ -351,10 +349,10 @@ Public Class LORBEVANPointGridExtents
 
     Private Sub Execute(ByVal paramvalues As IArray, ByVal trackcancel As ESRI.ArcGIS.esriSystem.ITrackCancel, ByVal envMgr As IGPEnvironmentManager, ByVal message As ESRI.ArcGIS.Geodatabase.IGPMessages) Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Execute
 
-        Dim JSON_filename2 As String = Nothing
+        Dim outputPath As String = Nothing
 
-        Dim cellXStr As Double
-        Dim cellYStr As Double
+        Dim cellX As Double
+        Dim cellY As Double
 
         Dim outCS As ISpatialReference = Nothing
 
@@ -373,7 +371,7 @@ Public Class LORBEVANPointGridExtents
             If TypeOf ptParam Is IGPVariable Then
                 ptParam = gpUtilities2.UnpackGPValue(ptParam)
             End If
-            JSON_filename2 = ptParam.GetAsText()
+            outputPath = ptParam.GetAsText()
 
             'Environment variables
             Dim gpEnvSet As IGeoProcessorSettings = CType(envMgr, IGeoProcessorSettings)
@@ -383,10 +381,10 @@ Public Class LORBEVANPointGridExtents
             If (gpUtilities2.Exists(ptParam)) Then
 
                 If gpEnvSet.OverwriteOutput = True Then
-                    message.AddWarning(JSON_filename2 & StringTable.GetString(138355))
+                    message.AddWarning(outputPath & StringTable.GetString(138355))
                     gpUtilities2.Delete(ptParam)
                 Else
-                    message.AddError(2, JSON_filename2 & StringTable.GetString(138418))
+                    message.AddError(2, outputPath & StringTable.GetString(138418))
                     Exit Sub
                 End If
 
@@ -445,7 +443,7 @@ Public Class LORBEVANPointGridExtents
                 ptParam = gpUtilities2.UnpackGPValue(ptParam)
             End If
             ' The X size is required. CDbl converts the text using the current culture.
-            cellXStr = CDbl(ptParam.GetAsText())
+            cellX = CDbl(ptParam.GetAsText())
 
             pOutDeFcEnv2 = paramList.Element(6)
             ptParam = pOutDeFcEnv2.Value
@@ -455,9 +453,9 @@ Public Class LORBEVANPointGridExtents
             ' With the Y size empty, the spacing is square. For example, X = 250 gives a 250 by
             ' 250 grid.
             If Not ptParam.IsEmpty() Then
-                cellYStr = CDbl(ptParam.GetAsText())
+                cellY = CDbl(ptParam.GetAsText())
             Else
-                cellYStr = cellXStr
+                cellY = cellX
             End If
 
 
@@ -497,23 +495,17 @@ Public Class LORBEVANPointGridExtents
             MessageHelper.LogAction(startTag, optionalTag, True)
 
             '***************************************************        
-            Dim JSondata As IFeatureClass = GridExtentBuilder.CreatePointGrid(JSON_filename2, extent, outCS, gTypeStr, cellXStr, cellYStr)
+            Dim pointGrid As IFeatureClass = GridExtentBuilder.CreatePointGrid(outputPath, extent, outCS, gTypeStr, cellX, cellY)
 
             ' A Nothing result counts as failure. The builder reports no other error to this
             ' method.
-            If JSondata Is Nothing Then
+            If pointGrid Is Nothing Then
                 message.AddError(2, StringTable.GetString(138649) & optionalTag & endTag)
-                Dim startTag3 As String = StringTable.GetString(138684)
-                MessageHelper.LogAction(startTag3, optionalTag, True)
-                Dim endTag3 As String = StringTable.GetString(138699)
-                Dim optionalTag3 As String = ""
-                MessageHelper.LogAction(endTag3, optionalTag3, False)
+                MessageHelper.LogAction(StringTable.GetString(138684), optionalTag, True)
+                MessageHelper.LogAction(StringTable.GetString(138699), "", False)
             Else
-                Dim startTag2 As String = StringTable.GetString(138790)
-                MessageHelper.LogAction(startTag2, optionalTag, True)
-                Dim endTag2 As String = StringTable.GetString(138699)
-                Dim optionalTag2 As String = ""
-                MessageHelper.LogAction(endTag2, optionalTag2, False)
+                MessageHelper.LogAction(StringTable.GetString(138790), optionalTag, True)
+                MessageHelper.LogAction(StringTable.GetString(138699), "", False)
             End If
         Catch ex As Exception
             ' Any exception during the run becomes a tool error, and the closing messages above

@@ -35,7 +35,7 @@ Public Class LORBEVANPointToPolyline
 
     Private ReadOnly Property IGPFunction_FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Return CType(NameFactory.CreateFunctionName(3), IName)
+            Return NameFactory.CreateFunctionName(3)
         End Get
     End Property
 
@@ -109,7 +109,7 @@ Public Class LORBEVANPointToPolyline
                 Param.Enabled = True
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
 
-                Params.Add(CType(Param, IGPParameter))
+                Params.Add(Param)
 
                 Param = New ESRI.ArcGIS.Geoprocessing.GPParameter
                 ' The output schema is left empty here. Validate fills it from the input fields.
@@ -121,7 +121,7 @@ Public Class LORBEVANPointToPolyline
                 Param.Name = StringTable.GetString(138982)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
 
-                Params.Add(CType(Param, IGPParameter))
+                Params.Add(Param)
 
                 Param = New ESRI.ArcGIS.Geoprocessing.GPParameter
                 Param.DataType = New ESRI.ArcGIS.Geodatabase.FieldType
@@ -143,7 +143,7 @@ Public Class LORBEVANPointToPolyline
                 Param.Name = StringTable.GetString(146861)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeRequired
                 Param.ControlCLSID = uid_field
-                Params.Add(CType(Param, IGPParameter))
+                Params.Add(Param)
 
                 Param = New ESRI.ArcGIS.Geoprocessing.GPParameter
                 Param.DataType = New ESRI.ArcGIS.Geodatabase.FieldType
@@ -164,7 +164,7 @@ Public Class LORBEVANPointToPolyline
                 Param.Name = StringTable.GetString(146116)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeOptional
                 Param.ControlCLSID = uid_field
-                Params.Add(CType(Param, IGPParameter))
+                Params.Add(Param)
 
                 Param = New ESRI.ArcGIS.Geoprocessing.GPParameter
                 Param.DataType = New ESRI.ArcGIS.Geodatabase.FieldType
@@ -183,7 +183,7 @@ Public Class LORBEVANPointToPolyline
                 Param.Name = StringTable.GetString(146275)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeOptional
                 Param.ControlCLSID = uid_field
-                Params.Add(CType(Param, IGPParameter))
+                Params.Add(Param)
 
                 Param = New ESRI.ArcGIS.Geoprocessing.GPParameter
                 Param.DataType = New ESRI.ArcGIS.Geodatabase.FieldType
@@ -202,7 +202,7 @@ Public Class LORBEVANPointToPolyline
                 Param.Name = StringTable.GetString(146325)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeOptional
                 Param.ControlCLSID = uid_field
-                Params.Add(CType(Param, IGPParameter))
+                Params.Add(Param)
 
                 Param = New ESRI.ArcGIS.Geoprocessing.GPParameter
                 Param.DataType = New ESRI.ArcGIS.Geodatabase.FieldType
@@ -222,7 +222,7 @@ Public Class LORBEVANPointToPolyline
                 Param.Name = StringTable.GetString(146369)
                 Param.ParameterType = esriGPParameterType.esriGPParameterTypeOptional
                 Param.ControlCLSID = uid_field
-                Params.Add(CType(Param, IGPParameter))
+                Params.Add(Param)
                 Return Params
             Catch
                 Return Nothing
@@ -251,14 +251,14 @@ Public Class LORBEVANPointToPolyline
 
 
             ' Access parameters
-            Dim gpParam_I_AddSortField As IGPParameter = CType(paramvalues.Element(3), IGPParameter)
+            Dim gpParam_I_ShapeField As IGPParameter = CType(paramvalues.Element(3), IGPParameter)
             ' Elements 3 and 4 are read by position. Their field names later decide HasZ (element
             ' 3) and HasM (element 4) of the output, as Execute passes them as Z and M sources.
-            Dim gpValue_I_AddSortField As IGPValue = gpUtils.UnpackGPValue(gpParam_I_AddSortField)
-            Dim param_I_AddSortField As String = gpValue_I_AddSortField.GetAsText()
-            Dim gpParam_I_AddLineIDField As IGPParameter = CType(paramvalues.Element(4), IGPParameter)
-            Dim gpValue_I_AddLineIDField As IGPValue = gpUtils.UnpackGPValue(gpParam_I_AddLineIDField)
-            Dim param_I_AddLineIDField As String = gpValue_I_AddLineIDField.GetAsText()
+            Dim gpValue_I_ShapeField As IGPValue = gpUtils.UnpackGPValue(gpParam_I_ShapeField)
+            Dim param_I_ShapeField As String = gpValue_I_ShapeField.GetAsText()
+            Dim gpParam_I_ShapeMField As IGPParameter = CType(paramvalues.Element(4), IGPParameter)
+            Dim gpValue_I_ShapeMField As IGPValue = gpUtils.UnpackGPValue(gpParam_I_ShapeMField)
+            Dim param_I_ShapeMField As String = gpValue_I_ShapeMField.GetAsText()
 
             ' Assumes paramvalues has at least as many elements as parameterInfoArray.
             For i As Integer = 0 To parameterInfoArray.Count - 1
@@ -305,8 +305,8 @@ Public Class LORBEVANPointToPolyline
                             Dim newFields As IFieldsEdit = clone.Clone
                             ' FindField returns -1 when the name is absent, including when the
                             ' parameter is empty.
-                            Dim fldIndex As Integer = newFields.FindField(param_I_AddSortField)
-                            Dim fldIndex2 As Integer = newFields.FindField(param_I_AddLineIDField)
+                            Dim fldIndex As Integer = newFields.FindField(param_I_ShapeField)
+                            Dim fldMIndex As Integer = newFields.FindField(param_I_ShapeMField)
 
                             Dim gpFields As IFields = Nothing
                             ' Picks the field rules by workspace kind. Any other kind is reported
@@ -343,7 +343,7 @@ Public Class LORBEVANPointToPolyline
                                 pNewField = New Field
                                 pNewField.Name_2 = "OBJECTID"
                                 pNewField.Type_2 = esriFieldType.esriFieldTypeOID
-                                newFields.AddField(CType(pNewField, IField))
+                                newFields.AddField(pNewField)
                             End If
                             ' The output value is cloned, changed and packed back, rather than
                             ' edited in place.
@@ -358,7 +358,7 @@ Public Class LORBEVANPointToPolyline
                                 t.HasZ = False
                             End If
                             ' M is enabled only when the element 4 field exists in the input.
-                            If Not fldIndex2 = -1 Then
+                            If Not fldMIndex = -1 Then
                                 t.HasM = True
                             Else
                                 t.HasM = False
@@ -528,11 +528,9 @@ Public Class LORBEVANPointToPolyline
             End If
             Dim sFrom As String = StringTable.GetString(139729)
             Dim sTitre As String = DisplayName
-            Dim sToolNameKey As String = StringTable.GetString(139784)
-            Dim bool As Boolean = True
             ' A status is shown before building. Both exit paths below close it with the 138699
             ' call.
-            MessageHelper.LogAction(sToolNameKey, sTitre, bool)
+            MessageHelper.LogAction(StringTable.GetString(139784), sTitre, True)
             ' Argument order must match TableBuilder.PBLToplPLfromFC. The geometry token
             ' replacements above travel in the shape field slots.
             pFeC = TableBuilder.PBLToplPLfromFC(inputFC, param_I_Output, param_I_AddSortField, param_I_AddLineIDField, StringTable.GetString(8981), param_I_ShapeField, param_I_ShapeMField, param_I_AddPolygonIDField)
