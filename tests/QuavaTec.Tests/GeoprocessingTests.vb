@@ -48,7 +48,7 @@ Public Class GeoprocessingTests
 
         Dim lines As String = Shapes("lines", "LINESTRING (0 0, 3 4)")
         Assert.Equal("148846148865", Run("2109", lines, "68985").Item2.GetMessage(1).Description)
-        Assert.False(FeatureValidator.gk(New ShapefileWorkspace(Folder).OpenFeatureClass("lines"), "68985"))
+        Assert.False(FeatureValidator.AddGeometryFields(New ShapefileWorkspace(Folder).OpenFeatureClass("lines"), "68985"))
     End Sub
 
     <Fact>

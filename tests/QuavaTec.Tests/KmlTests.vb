@@ -79,7 +79,7 @@ Public Class KmlTests
         Assert.Equal(9.0, corner(0), 6)
         Assert.Equal(46.9535, corner(1), 4)
         Assert.Equal({"polys_n", "pts_n"}, doc.Descendants(Kml + "Style").Select(Function(s) s.Attribute("id").Value).ToArray())
-        Assert.Contains("first 101 features", IO.File.ReadAllText(AppPaths.fg))
+        Assert.Contains("first 101 features", IO.File.ReadAllText(AppPaths.LogFilePath))
     End Sub
 
     <Fact>
@@ -154,7 +154,7 @@ Public Class KmlTests
             CType(focus.Layer(i), ESRI.ArcGIS.Carto.IGeoFeatureLayer).Renderer = renderers(focus.Layer(i).Name)
         Next
         Dim kmz As String = IO.Path.Combine(Folder, "out.kmz")
-        Dim logged As Integer = If(IO.File.Exists(AppPaths.fg), IO.File.ReadAllText(AppPaths.fg).Length, 0)
+        Dim logged As Integer = If(IO.File.Exists(AppPaths.LogFilePath), IO.File.ReadAllText(AppPaths.LogFilePath).Length, 0)
         Assert.Equal("The layers were exported.", Export(kmz, Sub(w) w.VisibleOption.Checked = True))
 
         Dim text = Function(f As XElement) f.Element(Kml + "name").Value & ":" & String.Join(",", f.Elements(Kml + "Placemark").Select(Function(p) p.Element(Kml + "name").Value))
@@ -164,7 +164,7 @@ Public Class KmlTests
         Assert.Equal({"A:north-towns1,north-towns3", "B:north-towns0", "Default:north-towns2"}, layers(1).Elements(Kml + "Folder").Select(text).ToArray())
         ' Depths outside the classes (none, and above the last break) are written straight into the layer's folder.
         Assert.Equal({"low:depths0", "high:depths1"}, layers(0).Elements(Kml + "Folder").Select(text).ToArray())
-        Assert.DoesNotContain(g_oMsg.getMessage("toGoogleWizard79"), IO.File.ReadAllText(AppPaths.fg).Substring(logged))
+        Assert.DoesNotContain(g_oMsg.getMessage("toGoogleWizard79"), IO.File.ReadAllText(AppPaths.LogFilePath).Substring(logged))
     End Sub
 
     <Fact>

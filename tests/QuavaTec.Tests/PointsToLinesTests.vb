@@ -26,7 +26,7 @@ Public Class PointsToLinesTests
     <Fact>
     Public Sub PolylineBuilderJoinsEachGroupInOrderWithZFromThePointsAndMFromAField()
         Dim pOut As String = IO.Path.Combine(Folder, "lines.shp")
-        Assert.NotNull(TableBuilder.PBLToplPLfromFC(Open(Points()), pOut, "SEQ", "", "8981", "71206", "ELEV", "GRP"))
+        Assert.NotNull(TableBuilder.PointToPolyline(Open(Points()), pOut, "SEQ", "", "8981", "71206", "ELEV", "GRP"))
         Dim lines = Shapefile.ReadAllFeatures(pOut)
         Assert.Equal("0,0,1,10 10,0,2,20 10,10,3,30 0,10,4,40", Vertices(lines(0)))
         Assert.Equal("30,0,6,60 20,0,5,50 25,8,7,70", Vertices(lines(1)))
@@ -70,7 +70,7 @@ Public Class PointsToLinesTests
         Dim pPoints As String = Points()
         Dim r = GeoprocessingTests.Run("2138", pPoints, pOut, "SEQ")
         Assert.Equal(0, r.Item3.Count)
-        Assert.NotNull(TableBuilder.PBLToplPLfromFC(Open(pPoints), pOut, "SEQ", "", "8981", "", "", ""))
+        Assert.NotNull(TableBuilder.PointToPolyline(Open(pPoints), pOut, "SEQ", "", "8981", "", "", ""))
         ErrorReporter.ClearErrors()
         Dim pMessages As New GPMessages
         Dim pTool As ESRI.ArcGIS.Geoprocessing.IGPFunction = New QuavaTec.FunctionFactory().GetFunction("2138")

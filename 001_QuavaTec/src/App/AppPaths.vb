@@ -4,7 +4,7 @@ Module AppPaths
     ''' <summary>
     ''' The log file is kept in the application's own directory.
     ''' </summary>
-    Friend fg As String = My.Application.Info.DirectoryPath + "\VelriVan.log"
+    Friend LogFilePath As String = My.Application.Info.DirectoryPath + "\VelriVan.log"
     Dim fh As Boolean = False
 
 End Module

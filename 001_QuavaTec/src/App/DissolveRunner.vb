@@ -107,8 +107,8 @@ Public Module DissolveRunner
     ''' <summary>
     ''' Adds to the polygon class the four Double fields the polygon characteristics tool previews
     ''' (strings 69603, 74762, 98096, 98113; an existing field of the name is kept) and fills them for
-    ''' every feature, rounded to precision decimals: the perimeter (as FeatureValidator.gk measures
-    ''' keyword 68940), the compactness perimeter / (2 √(π area)), 1 for a circle and null without
+    ''' every feature, rounded to precision decimals: the perimeter (as
+    ''' FeatureValidator.AddGeometryFields measures keyword 68940), the compactness perimeter / (2 √(π area)), 1 for a circle and null without
     ''' area, the number of vertices (the closing one not counted twice) and the number of parts
     ''' (outer rings). False on failure.
     ''' </summary>

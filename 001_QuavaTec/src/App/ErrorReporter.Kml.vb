@@ -32,7 +32,7 @@ Partial Public Module ErrorReporter
     End Structure
 
     ''' <summary>Whether the class's shapes carry heights (its shape field has Z).</summary>
-    Public Function IsCurveLayer(ByVal fc As ESRI.ArcGIS.Geodatabase.IFeatureClass) As Boolean
+    Public Function IsZAwareClass(ByVal fc As ESRI.ArcGIS.Geodatabase.IFeatureClass) As Boolean
         Return fc.Fields.Field(fc.FindField(fc.ShapeFieldName)).GeometryDef.HasZ
     End Function
 

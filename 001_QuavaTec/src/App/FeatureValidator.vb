@@ -10,7 +10,7 @@ Partial Public Module FeatureValidator
     ''' last vertex (X and Y each), 68940 the length (of a polygon, its perimeter). Polygons: 68953
     ''' the centroid, 68970 a point inside (X and Y each), 68985 the area.
     ''' </summary>
-    Public Function gk(ByVal fc As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByVal keyword As String) As Boolean
+    Public Function AddGeometryFields(ByVal fc As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByVal keyword As String) As Boolean
         Try
             Dim pFields As Integer() = MeasureFields(keyword, fc.ShapeType)
             If pFields Is Nothing Then Return False

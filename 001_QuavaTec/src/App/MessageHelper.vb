@@ -6,7 +6,7 @@ Public Module MessageHelper
     ''' </summary>
     Public Function LogAction(ByVal message As String, ByVal caption As String, ByVal flag As Boolean) As Boolean
         Try
-            IO.File.AppendAllText(AppPaths.fg, Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & caption & vbTab & message & vbCrLf)
+            IO.File.AppendAllText(AppPaths.LogFilePath, Now.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & caption & vbTab & message & vbCrLf)
             Return True
         Catch ex As Exception
             Return False

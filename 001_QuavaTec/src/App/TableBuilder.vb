@@ -5,7 +5,7 @@ Partial Public Module TableBuilder
     ''' <summary>
     ''' One polyline per group of points (see BuildFromPoints); geometryToken is string 8981.
     ''' </summary>
-    Public Function PBLToplPLfromFC(ByVal points As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByVal outPath As String, ByVal orderField As String, ByVal partField As String, ByVal geometryToken As String, ByVal zSource As String, ByVal mSource As String, ByVal featureField As String) As ESRI.ArcGIS.Geodatabase.IFeatureClass
+    Public Function PointToPolyline(ByVal points As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByVal outPath As String, ByVal orderField As String, ByVal partField As String, ByVal geometryToken As String, ByVal zSource As String, ByVal mSource As String, ByVal featureField As String) As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Return BuildFromPoints(points, outPath, orderField, partField, geometryToken, zSource, mSource, featureField)
     End Function
 

@@ -426,8 +426,8 @@ Public Class LORBEVANCalculate
 
     ''' <summary>
     ''' Reads the layer at index 0 and the keyword at index 1. It stops early if the ToolConfig
-    ''' check fails or if FeatureValidator.gk rejects the feature class with that keyword. Progress
-    ''' messages are sent at the start and at the end.
+    ''' check fails or if FeatureValidator.AddGeometryFields rejects the feature class with that
+    ''' keyword. Progress messages are sent at the start and at the end.
     ''' </summary>
     Private Sub IGPFunction_Execute(ByVal paramvalues As IArray, ByVal trackcancel As ITrackCancel, ByVal envMgr As IGPEnvironmentManager, ByVal message As IGPMessages) Implements IGPFunction.Execute
         Dim inputClass As IFeatureClass = Nothing
@@ -446,8 +446,8 @@ Public Class LORBEVANCalculate
             End If
 
 
-            ' inputClass receives the feature class behind the layer, and FeatureValidator.gk
-            ' checks it later.
+            ' inputClass receives the feature class behind the layer, and
+            ' FeatureValidator.AddGeometryFields checks it later.
             m_cGP.DecodeFeatureLayer(input_fc_input, inputClass, Nothing)
 
             'obtain the output
@@ -474,10 +474,10 @@ Public Class LORBEVANCalculate
             Dim dispName As String = DisplayName
             MessageHelper.LogAction(StringTable.GetString(139784), dispName, True)
 
-            ' When gk returns False, an error is added, the failure message is shown, and the
-            ' closing message is still sent before exiting. Both paths end with the same closing
-            ' message.
-            If FeatureValidator.gk(inputClass, keyword) = False Then
+            ' When AddGeometryFields returns False, an error is added, the failure message is shown,
+            ' and the closing message is still sent before exiting. Both paths end with the same
+            ' closing message.
+            If FeatureValidator.AddGeometryFields(inputClass, keyword) = False Then
                 message.AddError(2, StringTable.GetString(138649) & dispName & featureName)
                 MessageHelper.LogAction(StringTable.GetString(138684), dispName, True)
                 MessageHelper.LogAction(StringTable.GetString(138699), "", False)

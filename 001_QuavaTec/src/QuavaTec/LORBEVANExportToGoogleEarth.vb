@@ -34,7 +34,7 @@ Public Class LORBEVANExportToGoogleEarth
     ''' <summary>
     ''' Set while validating parameter 0 and checked when validating parameter 5.
     ''' </summary>
-    Private isCurve As Boolean = False
+    Private isZAware As Boolean = False
 
 #Region "IGPFunction Implementations"
     Private ReadOnly Property DisplayName() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.DisplayName
@@ -467,10 +467,10 @@ Public Class LORBEVANExportToGoogleEarth
                                 etUtilities.PackGPValue(xyLabelValue, DirectCast(paramvalues.Element(14), IGPParameter))
                                 gpParameter.Enabled = False
                             End If
-                            ' isCurve is kept in a field and read by the index 5 check in this
+                            ' isZAware is kept in a field and read by the index 5 check in this
                             ' pass and in later calls. If parameter 0 is empty or missing, the
                             ' previous layer's value stays, initially False.
-                            isCurve = ErrorReporter.IsCurveLayer(_inputFeatureClass)
+                            isZAware = ErrorReporter.IsZAwareClass(_inputFeatureClass)
                         End If
                     ElseIf index = 1 Then
                         Dim outputLayerPath As String = output.GetAsText
@@ -531,7 +531,7 @@ Public Class LORBEVANExportToGoogleEarth
                             gpParameter.Enabled = True
                             ' The 63510 choice is accepted only when the input layer was found to
                             ' be a curve layer.
-                            If Not isCurve Then
+                            If Not isZAware Then
                                 _gpMessages.ReplaceError(index, 2, StringTable.GetString(155871))
                             End If
                         ElseIf ZFromValue = StringTable.GetString(63496) Then

@@ -531,9 +531,9 @@ Public Class LORBEVANPointToPolyline
             ' A status is shown before building. Both exit paths below close it with the 138699
             ' call.
             MessageHelper.LogAction(StringTable.GetString(139784), sTitre, True)
-            ' Argument order must match TableBuilder.PBLToplPLfromFC. The geometry token
+            ' Argument order must match TableBuilder.PointToPolyline. The geometry token
             ' replacements above travel in the shape field slots.
-            pFeC = TableBuilder.PBLToplPLfromFC(inputFC, param_I_Output, param_I_AddSortField, param_I_AddLineIDField, StringTable.GetString(8981), param_I_ShapeField, param_I_ShapeMField, param_I_AddPolygonIDField)
+            pFeC = TableBuilder.PointToPolyline(inputFC, param_I_Output, param_I_AddSortField, param_I_AddLineIDField, StringTable.GetString(8981), param_I_ShapeField, param_I_ShapeMField, param_I_AddPolygonIDField)
             ' Nothing signals that no output was created. This is reported as error 2 and closes
             ' the status.
             If pFeC Is Nothing Then

@@ -3,7 +3,7 @@ Namespace QuavaTec
 Public Class frmViewLog
     Public Sub New()
         InitializeComponent()
-        If IO.File.Exists(AppPaths.fg) Then txtlog.Text = IO.File.ReadAllText(AppPaths.fg)
+        If IO.File.Exists(AppPaths.LogFilePath) Then txtlog.Text = IO.File.ReadAllText(AppPaths.LogFilePath)
     End Sub
 End Class
 End Namespace
