@@ -108,9 +108,9 @@ Public Module DissolveRunner
     ''' Adds to the polygon class the four Double fields the polygon characteristics tool previews
     ''' (strings 69603, 74762, 98096, 98113; an existing field of the name is kept) and fills them for
     ''' every feature, rounded to precision decimals: the perimeter (as
-    ''' FeatureValidator.AddGeometryFields measures keyword 68940), the compactness perimeter / (2 √(π area)), 1 for a circle and null without
-    ''' area, the number of vertices (the closing one not counted twice) and the number of parts
-    ''' (outer rings). False on failure.
+    ''' FeatureValidator.AddGeometryFields measures keyword 68940), the compactness perimeter / (2 √(π
+    ''' area)), 1 for a circle and null without area, the number of vertices (the closing one not
+    ''' counted twice) and the number of parts (outer rings). False on failure.
     ''' </summary>
     Public Function Run(ByVal fc As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByVal precision As Short) As Boolean
         Try
