@@ -203,7 +203,7 @@ Namespace QuavaTec
                 End If
                 ' PrecisionTextBox accepts only integer keystrokes, and Next stays disabled while
                 ' it is empty.
-                Dim nGraphicSize As Integer = CInt(Me.PrecisionTextBox.Text)
+                Dim nDecimals As Integer = CInt(Me.PrecisionTextBox.Text)
                 Dim stypeDefaultLabel As String = String.Empty
                 Dim bSuccess As Boolean
                 Dim mycB As New ResultDialog
@@ -213,7 +213,7 @@ Namespace QuavaTec
 
                 ' m_layerList is passed as pLayerList, so exportOutput updates the wizard's own
                 ' collection.
-                bSuccess = exportOutput(sdocName, sDocDesc, sDocFolder, spatialRel, nGraphicSize, Me.LayersTable, m_layerList)
+                bSuccess = exportOutput(sdocName, sDocDesc, sDocFolder, spatialRel, nDecimals, Me.LayersTable, m_layerList)
                 If bSuccess Then
                     mycB.lblText.Text = g_oMsg.getMessage("completeExp")
                     sUserName = g_oMsg.getMessage("completeMessage")
@@ -461,7 +461,7 @@ ExitLoop:
         End Function
 
         Private Function exportOutput(ByVal usrName As String, ByVal usrDesc As String, ByVal directoryName As String,
-        ByVal effectPart As String, ByVal graphicSize As Integer, ByRef pLayersTable As DataTable, ByRef pLayerList As Collection) As Boolean
+        ByVal effectPart As String, ByVal nDecimals As Integer, ByRef pLayersTable As DataTable, ByRef pLayerList As Collection) As Boolean
             Dim bSuccess As Boolean
             Dim pApp As IApplication = ApplicationHost.ArcApplication
             Dim pFeatLayer As IFeatureLayer
@@ -669,42 +669,40 @@ ExitLoop:
                         End If
                         'now ok we need to get the z if any
 
-                        Dim zPresent As Double = 0
-                        Dim zOptions As String = String.Empty
-                        Dim zMode As String = g_oMsg.getMessage("vb112")
-                        Dim sOption As String = g_oMsg.getMessage("vb112")
+                        Dim dZValue As Double = 0
+                        Dim sAltitudeMode As String = String.Empty
+                        Dim sExtrude As String = g_oMsg.getMessage("vb112")
+                        Dim sTessellate As String = g_oMsg.getMessage("vb112")
                         ' For toGoogleWizard67 the Z value cell holds a number typed in the grid,
                         ' set to the vb112 text when not numeric. It is parsed here as a constant
                         ' height.
                         If cLayerDef.layerZFrom = g_oMsg.getMessage("toGoogleWizard67") Then
-                            zPresent = CDbl(cLayerDef.layerZValue)
+                            dZValue = CDbl(cLayerDef.layerZValue)
                         End If
                         ' Altitude modes ETGeoKMLCommon111 and ETGeoKMLCommon113 allow extrusion.
                         ' Any other mode, and a Z From of label47, give toGoogleWizard56 with
-                        ' sOption set instead.
+                        ' sTessellate set instead.
                         If Not cLayerDef.layerZFrom = g_oMsg.getMessage("label47") Then 'none
                             If cLayerDef.settingAltitude = g_oMsg.getMessage("ETGeoKMLCommon111") Then
-                                zOptions = g_oMsg.getMessage("toGoogleWizard54")
+                                sAltitudeMode = g_oMsg.getMessage("toGoogleWizard54")
                                 If cLayerDef.bExtrude Then
-                                    zMode = g_oMsg.getMessage("ETGeoKMLCommon158")
+                                    sExtrude = g_oMsg.getMessage("ETGeoKMLCommon158")
                                 End If
                             ElseIf cLayerDef.settingAltitude = g_oMsg.getMessage("ETGeoKMLCommon113") Then
-                                zOptions = g_oMsg.getMessage("toGoogleWizard55")
+                                sAltitudeMode = g_oMsg.getMessage("toGoogleWizard55")
                                 If cLayerDef.bExtrude Then
-                                    zMode = g_oMsg.getMessage("ETGeoKMLCommon158")
+                                    sExtrude = g_oMsg.getMessage("ETGeoKMLCommon158")
                                 End If
                             Else
-                                zOptions = g_oMsg.getMessage("toGoogleWizard56")
-                                sOption = g_oMsg.getMessage("ETGeoKMLCommon158")
+                                sAltitudeMode = g_oMsg.getMessage("toGoogleWizard56")
+                                sTessellate = g_oMsg.getMessage("ETGeoKMLCommon158")
                             End If
                         Else
-                            zOptions = g_oMsg.getMessage("toGoogleWizard56")
-                            sOption = g_oMsg.getMessage("ETGeoKMLCommon158")
+                            sAltitudeMode = g_oMsg.getMessage("toGoogleWizard56")
+                            sTessellate = g_oMsg.getMessage("ETGeoKMLCommon158")
                         End If
                         Dim layerlabelCoords As New Collection
-                        ' Arguments are positional: zOptions arrives in subExportLayer as
-                        ' zExtrude, zMode as bExtrude, and sOption as zMode.
-                        Call subExportLayer(cLayerDef, pFeatCursor, numLayerFeatures, writer, graphicSize, zPresent, zOptions, zMode, sOption, layerlabelCoords)
+                        Call subExportLayer(cLayerDef, pFeatCursor, numLayerFeatures, writer, nDecimals, dZValue, sAltitudeMode, sExtrude, sTessellate, layerlabelCoords)
                         ErrorReporter.ReleaseComObject(pFeatCursor)
                     End If
                 Next
@@ -1490,9 +1488,9 @@ ExitLoop:
         Private Sub subExportLayer(ByRef cLayerDef As ErrorReporter.KmlLayerSettings,
         ByRef pFCursor As IFeatureCursor, ByVal numFeatures As Integer,
         ByRef writer As System.Xml.XmlTextWriter,
-        ByVal graphicSize As Integer,
+        ByVal nDecimals As Integer,
         ByVal zValue As Double,
-        ByVal zExtrude As String, ByVal bExtrude As String, ByVal zMode As String,
+        ByVal sAltitudeMode As String, ByVal sExtrude As String, ByVal sTessellate As String,
         ByRef layerlabels As Collection)
             'each layer gets its own folder, with a sub folder for each style if the layer is symbolized by attribute
             Try
@@ -1554,8 +1552,8 @@ ExitLoop:
                         End If
                     End If
 
-                    ErrorReporter.CreateKMLFeature(nextFeature, cLayerDef, writer, graphicSize,
-                    zValue, zExtrude, bExtrude, zMode, labelString, m_WGS84CS)
+                    ErrorReporter.CreateKMLFeature(nextFeature, cLayerDef, writer, nDecimals,
+                    zValue, sAltitudeMode, sExtrude, sTessellate, labelString, m_WGS84CS)
 
                     iCnt = iCnt + 1
                     If Not m_CompressFiles Then
