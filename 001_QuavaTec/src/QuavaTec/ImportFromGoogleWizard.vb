@@ -255,10 +255,10 @@ Public Class ImportFromGoogleWizard
     ''' Imports the given file (plain or compressed archive) into feature classes of the target workspace.
     ''' </summary>
     Friend Function ImportFile(ByVal fileName As String, _
-                      ByVal nameCyc As String, _
-                      ByVal featType As String, _
+                      ByVal wsName As String, _
+                      ByVal wsCategory As String, _
                       ByVal bLoadLayer As Boolean, _
-                      ByVal pFading As IMap) As Boolean
+                      ByVal pMap As IMap) As Boolean
         ' The reader skips whitespace and comments, so loaded nodes contain only elements and
         ' text. getPolygon relies on this when it casts each child to XmlElement. CloseInput
         ' releases the file when the Using block ends.
@@ -353,7 +353,7 @@ Public Class ImportFromGoogleWizard
                 ' Only the root's first child is searched. Its later siblings are not visited.
                 rootNode = root.FirstChild
                 'this procedure contains the conversion itself
-                Dim bformatGoogle As Boolean = Me.searchNodes(rootNode, nameCyc, featType)
+                Dim bformatGoogle As Boolean = Me.searchNodes(rootNode, wsName, wsCategory)
             Next strXMLFileName
             'Selected Data into Mapdocument
             If bLoadLayer Then
@@ -362,13 +362,13 @@ Public Class ImportFromGoogleWizard
                 For Each wsLayerS As String In m_outputWS.Keys
                     Dim fc As IFeatureClass = m_outputWS(wsLayerS)
                     'Add Layer to the map
-                    Dim docMA As IActiveView = pFading
+                    Dim docMA As IActiveView = pMap
                     '
                     Dim pLayer As IFeatureLayer = New FeatureLayer
                     pLayer.FeatureClass = fc
                     pLayer.Name = pLayer.FeatureClass.AliasName
                     '
-                    pFading.AddLayer(pLayer)
+                    pMap.AddLayer(pLayer)
                     docMA.Refresh()
                 Next wsLayerS
             End If
@@ -410,7 +410,7 @@ Public Class ImportFromGoogleWizard
     ''' features. Error counters and the progress dialog belong to each call; all member state is
     ''' shared across recursion.
     ''' </summary>
-    Private Function searchNodes(ByRef documentNode As Xml.XmlNode, ByVal nameCyc As String, ByVal featType As String) As Boolean
+    Private Function searchNodes(ByRef documentNode As Xml.XmlNode, ByVal wsName As String, ByVal wsCategory As String) As Boolean
         Dim xNsmg2 As New Xml.XmlNamespaceManager(Me.m_xNsmg)
         xNsmg2.AddNamespace(StringTable.GetString(156274), Me.m_wsGoogle)
 
@@ -509,7 +509,7 @@ Public Class ImportFromGoogleWizard
                     If Not m_bSilentMode And m_iErrFeat > 100 Then
                         GoTo ExitFor
                     End If
-                    Dim bFound As Boolean = Me.searchNodes(pXMLFolder, nameCyc, featType)
+                    Dim bFound As Boolean = Me.searchNodes(pXMLFolder, wsName, wsCategory)
 ExitFor:
                 ElseIf pXMLFolder.Name = StringTable.GetString(63374) Or m_listSubName.Contains(pXMLFolder.Name) Then
                     pStepPro.Message = StringTable.GetString(221707) & wsDocName & StringTable.GetString(62321) & iCounter.ToString & StringTable.GetString(55739) & anzahl.ToString & StringTable.GetString(221724)
@@ -692,7 +692,7 @@ ExitFor:
                             If m_outputWS.ContainsKey(pLayerWSName) Then
                                 pFeatCl = m_outputWS(pLayerWSName)
                             Else
-                                pFeatCl = Me.createGoogleOutputShape(nameCyc, featType, wsDocName, _geomType, wsFolderName, wsDictKind)
+                                pFeatCl = Me.createGoogleOutputShape(wsName, wsCategory, wsDocName, _geomType, wsFolderName, wsDictKind)
                                 m_outputWS.Add(pLayerWSName, pFeatCl)
                             End If
                             If Not wsFolderName = String.Empty Then
@@ -713,7 +713,7 @@ ExitFor:
                         If m_outputWS.ContainsKey(pLayerWSName) Then
                             pFeatCl = m_outputWS(pLayerWSName)
                         Else
-                            pFeatCl = Me.createGoogleOutputShape(nameCyc, featType, wsDocName, fldStyleUrl, wsFolderName, wsDictKind)
+                            pFeatCl = Me.createGoogleOutputShape(wsName, wsCategory, wsDocName, fldStyleUrl, wsFolderName, wsDictKind)
                             m_outputWS.Add(pLayerWSName, pFeatCl)
                         End If
                         If Not wsFolderName = String.Empty Then
@@ -978,8 +978,8 @@ ExitFor:
 
 #Region "Output Creation"
 
-    Private Function createGoogleOutputShape(ByVal FileEx As String,
-                                     ByVal nameAtt As String,
+    Private Function createGoogleOutputShape(ByVal wsName As String,
+                                     ByVal wsCategory As String,
                                      ByVal wsDocName As String,
                                      ByVal geomType As String,
                                      ByVal schemaKey As String,
@@ -1006,17 +1006,17 @@ ExitFor:
             pSrs3.SetZDomain(-1000000, 1000000)
             Dim pWorkspaceFactory As IWorkspaceFactory = Nothing
             'check the Workspace file GDB or SHP connection
-            If nameAtt = StringTable.GetString(113105) Or nameAtt = StringTable.GetString(113138) Then
-                If nameAtt = StringTable.GetString(113105) Then
+            If wsCategory = StringTable.GetString(113105) Or wsCategory = StringTable.GetString(113138) Then
+                If wsCategory = StringTable.GetString(113105) Then
                     pType = ApplicationHost.GetTypeFromProgID(StringTable.GetString(53752))
                     pObject = Activator.CreateInstance(pType)
                     pWorkspaceFactory = CType(pObject, IWorkspaceFactory)
-                ElseIf nameAtt = StringTable.GetString(113138) Then
+                ElseIf wsCategory = StringTable.GetString(113138) Then
                     pType = ApplicationHost.GetTypeFromProgID(StringTable.GetString(53660))
                     pObject = Activator.CreateInstance(pType)
                     pWorkspaceFactory = CType(pObject, IWorkspaceFactory)
                 End If
-                pFeatureWorkspace = pWorkspaceFactory.OpenFromFile(FileEx, 0)
+                pFeatureWorkspace = pWorkspaceFactory.OpenFromFile(wsName, 0)
                 Dim pWorkspace2 As IWorkspace2 = pFeatureWorkspace
                 'find a free featureclass name
                 wsSourcWS = wsDocName
@@ -1032,7 +1032,7 @@ ExitFor:
                         bExists = pWorkspace2.NameExists(esriDatasetType.esriDTFeatureClass, wsSourcWS)
                     Loop
                 End If
-            ElseIf nameAtt = StringTable.GetString(113092) Then
+            ElseIf wsCategory = StringTable.GetString(113092) Then
                 'Shapefile
                 pType = ApplicationHost.GetTypeFromProgID(StringTable.GetString(53560))
                 pObject = Activator.CreateInstance(pType)
@@ -1041,18 +1041,18 @@ ExitFor:
                 wsSourcWS = wsDocName
                 ' For shapefiles the probe is on the file path (folder, separator, name,
                 ' extension) rather than on the dataset name.
-                wsDocWS = FileEx & StringTable.GetString(221455) & wsDocName & StringTable.GetString(54089)
+                wsDocWS = wsName & StringTable.GetString(221455) & wsDocName & StringTable.GetString(54089)
                 bExists = FieldHelper.FileExists(wsDocWS)
                 If bExists Then
                     Dim iCounter As Integer = 0
                     Do While bExists
                         iCounter += 1
                         wsSourcWS = wsDocName & iCounter
-                        wsDocWS = FileEx & StringTable.GetString(221455) & wsSourcWS & StringTable.GetString(54089)
+                        wsDocWS = wsName & StringTable.GetString(221455) & wsSourcWS & StringTable.GetString(54089)
                         bExists = FieldHelper.FileExists(wsDocWS)
                     Loop
                 End If
-                pFeatureWorkspace = pWorkspaceFactory.OpenFromFile(FileEx, 0)
+                pFeatureWorkspace = pWorkspaceFactory.OpenFromFile(wsName, 0)
             End If
             'Create the required fields
             Dim pFields As IFields = New Fields
@@ -1109,7 +1109,7 @@ ExitFor:
                         ' The renamed dictionary is written back into m_pGSroot or m_pGSsub below.
                         ' searchNodes reads the schema dictionary only after this call, so the
                         ' field names exist before any feature is inserted.
-                        simpledata = copyNiceDict(simpledata, nameAtt)
+                        simpledata = copyNiceDict(simpledata, wsCategory)
                         'Make fields now
                         For Each var As String In simpledata.Keys
                             Dim wsFieldName As String = var
@@ -1165,17 +1165,17 @@ ExitFor:
     ''' the value as "type&lt;sep&gt;fieldname", which createGoogleOutputShape and
     ''' insertMeasureGoogleShape both split.
     ''' </summary>
-    Private Function copyNiceDict(ByRef originalDictcolor As Dictionary(Of String, String), ByRef textStyle As String) As Dictionary(Of String, String)
+    Private Function copyNiceDict(ByRef originalDict As Dictionary(Of String, String), ByRef wsCategory As String) As Dictionary(Of String, String)
         Dim sFldvalue As String = String.Empty 'neuer Name
         Dim ilisSt As New List(Of String)
         Dim nicedict As New Dictionary(Of String, String) 'Original Feldername, Wert + neuer Kurzname
-        For Each var As String In originalDictcolor.Keys
+        For Each var As String In originalDict.Keys
             Dim reaAll As String = System.Text.RegularExpressions.Regex.Replace(var, StringTable.GetString(221675), StringTable.GetString(54621))
             ' In the shapefile category, cleaned names longer than 10 characters are cut to 10,
             ' the field name limit of the shapefile format. The reserved-name checks below apply
             ' only to names of 10 characters or fewer.
             If Len(reaAll) > 10 Then
-                If textStyle = StringTable.GetString(113092) Then
+                If wsCategory = StringTable.GetString(113092) Then
                     'cut the longName
                     sFldvalue = Strings.Left(reaAll, 10)
                 Else
@@ -1204,7 +1204,7 @@ ExitFor:
             If ilisSt.Contains(sFldvalue) Then
                 Dim z As Integer = 1
                 Do While ilisSt.Contains(sFldvalue)
-                    If textStyle = StringTable.GetString(113092) Then
+                    If wsCategory = StringTable.GetString(113092) Then
                         'cut the longName
                         sFldvalue = Strings.Left(reaAll, 8) & z
                     Else
@@ -1218,8 +1218,7 @@ ExitFor:
             End If
             '
             ilisSt.Add(sFldvalue)
-            Dim wsMy As String = originalDictcolor(var)
-            nicedict.Add(var, wsMy & StringTable.GetString(52233) & sFldvalue)
+            nicedict.Add(var, originalDict(var) & StringTable.GetString(52233) & sFldvalue)
         Next var
         Return nicedict
     End Function
