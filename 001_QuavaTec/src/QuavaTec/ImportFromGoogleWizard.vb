@@ -857,7 +857,7 @@ ExitFor:
     ''' give X 8.5, Y 47.3, Z 420.
     ''' </summary>
     Private Function setGotCoord(ByRef strcoordinate As String) As IPointCollection
-        Dim ziel As Double, referenz As Double, bParse As Boolean, bParsez As Double
+        Dim dX As Double, dY As Double, bParse As Boolean, dZ As Double
         Dim bValid As Boolean
         ' The invariant culture keeps the decimal point independent of the user's locale.
         Dim pOprovider As System.IFormatProvider = System.Globalization.CultureInfo.InvariantCulture
@@ -877,7 +877,7 @@ ExitFor:
                         ' Tuples with fewer than two components are skipped. Z is read only when
                         ' there are exactly three, and an unparsable Z becomes 0.
                         If UBound(arrayCoord) > 0 Then
-                            bParse = Double.TryParse(arrayCoord(0), System.Globalization.NumberStyles.Any, pOprovider, ziel) And Double.TryParse(arrayCoord(1), System.Globalization.NumberStyles.Any, pOprovider, referenz)
+                            bParse = Double.TryParse(arrayCoord(0), System.Globalization.NumberStyles.Any, pOprovider, dX) And Double.TryParse(arrayCoord(1), System.Globalization.NumberStyles.Any, pOprovider, dY)
                             If bParse Then
                                 bValid = True
                             Else
@@ -889,21 +889,21 @@ ExitFor:
                         End If
                         If bValid Then
                             If UBound(arrayCoord) = 2 Then
-                                bParse = Double.TryParse(arrayCoord(2), System.Globalization.NumberStyles.Any, pOprovider, bParsez)
+                                bParse = Double.TryParse(arrayCoord(2), System.Globalization.NumberStyles.Any, pOprovider, dZ)
                                 If bParse Then
                                     'Nothing 
                                 Else
-                                    bParsez = 0.0
+                                    dZ = 0.0
                                 End If
                             Else
-                                bParsez = 0.0
+                                dZ = 0.0
                             End If
                             'Create the new coordinate with attribute Z
                             Dim _iPoint As IPoint = New ESRI.ArcGIS.Geometry.Point
-                            _iPoint.PutCoords(ziel, referenz)
+                            _iPoint.PutCoords(dX, dY)
                             Dim _izawareAttentPoint As IZAware = _iPoint
                             _izawareAttentPoint.ZAware = True
-                            _iPoint.Z = bParsez
+                            _iPoint.Z = dZ
                             _pPolylineColl.AddPoint(_iPoint)
                         End If
                     End If
@@ -1272,20 +1272,20 @@ ExitFor:
     ''' Writes exactly one feature per call. The insert cursor is opened, flushed and released each
     ''' time. Any exception reports the error and skips the feature.
     ''' </summary>
-    Private Sub insertMeasureGoogleShape(ByVal pNewShapeclass As IFeatureClass, ByVal messType As String, ByVal subName As String, ByVal textstyle As String, ByVal _pGeoCol As IGeometryCollection, ByRef pAttributeFields As Dictionary(Of String, String), ByRef pSchemaFields As Dictionary(Of String, String))
+    Private Sub insertMeasureGoogleShape(ByVal pNewShapeclass As IFeatureClass, ByVal geomType As String, ByVal subName As String, ByVal textstyle As String, ByVal _pGeoCol As IGeometryCollection, ByRef pAttributeFields As Dictionary(Of String, String), ByRef pSchemaFields As Dictionary(Of String, String))
         Dim growset As IFeatureCursor = Nothing
         Dim rowbuffer As IFeatureBuffer = Nothing
         Dim wsLayerSetField As IField = Nothing
         '
         Try
             Dim tStart As Double = DateAndTime.Timer
-            Dim iWsLayFld As Integer = pNewShapeclass.FindField(StringTable.GetString(222722))
-            Dim inamefieldtype As Integer = pNewShapeclass.FindField(StringTable.GetString(222737))
+            Dim iSubNameField As Integer = pNewShapeclass.FindField(StringTable.GetString(222722))
+            Dim iTextStyleField As Integer = pNewShapeclass.FindField(StringTable.GetString(222737))
             '
             growset = pNewShapeclass.Insert(True)
             rowbuffer = pNewShapeclass.CreateFeatureBuffer
             'Point Line oder Poly
-            If messType = StringTable.GetString(16102) Then
+            If geomType = StringTable.GetString(16102) Then
                 Dim _pPoint As IPoint = New ESRI.ArcGIS.Geometry.Point
                 ' Only the first geometry of the point collection is used. An empty point leaves
                 ' the feature without a shape.
@@ -1301,7 +1301,7 @@ ExitFor:
                     End If
                     rowbuffer.Shape = _pPoint
                 End If
-            ElseIf messType = StringTable.GetString(8981) Then
+            ElseIf geomType = StringTable.GetString(8981) Then
                 Dim _pPolyline As IPolyline = New Polyline
                 Dim _pPolyLineColl As IPointCollection = New Polyline
                 For p As Integer = 0 To _pGeoCol.GeometryCount - 1
@@ -1312,7 +1312,7 @@ ExitFor:
                 Dim izaw As IZAware = _pPolyline
                 izaw.ZAware = True
                 rowbuffer.Shape = _pPolyline
-            ElseIf messType = StringTable.GetString(8814) Then
+            ElseIf geomType = StringTable.GetString(8814) Then
                 Dim _pPolygon As IPolygon = New Polygon
                 Dim _pPolygonColl As IGeometryCollection = New Polygon
                 'Aus den einzelnen Komponenten wird hier das Polygon zusammengebaut
@@ -1350,11 +1350,11 @@ ExitFor:
             End If
             Dim tEnd As Double = DateAndTime.Timer
             m_dRuntime += (tEnd - tStart)
-            If iWsLayFld <> -1 Then
-                rowbuffer.Value(iWsLayFld) = subName
+            If iSubNameField <> -1 Then
+                rowbuffer.Value(iSubNameField) = subName
             End If
-            If inamefieldtype <> -1 Then
-                rowbuffer.Value(inamefieldtype) = textstyle
+            If iTextStyleField <> -1 Then
+                rowbuffer.Value(iTextStyleField) = textstyle
             End If
             'Auch Attribute einspielen
             If Not (pAttributeFields Is Nothing) Then
