@@ -108,14 +108,14 @@ Public Class ImportFromGoogleWizard
         End Select
     End Sub
 
-    Private Sub con_HelpClick() Handles WizardControl.HelpClick
+    Private Sub WizardControl_HelpClick() Handles WizardControl.HelpClick
         HelpLauncher.ShowHelp(Me.Handle.ToInt32, StringTable.GetString(221162))
     End Sub
 
     ''' <summary>
     ''' Answering No keeps the wizard open.
     ''' </summary>
-    Private Sub ContextMenu_CancelClick() Handles WizardControl.CancelClick
+    Private Sub WizardControl_CancelClick() Handles WizardControl.CancelClick
         'Abbruch des Wizards und schließen
         Dim x As MsgBoxResult = MsgBox(StringTable.GetString(180663), MsgBoxStyle.Question + MsgBoxStyle.YesNo, StringTable.GetString(180748))
         If x = MsgBoxResult.Yes Then
@@ -132,7 +132,7 @@ Public Class ImportFromGoogleWizard
     ''' <summary>
     ''' Runs the import synchronously, shows the result dialog, then closes the wizard.
     ''' </summary>
-    Private Sub con_FinishClick() Handles WizardControl.FinishClick
+    Private Sub WizardControl_FinishClick() Handles WizardControl.FinishClick
         'finish
         Dim pApp As IApplication = ApplicationHost.ArcApplication
         Dim pMap As IMap
@@ -196,7 +196,7 @@ Public Class ImportFromGoogleWizard
     ''' Output controls appear only after an input file is chosen. autoSetWS runs even on cancel, so
     ''' Finish matches the current state.
     ''' </summary>
-    Private Sub cmdImportFile_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdInput.Click
+    Private Sub cmdInput_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdInput.Click
         Try
             Me.FileOpenDialog.Filter = StringTable.GetString(221213)
         Catch ex As ArgumentException
