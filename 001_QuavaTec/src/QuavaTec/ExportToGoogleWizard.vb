@@ -97,21 +97,21 @@ Namespace QuavaTec
 
             ' The second argument is the index into SymbolImages, so the list items, the images
             ' and the dictionary entries above line up by number, 0 to 11.
-            Dim GoogleStyleItem As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol0"), 0)
-            Dim ModelItem As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol1"), 1)
-            Dim GeomItem As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol2"), 2)
-            Dim PatchItem As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol3"), 3)
-            Dim tfrcEntry1 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol4"), 4)
-            Dim tfrcEntry2 As ListViewItem = New ListViewItem(g_oMsg.getMessage("shapePolygon"), 5)
-            Dim tfrcEntry3 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol6"), 6)
-            Dim Item10 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol7"), 7)
-            Dim PropItem1 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol8"), 8)
-            Dim ModelItem1 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol9"), 9)
-            Dim PatchItem1 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol10"), 10)
-            Dim BodyItem As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol11"), 11)
+            Dim symbolItem0 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol0"), 0)
+            Dim symbolItem1 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol1"), 1)
+            Dim symbolItem2 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol2"), 2)
+            Dim symbolItem3 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol3"), 3)
+            Dim symbolItem4 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol4"), 4)
+            Dim symbolItem5 As ListViewItem = New ListViewItem(g_oMsg.getMessage("shapePolygon"), 5)
+            Dim symbolItem6 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol6"), 6)
+            Dim symbolItem7 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol7"), 7)
+            Dim symbolItem8 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol8"), 8)
+            Dim symbolItem9 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol9"), 9)
+            Dim symbolItem10 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol10"), 10)
+            Dim symbolItem11 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol11"), 11)
 
             Me.SymbolsList.Columns.Add("", -2, HorizontalAlignment.Left)
-            Me.SymbolsList.Items.AddRange(New ListViewItem() {GoogleStyleItem, ModelItem, GeomItem, PatchItem, tfrcEntry1, tfrcEntry2, tfrcEntry3, Item10, PropItem1, ModelItem1, PatchItem1, BodyItem})
+            Me.SymbolsList.Items.AddRange(New ListViewItem() {symbolItem0, symbolItem1, symbolItem2, symbolItem3, symbolItem4, symbolItem5, symbolItem6, symbolItem7, symbolItem8, symbolItem9, symbolItem10, symbolItem11})
             ' With more than five rows the grid keeps its height and three columns are narrowed.
             ' Otherwise the grid shrinks to fit at 20 pixels per row plus 22, so three rows give
             ' 82.
