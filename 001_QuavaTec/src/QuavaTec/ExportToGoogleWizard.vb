@@ -187,7 +187,7 @@ Namespace QuavaTec
                 Dim sDlgTitle As String = Me.Text
                 Dim sdocName As String = Me.NameTextBox.Text
                 Dim sDocDesc As String = Me.DescriptionTextBox.Text
-                Dim sDocFolder As String = Me.txtResult.Text
+                Dim sOutputPath As String = Me.txtResult.Text
                 Dim spatialRel As String = String.Empty
                 ' The option text chosen here is compared again in exportOutput. The All text
                 ' matches none of its branches, so that option falls through to exporting every
@@ -213,7 +213,7 @@ Namespace QuavaTec
 
                 ' m_layerList is passed as pLayerList, so exportOutput updates the wizard's own
                 ' collection.
-                bSuccess = exportOutput(sdocName, sDocDesc, sDocFolder, spatialRel, nDecimals, Me.LayersTable, m_layerList)
+                bSuccess = exportOutput(sdocName, sDocDesc, sOutputPath, spatialRel, nDecimals, Me.LayersTable, m_layerList)
                 If bSuccess Then
                     mycB.lblText.Text = g_oMsg.getMessage("completeExp")
                     sUserName = g_oMsg.getMessage("completeMessage")
@@ -460,7 +460,7 @@ ExitLoop:
             End Try
         End Function
 
-        Private Function exportOutput(ByVal usrName As String, ByVal usrDesc As String, ByVal directoryName As String,
+        Private Function exportOutput(ByVal usrName As String, ByVal usrDesc As String, ByVal outputPath As String,
         ByVal effectPart As String, ByVal nDecimals As Integer, ByRef pLayersTable As DataTable, ByRef pLayerList As Collection) As Boolean
             Dim bSuccess As Boolean
             Dim pApp As IApplication = ApplicationHost.ArcApplication
@@ -477,10 +477,10 @@ ExitLoop:
                 ' Only the last three characters of the output path choose the mode. A KMZ target
                 ' gets its KML written into a fresh temporary folder, which is zipped at the end.
                 ' Any other path is written to directly.
-                Dim sExtension As String = UCase(Strings.Right(directoryName, 3))
+                Dim sExtension As String = UCase(Strings.Right(outputPath, 3))
                 If sExtension = g_oMsg.getMessage("commonKMZ") Then
                     Dim sResultPath As String = TempPathHelpers.GetTemporaryResultsFolder()
-                    Dim myFileInfo As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(directoryName)
+                    Dim myFileInfo As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(outputPath)
                     ' Len - 4 drops the extension and its dot, so roads.kmz gives roads. If that
                     ' folder already exists, the first free name of roads1, roads2 and so on is
                     ' created instead, so an earlier export is never overwritten.
@@ -499,7 +499,7 @@ ExitLoop:
                     End If
                     sxmlFileName = sFolder & g_oMsg.getMessage("kmlInternalDoc")
                 Else
-                    sxmlFileName = directoryName
+                    sxmlFileName = outputPath
                 End If
 
                 m_TrackCancel.CheckTime = 10
@@ -723,7 +723,7 @@ ExitLoop:
                     ' The archive holds only the KML file. The temporary folder is deleted once
                     ' the archive is closed.
                     Dim zarchive As ESRI.ArcGIS.esriSystem.IZipArchive = New ESRI.ArcGIS.esriSystem.ZipArchive()
-                    zarchive.CreateArchive(directoryName)
+                    zarchive.CreateArchive(outputPath)
                     zarchive.AddFile(sxmlFileName)
                     zarchive.CloseArchive()
                     'now just delete the temporary folder
@@ -1081,12 +1081,12 @@ ExitLoop:
         End Function
 
         ''' <summary>
-        ''' Returns a cursor sorted on the field named by sortOrder. It runs over the selection set
+        ''' Returns a cursor sorted on the field named by sortField. It runs over the selection set
         ''' for the toGoogleWizard50 and 51 options, and over the whole table filtered by pQueryFilter
         ''' otherwise. OrderSortType 1 sorts ascending; any other value sorts descending. Returns
         ''' Nothing on error.
         ''' </summary>
-        Private Function getExportCursor(ByVal pFeatureClass As IFeatureClass, ByVal sortOrder As String,
+        Private Function getExportCursor(ByVal pFeatureClass As IFeatureClass, ByVal sortField As String,
         ByVal OrderSortType As Integer, ByVal spatialQuery As String, ByVal pSelectionSet As ISelectionSet, ByVal pQueryFilter As IQueryFilter) As IFeatureCursor
             'sort the features on the given field
             Try
@@ -1109,13 +1109,13 @@ ExitLoop:
                     .QueryFilter = pQueryFilter
                     'Set the Fields to sort by
                     If OrderSortType = 1 Then
-                        .Ascending(sortOrder) = True
+                        .Ascending(sortField) = True
                     Else
-                        .Ascending(sortOrder) = False
+                        .Ascending(sortField) = False
                     End If
 
                     'Set the fields to query (will always be the sorted fields)
-                    .Fields = sortOrder
+                    .Fields = sortField
                 End With
                 ''Sort the features
                 pTableSort.Sort(Nothing)
