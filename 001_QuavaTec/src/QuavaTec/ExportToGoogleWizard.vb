@@ -152,8 +152,8 @@ Namespace QuavaTec
         End Sub
 
         Private Sub MainWizard_CancelClick() Handles MainWizard.CancelClick
-            Dim MsgBoxResult1 As MsgBoxResult = MsgBox(g_oMsg.getMessage("closeCancel"), MsgBoxStyle.Question + MsgBoxStyle.YesNo, g_oMsg.getMessage("closeCancelCaption"))
-            If MsgBoxResult1 = MsgBoxResult.Yes Then
+            Dim iRet As MsgBoxResult = MsgBox(g_oMsg.getMessage("closeCancel"), MsgBoxStyle.Question + MsgBoxStyle.YesNo, g_oMsg.getMessage("closeCancelCaption"))
+            If iRet = MsgBoxResult.Yes Then
                 Me.Close()
             End If
         End Sub
@@ -270,8 +270,7 @@ Namespace QuavaTec
 
         Private Sub PrecisionTextBox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles PrecisionTextBox.KeyPress
             Dim pTextBox As System.Windows.Forms.TextBox = CType(sender, System.Windows.Forms.TextBox)
-            Dim key As Char = e.KeyChar
-            e.Handled = ErrorReporter.CheckIntPoint(pTextBox, key)
+            e.Handled = ErrorReporter.CheckIntPoint(pTextBox, e.KeyChar)
         End Sub
 
         Private Sub PrecisionTextBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles PrecisionTextBox.TextChanged
@@ -504,9 +503,9 @@ ExitLoop:
 
                 m_TrackCancel.CheckTime = 10
 
-                Dim progressDlgFactory1 As IProgressDialogFactory
-                progressDlgFactory1 = New ProgressDialogFactoryClass
-                m_progDlg = progressDlgFactory1.Create(m_TrackCancel, 0)
+                Dim pProgDlgFactory As IProgressDialogFactory
+                pProgDlgFactory = New ProgressDialogFactoryClass
+                m_progDlg = pProgDlgFactory.Create(m_TrackCancel, 0)
                 Dim sProgTitle As String = g_oMsg.getMessage("formatKML")
                 With m_progDlg
                     .CancelEnabled = True
@@ -1456,12 +1455,12 @@ ExitLoop:
             If Not TypeOf e.Control Is TextBox Then Exit Sub
             'Add an event handler to the text box so that we can track what the user has typed
 
-            RemoveHandler CType(e.Control, TextBox).KeyPress, AddressOf TextBox1_KeyPress
-            AddHandler CType(e.Control, TextBox).KeyPress, AddressOf TextBox1_KeyPress
+            RemoveHandler CType(e.Control, TextBox).KeyPress, AddressOf GridTextBox_KeyPress
+            AddHandler CType(e.Control, TextBox).KeyPress, AddressOf GridTextBox_KeyPress
 
         End Sub
 
-        Private Sub TextBox1_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        Private Sub GridTextBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
             ' Check for key press. 
             Dim pTextBox As System.Windows.Forms.TextBox = CType(sender, System.Windows.Forms.TextBox)
             Dim key As Char = e.KeyChar
