@@ -49,7 +49,7 @@ Namespace QuavaTec
             Dim pSpatialEnv As ESRI.ArcGIS.Geometry.SpatialReferenceEnvironment = New ESRI.ArcGIS.Geometry.SpatialReferenceEnvironmentClass
             ' Factory code 4326 is WGS84 geographic, the coordinate system KML uses. Layers are
             ' compared against this reference in getLayers.
-            Dim pGeogCS As ESRI.ArcGIS.Geometry.IGeographicCoordinateSystem = pSpatialEnv.CreateGeographicCoordinateSystem(4326)
+            Dim pGeogCS As ESRI.ArcGIS.Geometry.IGeographicCoordinateSystem = pSpatialEnv.CreateGeographicCoordinateSystem(ESRI.ArcGIS.Geometry.esriSRGeoCSType.esriSRGeoCS_WGS1984)
             m_WGS84CS = pGeogCS
             ' A false origin of -180, -90 with 1,000,000 units per degree resolves coordinates to
             ' 0.000001 degree, about 0.11 m of latitude.
