@@ -141,7 +141,7 @@ Public Class ImportFromGoogleWizard
         Try
 
             Dim winCap As String = Me.Text
-            Dim googleZ As String = txtIn.Text
+            Dim sInputFile As String = txtIn.Text
             Dim catalog As String = String.Empty
             If Me.m_pCycle.wsCategory = StringTable.GetString(113105) Then
                 catalog = StringTable.GetString(53743)
@@ -159,7 +159,7 @@ Public Class ImportFromGoogleWizard
             f1.Text = winCap
             '
             Call MessageHelper.LogAction(StringTable.GetString(139784), winCap, True)
-            If Me.ImportFile(googleZ,
+            If Me.ImportFile(sInputFile,
                                Me.m_pCycle.wsName,
                                Me.m_pCycle.wsCategory,
                               bLoad,
