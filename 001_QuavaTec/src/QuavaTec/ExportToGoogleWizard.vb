@@ -641,8 +641,8 @@ ExitLoop:
                         ' class breaks. Element 1 is the field. For class breaks, element 2 is the
                         ' normalization field and element 3 the sort order written by
                         ' getStyleDictionary.
-                        Dim sortTypeField As String = Split(cLayerDef.styleDictionary(g_oMsg.getMessage("style0")), g_oMsg.getMessage("styleSplitLabel"))(0)
-                        If sortTypeField = g_oMsg.getMessage("style1") Then
+                        Dim sStyleType As String = Split(cLayerDef.styleDictionary(g_oMsg.getMessage("style0")), g_oMsg.getMessage("styleSplitLabel"))(0)
+                        If sStyleType = g_oMsg.getMessage("style1") Then
                             If effectPart = g_oMsg.getMessage("toGoogleWizard50") Or effectPart = g_oMsg.getMessage("toGoogleWizard51") Then
                                 Dim pcursor As ICursor = Nothing
                                 pSelectionSet.Search(thisQueryFilter, False, pcursor)
@@ -654,7 +654,7 @@ ExitLoop:
                         Else
                             Dim labelField As String = Split(cLayerDef.styleDictionary(g_oMsg.getMessage("style0")), g_oMsg.getMessage("styleSplitLabel"))(1)
                             Dim sortOrder As Integer
-                            If sortTypeField = g_oMsg.getMessage("style2") Then
+                            If sStyleType = g_oMsg.getMessage("style2") Then
                                 sortOrder = 1
                             Else
                                 sortOrder = CInt(Split(cLayerDef.styleDictionary(g_oMsg.getMessage("style0")), g_oMsg.getMessage("styleSplitLabel"))(3))
@@ -1501,7 +1501,7 @@ ExitLoop:
 
                 Dim nextFeature As IFeature
                 Dim pStepProg As ESRI.ArcGIS.esriSystem.IStepProgressor = m_progDlg
-                Dim styleField, labelString, styleLayerName As String
+                Dim sStyleType, labelString, styleLayerName As String
                 With pStepProg
                     .MinRange = 0
                     ' MaxRange is the count from exportOutput, which for the selection and visible
@@ -1511,7 +1511,7 @@ ExitLoop:
                 End With
 
                 nextFeature = pFCursor.NextFeature
-                styleField = Split(cLayerDef.styleDictionary(g_oMsg.getMessage("style0")), g_oMsg.getMessage("styleSplitLabel"))(0)
+                sStyleType = Split(cLayerDef.styleDictionary(g_oMsg.getMessage("style0")), g_oMsg.getMessage("styleSplitLabel"))(0)
                 sCurrentFolder = String.Empty
                 Do Until nextFeature Is Nothing
                     pStepProg.Message = CStr(iCnt) & g_oMsg.getMessage("commonOf") & CStr(numFeatures) & g_oMsg.getMessage("exportShp0")
@@ -1525,7 +1525,7 @@ ExitLoop:
                     End If
                     'labels and symbols for layer
                     labelString = String.Empty
-                    If styleField = g_oMsg.getMessage("style1") Then
+                    If sStyleType = g_oMsg.getMessage("style1") Then
                         labelString = cLayerDef.layerName
                     Else
                         'get style and symbolization
