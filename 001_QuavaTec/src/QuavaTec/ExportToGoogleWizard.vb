@@ -460,7 +460,7 @@ ExitLoop:
         End Function
 
         Private Function exportOutput(ByVal usrName As String, ByVal usrDesc As String, ByVal outputPath As String,
-        ByVal effectPart As String, ByVal nDecimals As Integer, ByRef pLayersTable As DataTable, ByRef pLayerList As Collection) As Boolean
+        ByVal spatialQuery As String, ByVal nDecimals As Integer, ByRef pLayersTable As DataTable, ByRef pLayerList As Collection) As Boolean
             Dim bSuccess As Boolean
             Dim pApp As IApplication = ApplicationHost.ArcApplication
             Dim pFeatLayer As IFeatureLayer
@@ -588,7 +588,7 @@ ExitLoop:
                     m_progDlg.Description = g_oMsg.getMessage("scanningLayer") & sLayerName
                     Dim thisQueryFilter As IQueryFilter = Nothing
                     'Use the Layer Definition query Filter if any to extract the defined Features
-                    If effectPart = g_oMsg.getMessage("toGoogleWizard49") Then
+                    If spatialQuery = g_oMsg.getMessage("toGoogleWizard49") Then
                         pFeatureLayerDefn = pFeatLayer
                         layerDefinition = pFeatureLayerDefn.DefinitionExpression
                         'Set the Query Filter
@@ -596,13 +596,13 @@ ExitLoop:
                         thisQueryFilter.WhereClause = layerDefinition
                         pSelectionSet = Nothing
                         numLayerFeatures = cLayerDef.layerFC.FeatureCount(thisQueryFilter)
-                    ElseIf effectPart = g_oMsg.getMessage("toGoogleWizard50") Then
+                    ElseIf spatialQuery = g_oMsg.getMessage("toGoogleWizard50") Then
                         pFselection = pFeatLayer ' QI
                         'get selection set
                         pSelectionSet = pFselection.SelectionSet
                         'get count 
                         numLayerFeatures = pSelectionSet.Count
-                    ElseIf effectPart = g_oMsg.getMessage("toGoogleWizard51") Then
+                    ElseIf spatialQuery = g_oMsg.getMessage("toGoogleWizard51") Then
                         ' Visible option: the layer's selection is replaced by the features that
                         ' intersect the current view extent, then read back as a selection set.
                         ' Any selection the user had on this layer is lost.
@@ -643,7 +643,7 @@ ExitLoop:
                         ' getStyleDictionary.
                         Dim sStyleType As String = Split(cLayerDef.styleDictionary(g_oMsg.getMessage("style0")), g_oMsg.getMessage("styleSplitLabel"))(0)
                         If sStyleType = g_oMsg.getMessage("style1") Then
-                            If effectPart = g_oMsg.getMessage("toGoogleWizard50") Or effectPart = g_oMsg.getMessage("toGoogleWizard51") Then
+                            If spatialQuery = g_oMsg.getMessage("toGoogleWizard50") Or spatialQuery = g_oMsg.getMessage("toGoogleWizard51") Then
                                 Dim pcursor As ICursor = Nothing
                                 pSelectionSet.Search(thisQueryFilter, False, pcursor)
                                 pFeatCursor = pcursor
@@ -663,7 +663,7 @@ ExitLoop:
                             ' style arrive together. subExportLayer relies on this to open each
                             ' style subfolder only once. Unique values always sort ascending (1).
                             ' Class breaks use the stored order: 1 ascending, 0 descending.
-                            pFeatCursor = getExportCursor(cLayerDef.layerFC, labelField, sortOrder, effectPart, pSelectionSet, thisQueryFilter)
+                            pFeatCursor = getExportCursor(cLayerDef.layerFC, labelField, sortOrder, spatialQuery, pSelectionSet, thisQueryFilter)
 
                         End If
                         'now ok we need to get the z if any
