@@ -49,7 +49,7 @@ Namespace QuavaTec
             Dim pSpatialEnv As ESRI.ArcGIS.Geometry.SpatialReferenceEnvironment = New ESRI.ArcGIS.Geometry.SpatialReferenceEnvironmentClass
             ' Factory code 4326 is WGS84 geographic, the coordinate system KML uses. Layers are
             ' compared against this reference in getLayers.
-            Dim pGeogCS As ESRI.ArcGIS.Geometry.IGeographicCoordinateSystem = pSpatialEnv.CreateGeographicCoordinateSystem(4326)
+            Dim pGeogCS As ESRI.ArcGIS.Geometry.IGeographicCoordinateSystem = pSpatialEnv.CreateGeographicCoordinateSystem(ESRI.ArcGIS.Geometry.esriSRGeoCSType.esriSRGeoCS_WGS1984)
             m_WGS84CS = pGeogCS
             ' A false origin of -180, -90 with 1,000,000 units per degree resolves coordinates to
             ' 0.000001 degree, about 0.11 m of latitude.
@@ -97,21 +97,21 @@ Namespace QuavaTec
 
             ' The second argument is the index into SymbolImages, so the list items, the images
             ' and the dictionary entries above line up by number, 0 to 11.
-            Dim GoogleStyleItem As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol0"), 0)
-            Dim ModelItem As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol1"), 1)
-            Dim GeomItem As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol2"), 2)
-            Dim PatchItem As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol3"), 3)
-            Dim tfrcEntry1 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol4"), 4)
-            Dim tfrcEntry2 As ListViewItem = New ListViewItem(g_oMsg.getMessage("shapePolygon"), 5)
-            Dim tfrcEntry3 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol6"), 6)
-            Dim Item10 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol7"), 7)
-            Dim PropItem1 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol8"), 8)
-            Dim ModelItem1 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol9"), 9)
-            Dim PatchItem1 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol10"), 10)
-            Dim BodyItem As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol11"), 11)
+            Dim symbolItem0 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol0"), 0)
+            Dim symbolItem1 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol1"), 1)
+            Dim symbolItem2 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol2"), 2)
+            Dim symbolItem3 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol3"), 3)
+            Dim symbolItem4 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol4"), 4)
+            Dim symbolItem5 As ListViewItem = New ListViewItem(g_oMsg.getMessage("shapePolygon"), 5)
+            Dim symbolItem6 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol6"), 6)
+            Dim symbolItem7 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol7"), 7)
+            Dim symbolItem8 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol8"), 8)
+            Dim symbolItem9 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol9"), 9)
+            Dim symbolItem10 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol10"), 10)
+            Dim symbolItem11 As ListViewItem = New ListViewItem(g_oMsg.getMessage("googleSymbol11"), 11)
 
             Me.SymbolsList.Columns.Add("", -2, HorizontalAlignment.Left)
-            Me.SymbolsList.Items.AddRange(New ListViewItem() {GoogleStyleItem, ModelItem, GeomItem, PatchItem, tfrcEntry1, tfrcEntry2, tfrcEntry3, Item10, PropItem1, ModelItem1, PatchItem1, BodyItem})
+            Me.SymbolsList.Items.AddRange(New ListViewItem() {symbolItem0, symbolItem1, symbolItem2, symbolItem3, symbolItem4, symbolItem5, symbolItem6, symbolItem7, symbolItem8, symbolItem9, symbolItem10, symbolItem11})
             ' With more than five rows the grid keeps its height and three columns are narrowed.
             ' Otherwise the grid shrinks to fit at 20 pixels per row plus 22, so three rows give
             ' 82.
@@ -152,8 +152,8 @@ Namespace QuavaTec
         End Sub
 
         Private Sub MainWizard_CancelClick() Handles MainWizard.CancelClick
-            Dim MsgBoxResult1 As MsgBoxResult = MsgBox(g_oMsg.getMessage("closeCancel"), MsgBoxStyle.Question + MsgBoxStyle.YesNo, g_oMsg.getMessage("closeCancelCaption"))
-            If MsgBoxResult1 = MsgBoxResult.Yes Then
+            Dim iRet As MsgBoxResult = MsgBox(g_oMsg.getMessage("closeCancel"), MsgBoxStyle.Question + MsgBoxStyle.YesNo, g_oMsg.getMessage("closeCancelCaption"))
+            If iRet = MsgBoxResult.Yes Then
                 Me.Close()
             End If
         End Sub
@@ -187,7 +187,7 @@ Namespace QuavaTec
                 Dim sDlgTitle As String = Me.Text
                 Dim sdocName As String = Me.NameTextBox.Text
                 Dim sDocDesc As String = Me.DescriptionTextBox.Text
-                Dim sDocFolder As String = Me.txtResult.Text
+                Dim sOutputPath As String = Me.txtResult.Text
                 Dim spatialRel As String = String.Empty
                 ' The option text chosen here is compared again in exportOutput. The All text
                 ' matches none of its branches, so that option falls through to exporting every
@@ -203,7 +203,7 @@ Namespace QuavaTec
                 End If
                 ' PrecisionTextBox accepts only integer keystrokes, and Next stays disabled while
                 ' it is empty.
-                Dim nGraphicSize As Integer = CInt(Me.PrecisionTextBox.Text)
+                Dim nDecimals As Integer = CInt(Me.PrecisionTextBox.Text)
                 Dim stypeDefaultLabel As String = String.Empty
                 Dim bSuccess As Boolean
                 Dim mycB As New ResultDialog
@@ -213,7 +213,7 @@ Namespace QuavaTec
 
                 ' m_layerList is passed as pLayerList, so exportOutput updates the wizard's own
                 ' collection.
-                bSuccess = exportOutput(sdocName, sDocDesc, sDocFolder, spatialRel, nGraphicSize, Me.LayersTable, m_layerList)
+                bSuccess = exportOutput(sdocName, sDocDesc, sOutputPath, spatialRel, nDecimals, Me.LayersTable, m_layerList)
                 If bSuccess Then
                     mycB.lblText.Text = g_oMsg.getMessage("completeExp")
                     sUserName = g_oMsg.getMessage("completeMessage")
@@ -270,8 +270,7 @@ Namespace QuavaTec
 
         Private Sub PrecisionTextBox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles PrecisionTextBox.KeyPress
             Dim pTextBox As System.Windows.Forms.TextBox = CType(sender, System.Windows.Forms.TextBox)
-            Dim key As Char = e.KeyChar
-            e.Handled = ErrorReporter.CheckIntPoint(pTextBox, key)
+            e.Handled = ErrorReporter.CheckIntPoint(pTextBox, e.KeyChar)
         End Sub
 
         Private Sub PrecisionTextBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles PrecisionTextBox.TextChanged
@@ -460,8 +459,8 @@ ExitLoop:
             End Try
         End Function
 
-        Private Function exportOutput(ByVal usrName As String, ByVal usrDesc As String, ByVal directoryName As String,
-        ByVal effectPart As String, ByVal graphicSize As Integer, ByRef pLayersTable As DataTable, ByRef pLayerList As Collection) As Boolean
+        Private Function exportOutput(ByVal usrName As String, ByVal usrDesc As String, ByVal outputPath As String,
+        ByVal spatialQuery As String, ByVal nDecimals As Integer, ByRef pLayersTable As DataTable, ByRef pLayerList As Collection) As Boolean
             Dim bSuccess As Boolean
             Dim pApp As IApplication = ApplicationHost.ArcApplication
             Dim pFeatLayer As IFeatureLayer
@@ -477,10 +476,10 @@ ExitLoop:
                 ' Only the last three characters of the output path choose the mode. A KMZ target
                 ' gets its KML written into a fresh temporary folder, which is zipped at the end.
                 ' Any other path is written to directly.
-                Dim sExtension As String = UCase(Strings.Right(directoryName, 3))
+                Dim sExtension As String = UCase(Strings.Right(outputPath, 3))
                 If sExtension = g_oMsg.getMessage("commonKMZ") Then
                     Dim sResultPath As String = TempPathHelpers.GetTemporaryResultsFolder()
-                    Dim myFileInfo As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(directoryName)
+                    Dim myFileInfo As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(outputPath)
                     ' Len - 4 drops the extension and its dot, so roads.kmz gives roads. If that
                     ' folder already exists, the first free name of roads1, roads2 and so on is
                     ' created instead, so an earlier export is never overwritten.
@@ -499,14 +498,14 @@ ExitLoop:
                     End If
                     sxmlFileName = sFolder & g_oMsg.getMessage("kmlInternalDoc")
                 Else
-                    sxmlFileName = directoryName
+                    sxmlFileName = outputPath
                 End If
 
                 m_TrackCancel.CheckTime = 10
 
-                Dim progressDlgFactory1 As IProgressDialogFactory
-                progressDlgFactory1 = New ProgressDialogFactoryClass
-                m_progDlg = progressDlgFactory1.Create(m_TrackCancel, 0)
+                Dim pProgDlgFactory As IProgressDialogFactory
+                pProgDlgFactory = New ProgressDialogFactoryClass
+                m_progDlg = pProgDlgFactory.Create(m_TrackCancel, 0)
                 Dim sProgTitle As String = g_oMsg.getMessage("formatKML")
                 With m_progDlg
                     .CancelEnabled = True
@@ -589,7 +588,7 @@ ExitLoop:
                     m_progDlg.Description = g_oMsg.getMessage("scanningLayer") & sLayerName
                     Dim thisQueryFilter As IQueryFilter = Nothing
                     'Use the Layer Definition query Filter if any to extract the defined Features
-                    If effectPart = g_oMsg.getMessage("toGoogleWizard49") Then
+                    If spatialQuery = g_oMsg.getMessage("toGoogleWizard49") Then
                         pFeatureLayerDefn = pFeatLayer
                         layerDefinition = pFeatureLayerDefn.DefinitionExpression
                         'Set the Query Filter
@@ -597,13 +596,13 @@ ExitLoop:
                         thisQueryFilter.WhereClause = layerDefinition
                         pSelectionSet = Nothing
                         numLayerFeatures = cLayerDef.layerFC.FeatureCount(thisQueryFilter)
-                    ElseIf effectPart = g_oMsg.getMessage("toGoogleWizard50") Then
+                    ElseIf spatialQuery = g_oMsg.getMessage("toGoogleWizard50") Then
                         pFselection = pFeatLayer ' QI
                         'get selection set
                         pSelectionSet = pFselection.SelectionSet
                         'get count 
                         numLayerFeatures = pSelectionSet.Count
-                    ElseIf effectPart = g_oMsg.getMessage("toGoogleWizard51") Then
+                    ElseIf spatialQuery = g_oMsg.getMessage("toGoogleWizard51") Then
                         ' Visible option: the layer's selection is replaced by the features that
                         ' intersect the current view extent, then read back as a selection set.
                         ' Any selection the user had on this layer is lost.
@@ -642,9 +641,9 @@ ExitLoop:
                         ' class breaks. Element 1 is the field. For class breaks, element 2 is the
                         ' normalization field and element 3 the sort order written by
                         ' getStyleDictionary.
-                        Dim sortTypeField As String = Split(cLayerDef.styleDictionary(g_oMsg.getMessage("style0")), g_oMsg.getMessage("styleSplitLabel"))(0)
-                        If sortTypeField = g_oMsg.getMessage("style1") Then
-                            If effectPart = g_oMsg.getMessage("toGoogleWizard50") Or effectPart = g_oMsg.getMessage("toGoogleWizard51") Then
+                        Dim sStyleType As String = Split(cLayerDef.styleDictionary(g_oMsg.getMessage("style0")), g_oMsg.getMessage("styleSplitLabel"))(0)
+                        If sStyleType = g_oMsg.getMessage("style1") Then
+                            If spatialQuery = g_oMsg.getMessage("toGoogleWizard50") Or spatialQuery = g_oMsg.getMessage("toGoogleWizard51") Then
                                 Dim pcursor As ICursor = Nothing
                                 pSelectionSet.Search(thisQueryFilter, False, pcursor)
                                 pFeatCursor = pcursor
@@ -655,7 +654,7 @@ ExitLoop:
                         Else
                             Dim labelField As String = Split(cLayerDef.styleDictionary(g_oMsg.getMessage("style0")), g_oMsg.getMessage("styleSplitLabel"))(1)
                             Dim sortOrder As Integer
-                            If sortTypeField = g_oMsg.getMessage("style2") Then
+                            If sStyleType = g_oMsg.getMessage("style2") Then
                                 sortOrder = 1
                             Else
                                 sortOrder = CInt(Split(cLayerDef.styleDictionary(g_oMsg.getMessage("style0")), g_oMsg.getMessage("styleSplitLabel"))(3))
@@ -664,47 +663,45 @@ ExitLoop:
                             ' style arrive together. subExportLayer relies on this to open each
                             ' style subfolder only once. Unique values always sort ascending (1).
                             ' Class breaks use the stored order: 1 ascending, 0 descending.
-                            pFeatCursor = getExportCursor(cLayerDef.layerFC, labelField, sortOrder, effectPart, pSelectionSet, thisQueryFilter)
+                            pFeatCursor = getExportCursor(cLayerDef.layerFC, labelField, sortOrder, spatialQuery, pSelectionSet, thisQueryFilter)
 
                         End If
                         'now ok we need to get the z if any
 
-                        Dim zPresent As Double = 0
-                        Dim zOptions As String = String.Empty
-                        Dim zMode As String = g_oMsg.getMessage("vb112")
-                        Dim sOption As String = g_oMsg.getMessage("vb112")
+                        Dim dZValue As Double = 0
+                        Dim sAltitudeMode As String = String.Empty
+                        Dim sExtrude As String = g_oMsg.getMessage("vb112")
+                        Dim sTessellate As String = g_oMsg.getMessage("vb112")
                         ' For toGoogleWizard67 the Z value cell holds a number typed in the grid,
                         ' set to the vb112 text when not numeric. It is parsed here as a constant
                         ' height.
                         If cLayerDef.layerZFrom = g_oMsg.getMessage("toGoogleWizard67") Then
-                            zPresent = CDbl(cLayerDef.layerZValue)
+                            dZValue = CDbl(cLayerDef.layerZValue)
                         End If
                         ' Altitude modes ETGeoKMLCommon111 and ETGeoKMLCommon113 allow extrusion.
                         ' Any other mode, and a Z From of label47, give toGoogleWizard56 with
-                        ' sOption set instead.
+                        ' sTessellate set instead.
                         If Not cLayerDef.layerZFrom = g_oMsg.getMessage("label47") Then 'none
                             If cLayerDef.settingAltitude = g_oMsg.getMessage("ETGeoKMLCommon111") Then
-                                zOptions = g_oMsg.getMessage("toGoogleWizard54")
+                                sAltitudeMode = g_oMsg.getMessage("toGoogleWizard54")
                                 If cLayerDef.bExtrude Then
-                                    zMode = g_oMsg.getMessage("ETGeoKMLCommon158")
+                                    sExtrude = g_oMsg.getMessage("ETGeoKMLCommon158")
                                 End If
                             ElseIf cLayerDef.settingAltitude = g_oMsg.getMessage("ETGeoKMLCommon113") Then
-                                zOptions = g_oMsg.getMessage("toGoogleWizard55")
+                                sAltitudeMode = g_oMsg.getMessage("toGoogleWizard55")
                                 If cLayerDef.bExtrude Then
-                                    zMode = g_oMsg.getMessage("ETGeoKMLCommon158")
+                                    sExtrude = g_oMsg.getMessage("ETGeoKMLCommon158")
                                 End If
                             Else
-                                zOptions = g_oMsg.getMessage("toGoogleWizard56")
-                                sOption = g_oMsg.getMessage("ETGeoKMLCommon158")
+                                sAltitudeMode = g_oMsg.getMessage("toGoogleWizard56")
+                                sTessellate = g_oMsg.getMessage("ETGeoKMLCommon158")
                             End If
                         Else
-                            zOptions = g_oMsg.getMessage("toGoogleWizard56")
-                            sOption = g_oMsg.getMessage("ETGeoKMLCommon158")
+                            sAltitudeMode = g_oMsg.getMessage("toGoogleWizard56")
+                            sTessellate = g_oMsg.getMessage("ETGeoKMLCommon158")
                         End If
                         Dim layerlabelCoords As New Collection
-                        ' Arguments are positional: zOptions arrives in subExportLayer as
-                        ' zExtrude, zMode as bExtrude, and sOption as zMode.
-                        Call subExportLayer(cLayerDef, pFeatCursor, numLayerFeatures, writer, graphicSize, zPresent, zOptions, zMode, sOption, layerlabelCoords)
+                        Call subExportLayer(cLayerDef, pFeatCursor, numLayerFeatures, writer, nDecimals, dZValue, sAltitudeMode, sExtrude, sTessellate, layerlabelCoords)
                         ErrorReporter.ReleaseComObject(pFeatCursor)
                     End If
                 Next
@@ -725,7 +722,7 @@ ExitLoop:
                     ' The archive holds only the KML file. The temporary folder is deleted once
                     ' the archive is closed.
                     Dim zarchive As ESRI.ArcGIS.esriSystem.IZipArchive = New ESRI.ArcGIS.esriSystem.ZipArchive()
-                    zarchive.CreateArchive(directoryName)
+                    zarchive.CreateArchive(outputPath)
                     zarchive.AddFile(sxmlFileName)
                     zarchive.CloseArchive()
                     'now just delete the temporary folder
@@ -1083,12 +1080,12 @@ ExitLoop:
         End Function
 
         ''' <summary>
-        ''' Returns a cursor sorted on the field named by sortOrder. It runs over the selection set
+        ''' Returns a cursor sorted on the field named by sortField. It runs over the selection set
         ''' for the toGoogleWizard50 and 51 options, and over the whole table filtered by pQueryFilter
         ''' otherwise. OrderSortType 1 sorts ascending; any other value sorts descending. Returns
         ''' Nothing on error.
         ''' </summary>
-        Private Function getExportCursor(ByVal pFeatureClass As IFeatureClass, ByVal sortOrder As String,
+        Private Function getExportCursor(ByVal pFeatureClass As IFeatureClass, ByVal sortField As String,
         ByVal OrderSortType As Integer, ByVal spatialQuery As String, ByVal pSelectionSet As ISelectionSet, ByVal pQueryFilter As IQueryFilter) As IFeatureCursor
             'sort the features on the given field
             Try
@@ -1111,13 +1108,13 @@ ExitLoop:
                     .QueryFilter = pQueryFilter
                     'Set the Fields to sort by
                     If OrderSortType = 1 Then
-                        .Ascending(sortOrder) = True
+                        .Ascending(sortField) = True
                     Else
-                        .Ascending(sortOrder) = False
+                        .Ascending(sortField) = False
                     End If
 
                     'Set the fields to query (will always be the sorted fields)
-                    .Fields = sortOrder
+                    .Fields = sortField
                 End With
                 ''Sort the features
                 pTableSort.Sort(Nothing)
@@ -1458,12 +1455,12 @@ ExitLoop:
             If Not TypeOf e.Control Is TextBox Then Exit Sub
             'Add an event handler to the text box so that we can track what the user has typed
 
-            RemoveHandler CType(e.Control, TextBox).KeyPress, AddressOf TextBox1_KeyPress
-            AddHandler CType(e.Control, TextBox).KeyPress, AddressOf TextBox1_KeyPress
+            RemoveHandler CType(e.Control, TextBox).KeyPress, AddressOf GridTextBox_KeyPress
+            AddHandler CType(e.Control, TextBox).KeyPress, AddressOf GridTextBox_KeyPress
 
         End Sub
 
-        Private Sub TextBox1_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        Private Sub GridTextBox_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
             ' Check for key press. 
             Dim pTextBox As System.Windows.Forms.TextBox = CType(sender, System.Windows.Forms.TextBox)
             Dim key As Char = e.KeyChar
@@ -1490,9 +1487,9 @@ ExitLoop:
         Private Sub subExportLayer(ByRef cLayerDef As ErrorReporter.KmlLayerSettings,
         ByRef pFCursor As IFeatureCursor, ByVal numFeatures As Integer,
         ByRef writer As System.Xml.XmlTextWriter,
-        ByVal graphicSize As Integer,
+        ByVal nDecimals As Integer,
         ByVal zValue As Double,
-        ByVal zExtrude As String, ByVal bExtrude As String, ByVal zMode As String,
+        ByVal sAltitudeMode As String, ByVal sExtrude As String, ByVal sTessellate As String,
         ByRef layerlabels As Collection)
             'each layer gets its own folder, with a sub folder for each style if the layer is symbolized by attribute
             Try
@@ -1504,7 +1501,7 @@ ExitLoop:
 
                 Dim nextFeature As IFeature
                 Dim pStepProg As ESRI.ArcGIS.esriSystem.IStepProgressor = m_progDlg
-                Dim styleField, labelString, styleLayerName As String
+                Dim sStyleType, labelString, styleLayerName As String
                 With pStepProg
                     .MinRange = 0
                     ' MaxRange is the count from exportOutput, which for the selection and visible
@@ -1514,7 +1511,7 @@ ExitLoop:
                 End With
 
                 nextFeature = pFCursor.NextFeature
-                styleField = Split(cLayerDef.styleDictionary(g_oMsg.getMessage("style0")), g_oMsg.getMessage("styleSplitLabel"))(0)
+                sStyleType = Split(cLayerDef.styleDictionary(g_oMsg.getMessage("style0")), g_oMsg.getMessage("styleSplitLabel"))(0)
                 sCurrentFolder = String.Empty
                 Do Until nextFeature Is Nothing
                     pStepProg.Message = CStr(iCnt) & g_oMsg.getMessage("commonOf") & CStr(numFeatures) & g_oMsg.getMessage("exportShp0")
@@ -1528,7 +1525,7 @@ ExitLoop:
                     End If
                     'labels and symbols for layer
                     labelString = String.Empty
-                    If styleField = g_oMsg.getMessage("style1") Then
+                    If sStyleType = g_oMsg.getMessage("style1") Then
                         labelString = cLayerDef.layerName
                     Else
                         'get style and symbolization
@@ -1554,8 +1551,8 @@ ExitLoop:
                         End If
                     End If
 
-                    ErrorReporter.CreateKMLFeature(nextFeature, cLayerDef, writer, graphicSize,
-                    zValue, zExtrude, bExtrude, zMode, labelString, m_WGS84CS)
+                    ErrorReporter.CreateKMLFeature(nextFeature, cLayerDef, writer, nDecimals,
+                    zValue, sAltitudeMode, sExtrude, sTessellate, labelString, m_WGS84CS)
 
                     iCnt = iCnt + 1
                     If Not m_CompressFiles Then

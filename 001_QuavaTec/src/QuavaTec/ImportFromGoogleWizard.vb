@@ -108,14 +108,14 @@ Public Class ImportFromGoogleWizard
         End Select
     End Sub
 
-    Private Sub con_HelpClick() Handles WizardControl.HelpClick
+    Private Sub WizardControl_HelpClick() Handles WizardControl.HelpClick
         HelpLauncher.ShowHelp(Me.Handle.ToInt32, StringTable.GetString(221162))
     End Sub
 
     ''' <summary>
     ''' Answering No keeps the wizard open.
     ''' </summary>
-    Private Sub ContextMenu_CancelClick() Handles WizardControl.CancelClick
+    Private Sub WizardControl_CancelClick() Handles WizardControl.CancelClick
         'Abbruch des Wizards und schließen
         Dim x As MsgBoxResult = MsgBox(StringTable.GetString(180663), MsgBoxStyle.Question + MsgBoxStyle.YesNo, StringTable.GetString(180748))
         If x = MsgBoxResult.Yes Then
@@ -132,7 +132,7 @@ Public Class ImportFromGoogleWizard
     ''' <summary>
     ''' Runs the import synchronously, shows the result dialog, then closes the wizard.
     ''' </summary>
-    Private Sub con_FinishClick() Handles WizardControl.FinishClick
+    Private Sub WizardControl_FinishClick() Handles WizardControl.FinishClick
         'finish
         Dim pApp As IApplication = ApplicationHost.ArcApplication
         Dim pMap As IMap
@@ -141,7 +141,7 @@ Public Class ImportFromGoogleWizard
         Try
 
             Dim winCap As String = Me.Text
-            Dim googleZ As String = txtIn.Text
+            Dim sInputFile As String = txtIn.Text
             Dim catalog As String = String.Empty
             If Me.m_pCycle.wsCategory = StringTable.GetString(113105) Then
                 catalog = StringTable.GetString(53743)
@@ -159,7 +159,7 @@ Public Class ImportFromGoogleWizard
             f1.Text = winCap
             '
             Call MessageHelper.LogAction(StringTable.GetString(139784), winCap, True)
-            If Me.ImportFile(googleZ,
+            If Me.ImportFile(sInputFile,
                                Me.m_pCycle.wsName,
                                Me.m_pCycle.wsCategory,
                               bLoad,
@@ -196,7 +196,7 @@ Public Class ImportFromGoogleWizard
     ''' Output controls appear only after an input file is chosen. autoSetWS runs even on cancel, so
     ''' Finish matches the current state.
     ''' </summary>
-    Private Sub cmdImportFile_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdInput.Click
+    Private Sub cmdInput_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdInput.Click
         Try
             Me.FileOpenDialog.Filter = StringTable.GetString(221213)
         Catch ex As ArgumentException
@@ -255,10 +255,10 @@ Public Class ImportFromGoogleWizard
     ''' Imports the given file (plain or compressed archive) into feature classes of the target workspace.
     ''' </summary>
     Friend Function ImportFile(ByVal fileName As String, _
-                      ByVal nameCyc As String, _
-                      ByVal featType As String, _
+                      ByVal wsName As String, _
+                      ByVal wsCategory As String, _
                       ByVal bLoadLayer As Boolean, _
-                      ByVal pFading As IMap) As Boolean
+                      ByVal pMap As IMap) As Boolean
         ' The reader skips whitespace and comments, so loaded nodes contain only elements and
         ' text. getPolygon relies on this when it casts each child to XmlElement. CloseInput
         ' releases the file when the Using block ends.
@@ -353,7 +353,7 @@ Public Class ImportFromGoogleWizard
                 ' Only the root's first child is searched. Its later siblings are not visited.
                 rootNode = root.FirstChild
                 'this procedure contains the conversion itself
-                Dim bformatGoogle As Boolean = Me.searchNodes(rootNode, nameCyc, featType)
+                Dim bformatGoogle As Boolean = Me.searchNodes(rootNode, wsName, wsCategory)
             Next strXMLFileName
             'Selected Data into Mapdocument
             If bLoadLayer Then
@@ -362,13 +362,13 @@ Public Class ImportFromGoogleWizard
                 For Each wsLayerS As String In m_outputWS.Keys
                     Dim fc As IFeatureClass = m_outputWS(wsLayerS)
                     'Add Layer to the map
-                    Dim docMA As IActiveView = pFading
+                    Dim docMA As IActiveView = pMap
                     '
                     Dim pLayer As IFeatureLayer = New FeatureLayer
                     pLayer.FeatureClass = fc
                     pLayer.Name = pLayer.FeatureClass.AliasName
                     '
-                    pFading.AddLayer(pLayer)
+                    pMap.AddLayer(pLayer)
                     docMA.Refresh()
                 Next wsLayerS
             End If
@@ -410,7 +410,7 @@ Public Class ImportFromGoogleWizard
     ''' features. Error counters and the progress dialog belong to each call; all member state is
     ''' shared across recursion.
     ''' </summary>
-    Private Function searchNodes(ByRef documentNode As Xml.XmlNode, ByVal nameCyc As String, ByVal featType As String) As Boolean
+    Private Function searchNodes(ByRef documentNode As Xml.XmlNode, ByVal wsName As String, ByVal wsCategory As String) As Boolean
         Dim xNsmg2 As New Xml.XmlNamespaceManager(Me.m_xNsmg)
         xNsmg2.AddNamespace(StringTable.GetString(156274), Me.m_wsGoogle)
 
@@ -509,7 +509,7 @@ Public Class ImportFromGoogleWizard
                     If Not m_bSilentMode And m_iErrFeat > 100 Then
                         GoTo ExitFor
                     End If
-                    Dim bFound As Boolean = Me.searchNodes(pXMLFolder, nameCyc, featType)
+                    Dim bFound As Boolean = Me.searchNodes(pXMLFolder, wsName, wsCategory)
 ExitFor:
                 ElseIf pXMLFolder.Name = StringTable.GetString(63374) Or m_listSubName.Contains(pXMLFolder.Name) Then
                     pStepPro.Message = StringTable.GetString(221707) & wsDocName & StringTable.GetString(62321) & iCounter.ToString & StringTable.GetString(55739) & anzahl.ToString & StringTable.GetString(221724)
@@ -692,7 +692,7 @@ ExitFor:
                             If m_outputWS.ContainsKey(pLayerWSName) Then
                                 pFeatCl = m_outputWS(pLayerWSName)
                             Else
-                                pFeatCl = Me.createGoogleOutputShape(nameCyc, featType, wsDocName, _geomType, wsFolderName, wsDictKind)
+                                pFeatCl = Me.createGoogleOutputShape(wsName, wsCategory, wsDocName, _geomType, wsFolderName, wsDictKind)
                                 m_outputWS.Add(pLayerWSName, pFeatCl)
                             End If
                             If Not wsFolderName = String.Empty Then
@@ -713,7 +713,7 @@ ExitFor:
                         If m_outputWS.ContainsKey(pLayerWSName) Then
                             pFeatCl = m_outputWS(pLayerWSName)
                         Else
-                            pFeatCl = Me.createGoogleOutputShape(nameCyc, featType, wsDocName, fldStyleUrl, wsFolderName, wsDictKind)
+                            pFeatCl = Me.createGoogleOutputShape(wsName, wsCategory, wsDocName, fldStyleUrl, wsFolderName, wsDictKind)
                             m_outputWS.Add(pLayerWSName, pFeatCl)
                         End If
                         If Not wsFolderName = String.Empty Then
@@ -857,7 +857,7 @@ ExitFor:
     ''' give X 8.5, Y 47.3, Z 420.
     ''' </summary>
     Private Function setGotCoord(ByRef strcoordinate As String) As IPointCollection
-        Dim ziel As Double, referenz As Double, bParse As Boolean, bParsez As Double
+        Dim dX As Double, dY As Double, bParse As Boolean, dZ As Double
         Dim bValid As Boolean
         ' The invariant culture keeps the decimal point independent of the user's locale.
         Dim pOprovider As System.IFormatProvider = System.Globalization.CultureInfo.InvariantCulture
@@ -877,7 +877,7 @@ ExitFor:
                         ' Tuples with fewer than two components are skipped. Z is read only when
                         ' there are exactly three, and an unparsable Z becomes 0.
                         If UBound(arrayCoord) > 0 Then
-                            bParse = Double.TryParse(arrayCoord(0), System.Globalization.NumberStyles.Any, pOprovider, ziel) And Double.TryParse(arrayCoord(1), System.Globalization.NumberStyles.Any, pOprovider, referenz)
+                            bParse = Double.TryParse(arrayCoord(0), System.Globalization.NumberStyles.Any, pOprovider, dX) And Double.TryParse(arrayCoord(1), System.Globalization.NumberStyles.Any, pOprovider, dY)
                             If bParse Then
                                 bValid = True
                             Else
@@ -889,21 +889,21 @@ ExitFor:
                         End If
                         If bValid Then
                             If UBound(arrayCoord) = 2 Then
-                                bParse = Double.TryParse(arrayCoord(2), System.Globalization.NumberStyles.Any, pOprovider, bParsez)
+                                bParse = Double.TryParse(arrayCoord(2), System.Globalization.NumberStyles.Any, pOprovider, dZ)
                                 If bParse Then
                                     'Nothing 
                                 Else
-                                    bParsez = 0.0
+                                    dZ = 0.0
                                 End If
                             Else
-                                bParsez = 0.0
+                                dZ = 0.0
                             End If
                             'Create the new coordinate with attribute Z
                             Dim _iPoint As IPoint = New ESRI.ArcGIS.Geometry.Point
-                            _iPoint.PutCoords(ziel, referenz)
+                            _iPoint.PutCoords(dX, dY)
                             Dim _izawareAttentPoint As IZAware = _iPoint
                             _izawareAttentPoint.ZAware = True
-                            _iPoint.Z = bParsez
+                            _iPoint.Z = dZ
                             _pPolylineColl.AddPoint(_iPoint)
                         End If
                     End If
@@ -978,8 +978,8 @@ ExitFor:
 
 #Region "Output Creation"
 
-    Private Function createGoogleOutputShape(ByVal FileEx As String,
-                                     ByVal nameAtt As String,
+    Private Function createGoogleOutputShape(ByVal wsName As String,
+                                     ByVal wsCategory As String,
                                      ByVal wsDocName As String,
                                      ByVal geomType As String,
                                      ByVal schemaKey As String,
@@ -1006,17 +1006,17 @@ ExitFor:
             pSrs3.SetZDomain(-1000000, 1000000)
             Dim pWorkspaceFactory As IWorkspaceFactory = Nothing
             'check the Workspace file GDB or SHP connection
-            If nameAtt = StringTable.GetString(113105) Or nameAtt = StringTable.GetString(113138) Then
-                If nameAtt = StringTable.GetString(113105) Then
+            If wsCategory = StringTable.GetString(113105) Or wsCategory = StringTable.GetString(113138) Then
+                If wsCategory = StringTable.GetString(113105) Then
                     pType = ApplicationHost.GetTypeFromProgID(StringTable.GetString(53752))
                     pObject = Activator.CreateInstance(pType)
                     pWorkspaceFactory = CType(pObject, IWorkspaceFactory)
-                ElseIf nameAtt = StringTable.GetString(113138) Then
+                ElseIf wsCategory = StringTable.GetString(113138) Then
                     pType = ApplicationHost.GetTypeFromProgID(StringTable.GetString(53660))
                     pObject = Activator.CreateInstance(pType)
                     pWorkspaceFactory = CType(pObject, IWorkspaceFactory)
                 End If
-                pFeatureWorkspace = pWorkspaceFactory.OpenFromFile(FileEx, 0)
+                pFeatureWorkspace = pWorkspaceFactory.OpenFromFile(wsName, 0)
                 Dim pWorkspace2 As IWorkspace2 = pFeatureWorkspace
                 'find a free featureclass name
                 wsSourcWS = wsDocName
@@ -1032,7 +1032,7 @@ ExitFor:
                         bExists = pWorkspace2.NameExists(esriDatasetType.esriDTFeatureClass, wsSourcWS)
                     Loop
                 End If
-            ElseIf nameAtt = StringTable.GetString(113092) Then
+            ElseIf wsCategory = StringTable.GetString(113092) Then
                 'Shapefile
                 pType = ApplicationHost.GetTypeFromProgID(StringTable.GetString(53560))
                 pObject = Activator.CreateInstance(pType)
@@ -1041,18 +1041,18 @@ ExitFor:
                 wsSourcWS = wsDocName
                 ' For shapefiles the probe is on the file path (folder, separator, name,
                 ' extension) rather than on the dataset name.
-                wsDocWS = FileEx & StringTable.GetString(221455) & wsDocName & StringTable.GetString(54089)
+                wsDocWS = wsName & StringTable.GetString(221455) & wsDocName & StringTable.GetString(54089)
                 bExists = FieldHelper.FileExists(wsDocWS)
                 If bExists Then
                     Dim iCounter As Integer = 0
                     Do While bExists
                         iCounter += 1
                         wsSourcWS = wsDocName & iCounter
-                        wsDocWS = FileEx & StringTable.GetString(221455) & wsSourcWS & StringTable.GetString(54089)
+                        wsDocWS = wsName & StringTable.GetString(221455) & wsSourcWS & StringTable.GetString(54089)
                         bExists = FieldHelper.FileExists(wsDocWS)
                     Loop
                 End If
-                pFeatureWorkspace = pWorkspaceFactory.OpenFromFile(FileEx, 0)
+                pFeatureWorkspace = pWorkspaceFactory.OpenFromFile(wsName, 0)
             End If
             'Create the required fields
             Dim pFields As IFields = New Fields
@@ -1109,7 +1109,7 @@ ExitFor:
                         ' The renamed dictionary is written back into m_pGSroot or m_pGSsub below.
                         ' searchNodes reads the schema dictionary only after this call, so the
                         ' field names exist before any feature is inserted.
-                        simpledata = copyNiceDict(simpledata, nameAtt)
+                        simpledata = copyNiceDict(simpledata, wsCategory)
                         'Make fields now
                         For Each var As String In simpledata.Keys
                             Dim wsFieldName As String = var
@@ -1165,17 +1165,17 @@ ExitFor:
     ''' the value as "type&lt;sep&gt;fieldname", which createGoogleOutputShape and
     ''' insertMeasureGoogleShape both split.
     ''' </summary>
-    Private Function copyNiceDict(ByRef originalDictcolor As Dictionary(Of String, String), ByRef textStyle As String) As Dictionary(Of String, String)
+    Private Function copyNiceDict(ByRef originalDict As Dictionary(Of String, String), ByRef wsCategory As String) As Dictionary(Of String, String)
         Dim sFldvalue As String = String.Empty 'neuer Name
         Dim ilisSt As New List(Of String)
         Dim nicedict As New Dictionary(Of String, String) 'Original Feldername, Wert + neuer Kurzname
-        For Each var As String In originalDictcolor.Keys
+        For Each var As String In originalDict.Keys
             Dim reaAll As String = System.Text.RegularExpressions.Regex.Replace(var, StringTable.GetString(221675), StringTable.GetString(54621))
             ' In the shapefile category, cleaned names longer than 10 characters are cut to 10,
             ' the field name limit of the shapefile format. The reserved-name checks below apply
             ' only to names of 10 characters or fewer.
             If Len(reaAll) > 10 Then
-                If textStyle = StringTable.GetString(113092) Then
+                If wsCategory = StringTable.GetString(113092) Then
                     'cut the longName
                     sFldvalue = Strings.Left(reaAll, 10)
                 Else
@@ -1204,7 +1204,7 @@ ExitFor:
             If ilisSt.Contains(sFldvalue) Then
                 Dim z As Integer = 1
                 Do While ilisSt.Contains(sFldvalue)
-                    If textStyle = StringTable.GetString(113092) Then
+                    If wsCategory = StringTable.GetString(113092) Then
                         'cut the longName
                         sFldvalue = Strings.Left(reaAll, 8) & z
                     Else
@@ -1218,8 +1218,7 @@ ExitFor:
             End If
             '
             ilisSt.Add(sFldvalue)
-            Dim wsMy As String = originalDictcolor(var)
-            nicedict.Add(var, wsMy & StringTable.GetString(52233) & sFldvalue)
+            nicedict.Add(var, originalDict(var) & StringTable.GetString(52233) & sFldvalue)
         Next var
         Return nicedict
     End Function
@@ -1273,20 +1272,20 @@ ExitFor:
     ''' Writes exactly one feature per call. The insert cursor is opened, flushed and released each
     ''' time. Any exception reports the error and skips the feature.
     ''' </summary>
-    Private Sub insertMeasureGoogleShape(ByVal pNewShapeclass As IFeatureClass, ByVal messType As String, ByVal subName As String, ByVal textstyle As String, ByVal _pGeoCol As IGeometryCollection, ByRef pAttributeFields As Dictionary(Of String, String), ByRef pSchemaFields As Dictionary(Of String, String))
+    Private Sub insertMeasureGoogleShape(ByVal pNewShapeclass As IFeatureClass, ByVal geomType As String, ByVal subName As String, ByVal textstyle As String, ByVal _pGeoCol As IGeometryCollection, ByRef pAttributeFields As Dictionary(Of String, String), ByRef pSchemaFields As Dictionary(Of String, String))
         Dim growset As IFeatureCursor = Nothing
         Dim rowbuffer As IFeatureBuffer = Nothing
         Dim wsLayerSetField As IField = Nothing
         '
         Try
             Dim tStart As Double = DateAndTime.Timer
-            Dim iWsLayFld As Integer = pNewShapeclass.FindField(StringTable.GetString(222722))
-            Dim inamefieldtype As Integer = pNewShapeclass.FindField(StringTable.GetString(222737))
+            Dim iSubNameField As Integer = pNewShapeclass.FindField(StringTable.GetString(222722))
+            Dim iTextStyleField As Integer = pNewShapeclass.FindField(StringTable.GetString(222737))
             '
             growset = pNewShapeclass.Insert(True)
             rowbuffer = pNewShapeclass.CreateFeatureBuffer
             'Point Line oder Poly
-            If messType = StringTable.GetString(16102) Then
+            If geomType = StringTable.GetString(16102) Then
                 Dim _pPoint As IPoint = New ESRI.ArcGIS.Geometry.Point
                 ' Only the first geometry of the point collection is used. An empty point leaves
                 ' the feature without a shape.
@@ -1302,7 +1301,7 @@ ExitFor:
                     End If
                     rowbuffer.Shape = _pPoint
                 End If
-            ElseIf messType = StringTable.GetString(8981) Then
+            ElseIf geomType = StringTable.GetString(8981) Then
                 Dim _pPolyline As IPolyline = New Polyline
                 Dim _pPolyLineColl As IPointCollection = New Polyline
                 For p As Integer = 0 To _pGeoCol.GeometryCount - 1
@@ -1313,7 +1312,7 @@ ExitFor:
                 Dim izaw As IZAware = _pPolyline
                 izaw.ZAware = True
                 rowbuffer.Shape = _pPolyline
-            ElseIf messType = StringTable.GetString(8814) Then
+            ElseIf geomType = StringTable.GetString(8814) Then
                 Dim _pPolygon As IPolygon = New Polygon
                 Dim _pPolygonColl As IGeometryCollection = New Polygon
                 'Aus den einzelnen Komponenten wird hier das Polygon zusammengebaut
@@ -1351,11 +1350,11 @@ ExitFor:
             End If
             Dim tEnd As Double = DateAndTime.Timer
             m_dRuntime += (tEnd - tStart)
-            If iWsLayFld <> -1 Then
-                rowbuffer.Value(iWsLayFld) = subName
+            If iSubNameField <> -1 Then
+                rowbuffer.Value(iSubNameField) = subName
             End If
-            If inamefieldtype <> -1 Then
-                rowbuffer.Value(inamefieldtype) = textstyle
+            If iTextStyleField <> -1 Then
+                rowbuffer.Value(iTextStyleField) = textstyle
             End If
             'Auch Attribute einspielen
             If Not (pAttributeFields Is Nothing) Then
