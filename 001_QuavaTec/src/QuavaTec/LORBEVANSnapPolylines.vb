@@ -19,7 +19,7 @@ Public Class LORBEVANSnapPolylines
     ''' values.
     ''' </summary>
     Private m_ParameterInfo As ESRI.ArcGIS.esriSystem.IArray
-    Private m_GPUtilities1 As ESRI.ArcGIS.Geoprocessing.GPUtilities = New ESRI.ArcGIS.Geoprocessing.GPUtilitiesClass
+    Private m_GPUtilities As ESRI.ArcGIS.Geoprocessing.GPUtilities = New ESRI.ArcGIS.Geoprocessing.GPUtilitiesClass
 
     Private ReadOnly Property DisplayName() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.DisplayName
         Get
@@ -28,7 +28,7 @@ Public Class LORBEVANSnapPolylines
     End Property
     Private ReadOnly Property FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Return CType(NameFactory.CreateFunctionName(59), ESRI.ArcGIS.esriSystem.IName)
+            Return NameFactory.CreateFunctionName(59)
         End Get
     End Property
     Private ReadOnly Property HelpContext() As Integer Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.HelpContext
@@ -197,35 +197,35 @@ Public Class LORBEVANSnapPolylines
             If m_ParameterInfo Is Nothing Then m_ParameterInfo = ParameterInfo
 
             ' Make sure we handle the basic messaging stuff
-            pMessages = m_GPUtilities1.InternalValidate(m_ParameterInfo, paramvalues, updateValues, True, envMgr)
+            pMessages = m_GPUtilities.InternalValidate(m_ParameterInfo, paramvalues, updateValues, True, envMgr)
 
             ' The loop depends on index 0 being handled before index 1. The spatial reference
             ' check at index 1 uses the input class decoded earlier in this same pass.
             For i = 0 To m_ParameterInfo.Count - 1
                 pParameter = CType(m_ParameterInfo.Element(i), ESRI.ArcGIS.Geoprocessing.IGPParameter)
                 pInputParameter = CType(paramvalues.Element(i), ESRI.ArcGIS.Geoprocessing.IGPParameter)
-                m_gpValue = m_GPUtilities1.UnpackGPValue(pInputParameter)
+                m_gpValue = m_GPUtilities.UnpackGPValue(pInputParameter)
                 pMessage = pMessages.GetMessage(i)
 
                 ' Empty values skip all custom checks here. Only InternalValidate's
                 ' required-parameter handling applies to them.
                 If Not m_gpValue.IsEmpty() Then
                     If i = 0 Then 'Input Polylines
-                        If m_GPUtilities1.Exists(m_gpValue) Then
+                        If m_GPUtilities.Exists(m_gpValue) Then
                             Dim wsName As String = m_gpValue.GetAsText
                             If wsName.Contains(StringTable.GetString(51533)) Then
                                 wsName = TextNormalizer.FromLayerObjectToStringPath(wsName)
                             End If
 
-                            m_GPUtilities1.DecodeFeatureLayer(m_gpValue, pInputPolylines, Nothing)
+                            m_GPUtilities.DecodeFeatureLayer(m_gpValue, pInputPolylines, Nothing)
                         End If
                     ElseIf i = 1 Then 'Snap To
-                        If m_GPUtilities1.Exists(m_gpValue) Then
+                        If m_GPUtilities.Exists(m_gpValue) Then
                             Dim wsName As String = m_gpValue.GetAsText
                             If wsName.Contains(StringTable.GetString(51533)) Then
                                 wsName = TextNormalizer.FromLayerObjectToStringPath(wsName)
                             End If
-                            m_GPUtilities1.DecodeFeatureLayer(m_gpValue, pSnapFC, Nothing)
+                            m_GPUtilities.DecodeFeatureLayer(m_gpValue, pSnapFC, Nothing)
                             ' If the input layer could not be decoded this pass, the spatial
                             ' reference comparison is skipped and no mismatch is reported.
                             If Not pInputPolylines Is Nothing Then
@@ -248,8 +248,8 @@ Public Class LORBEVANSnapPolylines
                         Dim outputDirectory As String = FieldHelper.ValidateOutputFilePaths(outputNames)
                         If Not outputDirectory = String.Empty Then
                             Dim pInputParam As ESRI.ArcGIS.Geoprocessing.IGPParameter = paramvalues.Element(0)
-                            Dim pInputValue As ESRI.ArcGIS.Geodatabase.IGPValue = m_GPUtilities1.UnpackGPValue(pInputParam)
-                            Dim pInputDETable As ESRI.ArcGIS.Geodatabase.IDETable = m_GPUtilities1.DecodeDETable(pInputValue)
+                            Dim pInputValue As ESRI.ArcGIS.Geodatabase.IGPValue = m_GPUtilities.UnpackGPValue(pInputParam)
+                            Dim pInputDETable As ESRI.ArcGIS.Geodatabase.IDETable = m_GPUtilities.DecodeDETable(pInputValue)
                             ' Without a decodable input table there is no schema to derive.
                             ' Validation returns here, so the tolerance at index 3 is not checked
                             ' on this pass.
@@ -263,7 +263,7 @@ Public Class LORBEVANSnapPolylines
                             Dim pOutputFields As ESRI.ArcGIS.Geodatabase.IFields = Nothing
 
                             If outputDirectory = StringTable.GetString(53541) Then
-                                pOutputFields = FieldHelper.GetFeatureClassFields(CType(pOutputDEFields, ESRI.ArcGIS.Geodatabase.IFields), Nothing)
+                                pOutputFields = FieldHelper.GetFeatureClassFields(pOutputDEFields, Nothing)
                             ElseIf outputDirectory = StringTable.GetString(53651) Or outputDirectory = StringTable.GetString(53743) Then
                                 Dim bAddFields As Boolean = True
                                 If FieldHelper.IsFileGeodatabaseFeatureClass(outputNames, bAddFields) Then
@@ -275,7 +275,7 @@ Public Class LORBEVANSnapPolylines
                                         Return pMessages
                                     End If
                                 End If
-                                pOutputFields = FieldHelper.PrepareFields(CType(pOutputDEFields, ESRI.ArcGIS.Geodatabase.IFields))
+                                pOutputFields = FieldHelper.PrepareFields(pOutputDEFields)
                             Else
                                 ' For any other output kind the error is set, but execution
                                 ' continues with the plain cloned input fields as the schema.
@@ -302,7 +302,7 @@ Public Class LORBEVANSnapPolylines
                             pInputDETable = pOutputDEFeatureClass
                             pInputDETable.Fields = pOutputDEFields
                             pOutputGPValue = pInputDETable
-                            m_GPUtilities1.PackGPValue(pOutputGPValue, pInputParameter)
+                            m_GPUtilities.PackGPValue(pOutputGPValue, pInputParameter)
                         End If
                     ElseIf i = 3 Then 'Distance Tolerance
                         ' Zero is accepted and only negative values are flagged. Non-numeric text
@@ -343,34 +343,34 @@ Public Class LORBEVANSnapPolylines
             ' A value can arrive as a variable, for example from a model. It must be unpacked
             ' before decoding, and every parameter below repeats this step.
             If TypeOf m_gpValue Is ESRI.ArcGIS.Geodatabase.IGPVariable Then
-                m_gpValue = m_GPUtilities1.UnpackGPValue(m_gpValue)
+                m_gpValue = m_GPUtilities.UnpackGPValue(m_gpValue)
             End If
-            m_GPUtilities1.DecodeFeatureLayer(m_gpValue, pInputPolylines, Nothing)
+            m_GPUtilities.DecodeFeatureLayer(m_gpValue, pInputPolylines, Nothing)
 
             ' Snap To
             pParameter = CType(m_ParameterInfo.Element(1), ESRI.ArcGIS.Geoprocessing.IGPParameter)
             m_gpValue = pParameter.Value
 
             If TypeOf m_gpValue Is ESRI.ArcGIS.Geodatabase.IGPVariable Then
-                m_gpValue = m_GPUtilities1.UnpackGPValue(m_gpValue)
+                m_gpValue = m_GPUtilities.UnpackGPValue(m_gpValue)
             End If
-            m_GPUtilities1.DecodeFeatureLayer(m_gpValue, pSnapFC, Nothing)
+            m_GPUtilities.DecodeFeatureLayer(m_gpValue, pSnapFC, Nothing)
 
             ' Output Polylines
             pParameter = CType(m_ParameterInfo.Element(2), ESRI.ArcGIS.Geoprocessing.IGPParameter)
             m_gpValue = pParameter.Value
 
             If TypeOf m_gpValue Is ESRI.ArcGIS.Geodatabase.IGPVariable Then
-                m_gpValue = m_GPUtilities1.UnpackGPValue(m_gpValue)
+                m_gpValue = m_GPUtilities.UnpackGPValue(m_gpValue)
             End If
             Dim pOutputPolylinesName As String = m_gpValue.GetAsText
             Dim pGeoProcessorSettings As ESRI.ArcGIS.Geoprocessing.IGeoProcessorSettings = envMgr
             ' With overwrite enabled, an existing output is deleted before the snap creates it
             ' again, and a warning records the deletion.
-            If m_GPUtilities1.Exists(m_gpValue) Then
+            If m_GPUtilities.Exists(m_gpValue) Then
                 If pGeoProcessorSettings.OverwriteOutput = True Then
                     message.AddWarning(pOutputPolylinesName + StringTable.GetString(138355))
-                    m_GPUtilities1.Delete(m_gpValue)
+                    m_GPUtilities.Delete(m_gpValue)
                 Else
                     message.AddError(2, pOutputPolylinesName + StringTable.GetString(138418))
                     Exit Sub
@@ -382,7 +382,7 @@ Public Class LORBEVANSnapPolylines
             m_gpValue = pParameter.Value
 
             If TypeOf m_gpValue Is ESRI.ArcGIS.Geodatabase.IGPVariable Then
-                m_gpValue = m_GPUtilities1.UnpackGPValue(m_gpValue)
+                m_gpValue = m_GPUtilities.UnpackGPValue(m_gpValue)
             End If
             pSnapTolerance = CDbl(m_gpValue.GetAsText)
 
@@ -390,7 +390,7 @@ Public Class LORBEVANSnapPolylines
             m_gpValue = pParameter.Value
 
             If TypeOf m_gpValue Is ESRI.ArcGIS.Geodatabase.IGPVariable Then
-                m_gpValue = m_GPUtilities1.UnpackGPValue(m_gpValue)
+                m_gpValue = m_GPUtilities.UnpackGPValue(m_gpValue)
             End If
             Dim snapType As String = m_gpValue.GetAsText
             ' The comparison is made on lowercased text, so these two table entries only match if
@@ -415,7 +415,7 @@ Public Class LORBEVANSnapPolylines
             m_gpValue = pParameter.Value
 
             If TypeOf m_gpValue Is ESRI.ArcGIS.Geodatabase.IGPVariable Then
-                m_gpValue = m_GPUtilities1.UnpackGPValue(m_gpValue)
+                m_gpValue = m_GPUtilities.UnpackGPValue(m_gpValue)
             End If
             ' The cast assumes the optional parameter still holds the GPBoolean created in
             ' ParameterInfo.
@@ -427,7 +427,7 @@ Public Class LORBEVANSnapPolylines
             m_gpValue = pParameter.Value
 
             If TypeOf m_gpValue Is ESRI.ArcGIS.Geodatabase.IGPVariable Then
-                m_gpValue = m_GPUtilities1.UnpackGPValue(m_gpValue)
+                m_gpValue = m_GPUtilities.UnpackGPValue(m_gpValue)
             End If
             Dim bSnapChildEndpoints As ESRI.ArcGIS.Geoprocessing.IGPBoolean = m_gpValue
             Dim bSnapParent As Boolean = bSnapChildEndpoints.Value
@@ -437,7 +437,7 @@ Public Class LORBEVANSnapPolylines
             m_gpValue = pParameter.Value
 
             If TypeOf m_gpValue Is ESRI.ArcGIS.Geodatabase.IGPVariable Then
-                m_gpValue = m_GPUtilities1.UnpackGPValue(m_gpValue)
+                m_gpValue = m_GPUtilities.UnpackGPValue(m_gpValue)
             End If
             Dim bTraceIntersection As ESRI.ArcGIS.Geoprocessing.IGPBoolean = m_gpValue
             Dim bTrace As Boolean = bTraceIntersection.Value
