@@ -38,7 +38,7 @@ Public Class LORBEVANPolygonCoordinates
 
     Public ReadOnly Property FullName() As ESRI.ArcGIS.esriSystem.IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Return CType(NameFactory.CreateFunctionName(43), ESRI.ArcGIS.esriSystem.IName)
+            Return NameFactory.CreateFunctionName(43)
         End Get
     End Property
 
@@ -347,15 +347,15 @@ Public Class LORBEVANPolygonCoordinates
             If TypeOf argValue Is IGPVariable Then
                 argValue = gpUtil.UnpackGPValue(argValue)
             End If
-            Dim isDecimal As Boolean
+            Dim isKm As Boolean
             ' A blank unit and "M" both give False. Any other text, which is "Km" from the domain,
             ' gives True.
             If Len(argValue.GetAsText) = 0 Then
-                isDecimal = False
+                isKm = False
             ElseIf argValue.GetAsText = "M" Then
-                isDecimal = False
+                isKm = False
             Else
-                isDecimal = True
+                isKm = True
             End If
 
             parameter = paramInfo.Element(2)
@@ -405,7 +405,7 @@ Public Class LORBEVANPolygonCoordinates
             Dim errMsg As String = String.Empty
             ' When the writer returns False, errMsg is appended to the error added to the message
             ' list.
-            Dim retour As Boolean = CoordinateWriter.WritePolygonCoordinates(pFCl, isDecimal, strFormat, isRound, iDecimal, errMsg)
+            Dim retour As Boolean = CoordinateWriter.WritePolygonCoordinates(pFCl, isKm, strFormat, isRound, iDecimal, errMsg)
             If retour = False Then
                 message.AddError(2, "Risk of reading/writing layer table attribute" + vbCrLf + errMsg)
                 Return

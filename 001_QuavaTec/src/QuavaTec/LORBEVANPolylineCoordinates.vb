@@ -26,7 +26,7 @@ Public Class LORBEVANPolylineCoordinates
 
     Public ReadOnly Property FullName() As IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Return CType(NameFactory.CreateFunctionName(44), IName)
+            Return NameFactory.CreateFunctionName(44)
         End Get
     End Property
 
@@ -288,7 +288,7 @@ Public Class LORBEVANPolylineCoordinates
                                         pField = New Field
                                         pField.Name = strZ & "_AZTH"
                                         pField.Type = esriFieldType.esriFieldTypeDouble
-                                        pFieldsEdit.AddField(CType(pField, IField))
+                                        pFieldsEdit.AddField(pField)
                                     End If
 
                                     fldIdx = pFieldsEdit.FindField(strZ & "_DIST")
@@ -296,7 +296,7 @@ Public Class LORBEVANPolylineCoordinates
                                         pField = New Field
                                         pField.Name = strZ & "_DIST"
                                         pField.Type = esriFieldType.esriFieldTypeDouble
-                                        pFieldsEdit.AddField(CType(pField, IField))
+                                        pFieldsEdit.AddField(pField)
                                     End If
 
                                 ' An empty unit runs as ET_DD, so it gets the same X and Y fields.
@@ -306,7 +306,7 @@ Public Class LORBEVANPolylineCoordinates
                                         pField = New Field
                                         pField.Name = strZ & "_X"
                                         pField.Type = esriFieldType.esriFieldTypeDouble
-                                        pFieldsEdit.AddField(CType(pField, IField))
+                                        pFieldsEdit.AddField(pField)
                                     End If
 
                                     fldIdx = pFieldsEdit.FindField(strZ & "_Y")
@@ -314,7 +314,7 @@ Public Class LORBEVANPolylineCoordinates
                                         pField = New Field
                                         pField.Name = strZ & "_Y"
                                         pField.Type = esriFieldType.esriFieldTypeDouble
-                                        pFieldsEdit.AddField(CType(pField, IField))
+                                        pFieldsEdit.AddField(pField)
                                     End If
 
 
@@ -325,7 +325,7 @@ Public Class LORBEVANPolylineCoordinates
                                         pField = New Field
                                         pField.Name = strZ & "_X_DMS"
                                         pField.Type = esriFieldType.esriFieldTypeString
-                                        pFieldsEdit.AddField(CType(pField, IField))
+                                        pFieldsEdit.AddField(pField)
                                     End If
 
                                     fldIdx = pFieldsEdit.FindField(strZ & "_Y_DMS")
@@ -333,7 +333,7 @@ Public Class LORBEVANPolylineCoordinates
                                         pField = New Field
                                         pField.Name = strZ & "_Y_DMS"
                                         pField.Type = esriFieldType.esriFieldTypeString
-                                        pFieldsEdit.AddField(CType(pField, IField))
+                                        pFieldsEdit.AddField(pField)
                                     End If
 
                             End Select
@@ -342,7 +342,7 @@ Public Class LORBEVANPolylineCoordinates
                             ' pack the schema into the wrong parameter.
                             pOutGPParam = CType(paramvalues.Element(5), IGPParameter)
 
-                            pNewDETab.Fields = CType(pFieldsEdit, IFields)
+                            pNewDETab.Fields = pFieldsEdit
 
                             ' Packing the edited clone into the derived output lets later tools
                             ' see the added fields before the tool runs.
@@ -401,7 +401,7 @@ Public Class LORBEVANPolylineCoordinates
             pGpParam = m_paramvalues.Element(2)
             m_value = pGpParam.Value
             If TypeOf m_value Is IGPVariable Then m_value = Me.m_gpUtilities.UnpackGPValue(m_value)
-            Dim UnitType As String = CStr(m_value.GetAsText)
+            Dim UnitType As String = m_value.GetAsText
             If Len(UnitType) = 0 Then
                 ' An empty unit runs as ET_DD.
                 UnitType = ET_DD
