@@ -326,7 +326,7 @@ Namespace QuavaTec
                                     Dim pOutputFields As IFieldsEdit = pClone.Clone()
 
                                     Dim pNewFields As IFields = Nothing
-                                    ' The value returned by GetFieldNameOfShortPath for the output
+                                    ' The value returned by ValidateOutputFilePaths for the output
                                     ' path picks how the output schema is built. Only the codes
                                     ' 53541, 53651 and 53743 are accepted; any other value is an
                                     ' error on this parameter.
@@ -335,7 +335,7 @@ Namespace QuavaTec
                                     ElseIf pFieldMod = StringTable.GetString(53651) Or pFieldMod = StringTable.GetString(53743) Then
                                         Dim pFieldExists As Boolean = True
                                         ' For 53651 and 53743 the field check runs first. If
-                                        ' GEOFieldExists succeeds and reports that the field is
+                                        ' IsFileGeodatabaseFeatureClass succeeds and reports that the field is
                                         ' missing, the parameter gets an error and no schema is
                                         ' packed.
                                         If FieldHelper.IsFileGeodatabaseFeatureClass(pFCName, pFieldExists) = True Then
@@ -488,7 +488,7 @@ Namespace QuavaTec
 
                                                                 Dim pFieldsetLoc1 As IField
                                                                 pFieldsetLoc1 = pOutputFields.Field(pFieldFoundLoc1)
-                                                                If pFieldsetLoc1.Type > 3 Then
+                                                                If pFieldsetLoc1.Type > esriFieldType.esriFieldTypeDouble Then
                                                                     pGPMessages.ReplaceError(pIdxSplitFields, 2, StringTable.GetString(171564))
                                                                     Exit For
                                                                 End If
@@ -526,7 +526,7 @@ Namespace QuavaTec
 
                                                                 Dim pFieldsetLoc1 As IField
                                                                 pFieldsetLoc1 = pOutputFields.Field(pFieldFoundLoc1)
-                                                                If pFieldsetLoc1.Type > 3 Then
+                                                                If pFieldsetLoc1.Type > esriFieldType.esriFieldTypeDouble Then
                                                                     pGPMessages.ReplaceError(pIdxSplitFields, 2, StringTable.GetString(171564))
                                                                     Exit For
                                                                 End If
