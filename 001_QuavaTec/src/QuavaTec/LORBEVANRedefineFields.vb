@@ -46,7 +46,7 @@ Public Class LORBEVANRedefineFields
 
     Private ReadOnly Property IGPFunction_FullName() As IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Return CType(NameFactory.CreateFunctionName(131), IName)
+            Return NameFactory.CreateFunctionName(131)
         End Get
     End Property
 
@@ -260,15 +260,15 @@ Public Class LORBEVANRedefineFields
                         If i = 1 Then
                             'check fields
 
-                            Dim OutFieldName As String = RGS.GetAsText()
-                            If OutFieldName.Contains(StringTable.GetString(51533)) Then
-                                OutFieldName = TextNormalizer.FromLayerObjectToStringPath(OutFieldName)
+                            Dim outputPath As String = RGS.GetAsText()
+                            If outputPath.Contains(StringTable.GetString(51533)) Then
+                                outputPath = TextNormalizer.FromLayerObjectToStringPath(outputPath)
                             End If
 
-                            ' avo sorts the output path into a kind. An empty result skips the
+                            ' ValidateOutputFilePaths sorts the output path into a kind. An empty result skips the
                             ' schema update, and an unknown kind raises an error on the output
                             ' parameter.
-                            Dim FieldNamePath As String = FieldHelper.ValidateOutputFilePaths(OutFieldName)
+                            Dim FieldNamePath As String = FieldHelper.ValidateOutputFilePaths(outputPath)
 
                             If FieldNamePath <> String.Empty Then
                                 Dim inputParam As IGPParameter = paramvalues.Element(0)
@@ -288,13 +288,13 @@ Public Class LORBEVANRedefineFields
                                 Dim tmpAllFields As IFields = Nothing
 
                                 If FieldNamePath = StringTable.GetString(53541) Then
-                                    tmpAllFields = FieldHelper.GetFeatureClassFields(CType(outFieldsEdit, IFields), Nothing)
+                                    tmpAllFields = FieldHelper.GetFeatureClassFields(outFieldsEdit, Nothing)
                                 Else
                                     If FieldNamePath = StringTable.GetString(53651) Or FieldNamePath = StringTable.GetString(53743) Then
                                         Dim addtionalField As Boolean = True
-                                        ' The error is raised only when axp returns True and
+                                        ' The error is raised only when IsFileGeodatabaseFeatureClass returns True and
                                         ' clears addtionalField.
-                                        If FieldHelper.IsFileGeodatabaseFeatureClass(OutFieldName, addtionalField) Then
+                                        If FieldHelper.IsFileGeodatabaseFeatureClass(outputPath, addtionalField) Then
                                             If Not addtionalField Then
                                                 'did not validate. Exit
                                                 messages.ReplaceError(i, 2, myParameter.DisplayName & StringTable.GetString(139518))
@@ -302,7 +302,7 @@ Public Class LORBEVANRedefineFields
                                             End If
                                         End If
 
-                                        tmpAllFields = FieldHelper.PrepareFields(CType(outFieldsEdit, IFields))
+                                        tmpAllFields = FieldHelper.PrepareFields(outFieldsEdit)
                                     Else
                                         messages.ReplaceError(i, 2, myParameter.DisplayName & StringTable.GetString(139670))
                                         Exit For
@@ -351,18 +351,17 @@ Public Class LORBEVANRedefineFields
                         Else
                             If i = 2 Then
                                 Dim inputParam As IGPParameter = paramvalues.Element(0)
-                                Dim tableParam As IGPParameter = paramvalues.Element(1)
+                                Dim outputParam As IGPParameter = paramvalues.Element(1)
                                 Dim inputValue As IGPValue = gpUtils.UnpackGPValue(inputParam)
-                                Dim tableValue As IGPValue = gpUtils.UnpackGPValue(tableParam)
+                                Dim outputValue As IGPValue = gpUtils.UnpackGPValue(outputParam)
 
-                                ' Element(1) is the output feature class, so despite its name
-                                ' OutFieldName holds the output path here, not a field name.
-                                Dim OutFieldName As String = tableValue.GetAsText()
-                                If OutFieldName.Contains(StringTable.GetString(51533)) Then
-                                    OutFieldName = TextNormalizer.FromLayerObjectToStringPath(OutFieldName)
+                                ' Element(1) is the output feature class.
+                                Dim outputPath As String = outputValue.GetAsText()
+                                If outputPath.Contains(StringTable.GetString(51533)) Then
+                                    outputPath = TextNormalizer.FromLayerObjectToStringPath(outputPath)
                                 End If
 
-                                Dim FieldNamePath As String = FieldHelper.ValidateOutputFilePaths(OutFieldName)
+                                Dim FieldNamePath As String = FieldHelper.ValidateOutputFilePaths(outputPath)
 
                                 Dim FCLayer As IDETable = gpUtils.DecodeDETable(inputValue)
                                 If FCLayer Is Nothing Then Exit For
@@ -549,14 +548,14 @@ Public Class LORBEVANRedefineFields
                                 Next
 
 
-                                Dim FieldLayerName As String = ""
+                                Dim errorText As String = ""
 
                                 ' OutputDiffersFromPlan returns True when it finds a problem, and puts the error
-                                ' text in FieldLayerName.
-                                Dim difference As Boolean = FieldHelper.OutputDiffersFromPlan(OutFieldName, StringTable.GetString(71238), GeometryName, usedOutputFieldNames, FieldLayerName)
+                                ' text in errorText.
+                                Dim difference As Boolean = FieldHelper.OutputDiffersFromPlan(outputPath, StringTable.GetString(71238), GeometryName, usedOutputFieldNames, errorText)
 
                                 If difference Then
-                                    messages.ReplaceError(i, 2, FieldLayerName)
+                                    messages.ReplaceError(i, 2, errorText)
                                 End If
 
 
@@ -624,7 +623,7 @@ Public Class LORBEVANRedefineFields
                 End If
             End If
 
-            Dim featureClassExtension As String = ErrorReporter.GetGeometryTypeName(fc)
+            Dim geometryTypeName As String = ErrorReporter.GetGeometryTypeName(fc)
 
             Dim shortFieldNames As IFields = fc.Fields
             Dim originalFieldProperties As New Dictionary(Of String, String)
