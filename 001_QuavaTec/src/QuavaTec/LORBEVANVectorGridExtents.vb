@@ -30,7 +30,7 @@ Public Class LORBEVANVectorGridExtents : Implements IGPFunction
     End Property
     Public ReadOnly Property FullName() As IName Implements IGPFunction.FullName
         Get
-            Return CType(NameFactory.CreateFunctionName(64), IName)
+            Return NameFactory.CreateFunctionName(64)
         End Get
     End Property
     Public ReadOnly Property HelpContext() As Integer Implements IGPFunction.HelpContext
@@ -290,14 +290,13 @@ Public Class LORBEVANVectorGridExtents : Implements IGPFunction
             Next
             Return pGPMessages
         Catch
-            Dim str As String = Err.Description
-            pGPMessages.AddError(2, "Unexpected problems in Validate method" & str)
+            pGPMessages.AddError(2, "Unexpected problems in Validate method" & Err.Description)
             Return pGPMessages
         End Try
     End Function
     Public Sub Execute(ByVal paramvalues As IArray, ByVal trackcancel As ITrackCancel, ByVal envMgr As IGPEnvironmentManager, ByVal message As IGPMessages) Implements IGPFunction.Execute
         Dim pSpatRef As ISpatialReference = Nothing
-        Dim pGPEnvelope As IEnvelope = Nothing
+        Dim pEnvelope As IEnvelope = Nothing
         Dim dblSnap As Double
         Dim dblBuffer As Double
 
@@ -360,11 +359,11 @@ Public Class LORBEVANVectorGridExtents : Implements IGPFunction
             If TypeOf m_pGPValue Is IGPVariable Then
                 m_pGPValue = m_pGPUtilities.UnpackGPValue(m_pGPValue)
             End If
-            ' An empty extent leaves pGPEnvelope as Nothing, and it is passed on that way.
+            ' An empty extent leaves pEnvelope as Nothing, and it is passed on that way.
             If Not m_pGPValue.IsEmpty Then
-                Dim pGPEnvelopeType As IGPEnvelope
-                pGPEnvelopeType = m_pGPValue
-                pGPEnvelope = pGPEnvelopeType.Extent
+                Dim pGPEnvelope As IGPEnvelope
+                pGPEnvelope = m_pGPValue
+                pEnvelope = pGPEnvelope.Extent
             End If
 
             pParam = m_pParamArray.Element(5)
@@ -395,7 +394,7 @@ Public Class LORBEVANVectorGridExtents : Implements IGPFunction
                 Return
             End If
 
-            ' A failed licence check also aborts through ErrorReporter.ew with the same error
+            ' A failed licence check also aborts through ErrorReporter.ShowError with the same error
             ' text.
             If Not LicenseChecker.IsLicenseValid(LicenseChecker.GetLicenseKey()) Then
                 Dim bolReturn5 As Boolean = ErrorReporter.ShowError("Unexpected error 148")
@@ -411,7 +410,7 @@ Public Class LORBEVANVectorGridExtents : Implements IGPFunction
             MessageHelper.LogAction("Processing ", strOutLyr, True)
 
             pPrjLayer = GridExtentBuilder.CreateVectorGrid( _
-                  strOutFdLayer, pGPEnvelope, pSpatRef, strType, _
+                  strOutFdLayer, pEnvelope, pSpatRef, strType, _
                   dblSnap, dblBuffer)
 
             ' A Nothing result is the only failure signal from the builder. The status line is
