@@ -22,7 +22,7 @@ Namespace QuavaTec
     End Property
     Private ReadOnly Property IGPFunction_FullName() As IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
       Get
-        Return CType(NameFactory.CreateFunctionName(94), ESRI.ArcGIS.esriSystem.IName)
+        Return NameFactory.CreateFunctionName(94)
       End Get
     End Property
     Private ReadOnly Property IGPFunction_HelpContext() As Integer Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.HelpContext
@@ -68,7 +68,7 @@ Namespace QuavaTec
           Dim [paramArray] As IArray
           Dim param As IGPParameterEdit
           Dim paramValueTable As IGPValueTable
-          Dim fieldName As IGPValueTableType
+          Dim valueTableType As IGPValueTableType
           Dim dataType As IGPDataType
           Dim dataType2 As IGPDataType
           Dim dataType3 As IGPDataType
@@ -174,19 +174,19 @@ Namespace QuavaTec
           compositeDomain.AddDomain(valueDomain2)
 
           ' Make a value table
-          fieldName = New GPValueTableType
+          valueTableType = New GPValueTableType
 
           dataType = New FieldType
           ' The columns are read by index in Validate and Execute, so their order here must not
           ' change.
-          fieldName.AddDataType(dataType, "Field Name", 10, columnClsid)
+          valueTableType.AddDataType(dataType, "Field Name", 10, columnClsid)
 
           dataType2 = New GPStringType
-          fieldName.AddDataType(dataType2, "Value", 10, columnClsid)
+          valueTableType.AddDataType(dataType2, "Value", 10, columnClsid)
 
           dataType3 = New FieldType
-          fieldName.AddDataType(dataType3, StringTable.GetString(171494), 10, columnClsid)
-          param.DataType = fieldName
+          valueTableType.AddDataType(dataType3, StringTable.GetString(171494), 10, columnClsid)
+          param.DataType = valueTableType
 
           ' Initialize the value table
           paramValueTable = New GPValueTable
@@ -339,7 +339,7 @@ Namespace QuavaTec
                 Dim pOutFeatLayer As IGPParameter
                 Dim inGPValue As IGPValue
                 Dim outGPValue As IGPValue
-                Dim inName As String
+                Dim outName As String
 
                 pInFeatLayer = paramvalues.Element(0)
 
@@ -347,11 +347,10 @@ Namespace QuavaTec
 
                 inGPValue = m_GPUtilities.UnpackGPValue(pInFeatLayer)
                 outGPValue = m_GPUtilities.UnpackGPValue(pOutFeatLayer)
-                ' The path is taken from the output parameter (index 1), even though the variable
-                ' is named inName.
-                inName = outGPValue.GetAsText
-                If inName.Contains(StringTable.GetString(51533)) Then inName = TextNormalizer.FromLayerObjectToStringPath(inName)
-                Dim sPath As String = FieldHelper.ValidateOutputFilePaths(inName)
+                ' The path is taken from the output parameter (index 1).
+                outName = outGPValue.GetAsText
+                If outName.Contains(StringTable.GetString(51533)) Then outName = TextNormalizer.FromLayerObjectToStringPath(outName)
+                Dim sPath As String = FieldHelper.ValidateOutputFilePaths(outName)
 
                 Dim pDETable As IDETable, pDEInFeatClass As IDEFeatureClass = Nothing
                 Dim pInFields As IFieldsEdit, pInClone As IClone, pCopyInFields As IFieldsEdit
