@@ -12,37 +12,32 @@ Namespace QuavaTec
 Public Class LORBEVANPolygonCharacteristics
     Implements ESRI.ArcGIS.Geoprocessing.IGPFunction
 
-    Private m_inPolygonFC As IGPValue
+    Private m_gpValue As IGPValue
     Private m_paramvalues As IArray
     Private m_GPUtilities As GPUtilities = New GPUtilities
 
 
     Private ReadOnly Property DisplayName() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.DisplayName
         Get
-            Dim strDisplayName As String = StringTable.GetString(33361)
-            Return strDisplayName
+            Return StringTable.GetString(33361)
         End Get
     End Property
 
     Private ReadOnly Property FullName() As IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Dim ID As Integer = 89
-            Dim nameObject As IName = CType(NameFactory.CreateFunctionName(ID), IName)
-            Return nameObject
+            Return NameFactory.CreateFunctionName(89)
         End Get
     End Property
 
     Private ReadOnly Property HelpContext() As Integer Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.HelpContext
         Get
-            Dim loc As Integer = 1103
-            Return loc
+            Return 1103
         End Get
     End Property
 
     Private ReadOnly Property HelpFile() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.HelpFile
         Get
-            Dim Help As String = My.Application.Info.DirectoryPath + StringTable.GetString(112642)
-            Return Help
+            Return My.Application.Info.DirectoryPath + StringTable.GetString(112642)
         End Get
     End Property
 
@@ -54,8 +49,7 @@ Public Class LORBEVANPolygonCharacteristics
 
     Private ReadOnly Property Name() As String Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.Name
         Get
-            Dim strName As String = StringTable.GetString(5188)
-            Return strName
+            Return StringTable.GetString(5188)
         End Get
     End Property
 
@@ -66,8 +60,7 @@ Public Class LORBEVANPolygonCharacteristics
     End Property
 
     Private Function GetRenderer(ByVal pParam As IGPParameter) As Object Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.GetRenderer
-        Dim pObj As Object = Nothing
-        Return pObj
+        Return Nothing
     End Function
 
     Private Function IsLicensed() As Boolean Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.IsLicensed
@@ -163,31 +156,31 @@ Public Class LORBEVANPolygonCharacteristics
             For i As Integer = 0 To m_paramvalues.Count - 1
                 Dim param As IGPParameter = m_paramvalues.Element(i)
                 Dim value As IGPParameter = paramvalues.Element(i)
-                ' m_inPolygonFC is reused for every parameter in this loop, so after the loop it
+                ' m_gpValue is reused for every parameter in this loop, so after the loop it
                 ' holds the last parameter's unpacked value, not the input layer.
-                m_inPolygonFC = m_GPUtilities.UnpackGPValue(value)
+                m_gpValue = m_GPUtilities.UnpackGPValue(value)
 
                 Dim msg As IGPMessage = msgs.GetMessage(i)
 
                 ' Empty values are skipped, so a blank optional precision or an unset input adds
                 ' no work.
-                If Not CType(m_inPolygonFC, IGPValue).IsEmpty() Then
+                If Not m_gpValue.IsEmpty() Then
 
                     If i = 0 Then 'Check for the existance of the input.
                         ' The layer is decoded only when the input exists, but the output is still
                         ' derived from the clone either way.
-                        If m_GPUtilities.Exists(CType(m_inPolygonFC, IGPValue)) Then
-                            Dim propertyString As String = m_inPolygonFC.GetAsText()
+                        If m_GPUtilities.Exists(m_gpValue) Then
+                            Dim propertyString As String = m_gpValue.GetAsText()
 
                             If propertyString.Contains(StringTable.GetString(51533)) Then
                                 propertyString = TextNormalizer.FromLayerObjectToStringPath(propertyString)
                             End If
                             'Check input feature class
-                            m_GPUtilities.DecodeFeatureLayer(CType(m_inPolygonFC, IGPValue), inFL, Nothing)
+                            m_GPUtilities.DecodeFeatureLayer(m_gpValue, inFL, Nothing)
                         End If
 
                         'Create the output, based on the input
-                        Dim mycopy As IClone = CType(m_inPolygonFC, IClone)
+                        Dim mycopy As IClone = CType(m_gpValue, IClone)
                         ' Cloning leaves the input value untouched while the copy takes the extra
                         ' fields. The copy becomes the derived output, so the output schema is the
                         ' input schema plus four Double fields.
@@ -265,30 +258,30 @@ Public Class LORBEVANPolygonCharacteristics
             m_paramvalues = paramvalues
 
             Dim param As IGPParameter = m_paramvalues.Element(0)
-            m_inPolygonFC = param.Value
+            m_gpValue = param.Value
 
             ' A parameter may hold a variable rather than a value, so it is unpacked before it is
             ' read.
-            If TypeOf m_inPolygonFC Is IGPVariable Then
-                m_inPolygonFC = m_GPUtilities.UnpackGPValue(m_inPolygonFC)
+            If TypeOf m_gpValue Is IGPVariable Then
+                m_gpValue = m_GPUtilities.UnpackGPValue(m_gpValue)
             End If
 
             'Check input feature class 
-            m_GPUtilities.DecodeFeatureLayer(CType(m_inPolygonFC, IGPValue), inFL, Nothing)
+            m_GPUtilities.DecodeFeatureLayer(m_gpValue, inFL, Nothing)
 
             'Get precision parameter
             param = m_paramvalues.Element(1)
-            m_inPolygonFC = param.Value
+            m_gpValue = param.Value
 
-            If TypeOf m_inPolygonFC Is IGPVariable Then
-                m_inPolygonFC = m_GPUtilities.UnpackGPValue(m_inPolygonFC)
+            If TypeOf m_gpValue Is IGPVariable Then
+                m_gpValue = m_GPUtilities.UnpackGPValue(m_gpValue)
             End If
 
             'Check precision parameter.
-            If Len(m_inPolygonFC.GetAsText()) = 0 Then
+            If Len(m_gpValue.GetAsText()) = 0 Then
                 intPrecision = 2
             Else
-                intPrecision = CType(m_inPolygonFC.GetAsText(), Integer)
+                intPrecision = CType(m_gpValue.GetAsText(), Integer)
             End If
 
             ' When this sum is not 10 the tool stops before any message setup or run, and nothing
