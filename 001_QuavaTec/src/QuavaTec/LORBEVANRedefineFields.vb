@@ -30,7 +30,7 @@ Public Class LORBEVANRedefineFields
     ''' Holds the value of whichever parameter is being handled, so its meaning changes with the
     ''' index being handled.
     ''' </summary>
-    Dim RGS As IGPValue
+    Dim gpValue As IGPValue
     ''' <summary>
     ''' Validate fills this on first use. Execute replaces it with the run's parameter values.
     ''' </summary>
@@ -244,23 +244,23 @@ Public Class LORBEVANRedefineFields
             For i = 0 To listParameterInfo.Count - 1
                 Dim myParameter As IGPParameter = listParameterInfo.Element(i)
                 Dim tempParameter As IGPParameter = paramvalues.Element(i)
-                RGS = gpUtils.UnpackGPValue(tempParameter)
+                gpValue = gpUtils.UnpackGPValue(tempParameter)
                 Dim myMessage As IGPMessage = messages.GetMessage(i)
 
 
                 ' Parameters with empty values skip all of the checks below.
-                If Not RGS.IsEmpty Then
+                If Not gpValue.IsEmpty Then
 
                     If i = 0 Then
-                        If gpUtils.Exists(RGS) Then
-                            Dim tempPath As String = RGS.GetAsText
+                        If gpUtils.Exists(gpValue) Then
+                            Dim tempPath As String = gpValue.GetAsText
                             If tempPath.Contains(StringTable.GetString(51533)) Then tempPath = TextNormalizer.FromLayerObjectToStringPath(tempPath)
                         End If
                     Else
                         If i = 1 Then
                             'check fields
 
-                            Dim outputPath As String = RGS.GetAsText()
+                            Dim outputPath As String = gpValue.GetAsText()
                             If outputPath.Contains(StringTable.GetString(51533)) Then
                                 outputPath = TextNormalizer.FromLayerObjectToStringPath(outputPath)
                             End If
@@ -327,7 +327,7 @@ Public Class LORBEVANRedefineFields
 
 
                                 'Update output
-                                Dim myClone As IClone = RGS
+                                Dim myClone As IClone = gpValue
                                 ' The output value is cloned and takes the input's shape type, so
                                 ' the packed output shows the input geometry with the edited
                                 ' fields.
@@ -395,7 +395,7 @@ Public Class LORBEVANRedefineFields
 
 
                                 'Check Field values
-                                Dim fields2Create As IGPValueTable = RGS
+                                Dim fields2Create As IGPValueTable = gpValue
 
                                 Dim outFieldName2 As String = String.Empty
                                 Dim listOfUsedNames As New List(Of String)
@@ -593,30 +593,30 @@ Public Class LORBEVANRedefineFields
 
             'Set parameters
             Dim param As IGPParameter = listParameterInfo.Element(0)
-            RGS = param.Value
+            gpValue = param.Value
 
 
             Dim fcheck As Boolean
             ' A parameter may hold a variable rather than a value, so it is unpacked before use.
-            If TypeOf RGS Is IGPVariable Then RGS = gpUtils.UnpackGPValue(RGS)
+            If TypeOf gpValue Is IGPVariable Then gpValue = gpUtils.UnpackGPValue(gpValue)
 
             ' fc is filled by this call. It stays Nothing until then.
-            gpUtils.DecodeFeatureLayer(RGS, fc, Nothing)
+            gpUtils.DecodeFeatureLayer(gpValue, fc, Nothing)
 
 
             param = listParameterInfo.Element(1)
-            RGS = param.Value 'output feature class
-            If TypeOf RGS Is IGPVariable Then RGS = gpUtils.UnpackGPValue(RGS)
-            Dim fcName2 As String = RGS.GetAsText
+            gpValue = param.Value 'output feature class
+            If TypeOf gpValue Is IGPVariable Then gpValue = gpUtils.UnpackGPValue(gpValue)
+            Dim fcName2 As String = gpValue.GetAsText
 
             Dim settings As IGeoProcessorSettings = envMgr
 
             ' An existing output is deleted only when overwriting is enabled. Otherwise an error
             ' is added.
-            If gpUtils.Exists(RGS) Then
+            If gpUtils.Exists(gpValue) Then
                 If settings.OverwriteOutput Then
                     message.AddWarning(fcName2 & StringTable.GetString(138355))
-                    gpUtils.Delete(RGS)
+                    gpUtils.Delete(gpValue)
                 Else
                     message.AddError(2, fcName2 & StringTable.GetString(138418))
                     Return
@@ -667,10 +667,10 @@ Public Class LORBEVANRedefineFields
 
 
             param = listParameterInfo.Element(2)
-            RGS = param.Value          'fields table
-            If TypeOf RGS Is IGPVariable Then RGS = gpUtils.UnpackGPValue(RGS)
+            gpValue = param.Value          'fields table
+            If TypeOf gpValue Is IGPVariable Then gpValue = gpUtils.UnpackGPValue(gpValue)
 
-            Dim deTable As IGPValueTable = RGS
+            Dim deTable As IGPValueTable = gpValue
 
             Dim inFieldName As String
             Dim newFieldIndex As Integer
