@@ -103,12 +103,12 @@ Public Class LORBEVANPolygonCharacteristics
 
                 ' Precision must lie from 0 to 8 with both ends inclusive. For example 0 and 8
                 ' pass and 9 fails.
-                Dim min As IGPNumericDomain = New GPNumericDomainClass
-                min.AllowEmpty = False
-                min.LowLimit = 0.0
-                min.LowLimitInclusive = True
-                min.SetHighLimit(True, 8.0)
-                pGPParameterEdit2.Domain = min
+                Dim precisionDomain As IGPNumericDomain = New GPNumericDomainClass
+                precisionDomain.AllowEmpty = False
+                precisionDomain.LowLimit = 0.0
+                precisionDomain.LowLimitInclusive = True
+                precisionDomain.SetHighLimit(True, 8.0)
+                pGPParameterEdit2.Domain = precisionDomain
 
                 parameters.Add(pGPParameterEdit2)
 
