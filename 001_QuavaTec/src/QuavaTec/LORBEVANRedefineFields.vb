@@ -30,7 +30,7 @@ Public Class LORBEVANRedefineFields
     ''' Holds the value of whichever parameter is being handled, so its meaning changes with the
     ''' index being handled.
     ''' </summary>
-    Dim RGS As IGPValue
+    Dim gpValue As IGPValue
     ''' <summary>
     ''' Validate fills this on first use. Execute replaces it with the run's parameter values.
     ''' </summary>
@@ -46,7 +46,7 @@ Public Class LORBEVANRedefineFields
 
     Private ReadOnly Property IGPFunction_FullName() As IName Implements ESRI.ArcGIS.Geoprocessing.IGPFunction.FullName
         Get
-            Return CType(NameFactory.CreateFunctionName(131), IName)
+            Return NameFactory.CreateFunctionName(131)
         End Get
     End Property
 
@@ -244,31 +244,31 @@ Public Class LORBEVANRedefineFields
             For i = 0 To listParameterInfo.Count - 1
                 Dim myParameter As IGPParameter = listParameterInfo.Element(i)
                 Dim tempParameter As IGPParameter = paramvalues.Element(i)
-                RGS = gpUtils.UnpackGPValue(tempParameter)
+                gpValue = gpUtils.UnpackGPValue(tempParameter)
                 Dim myMessage As IGPMessage = messages.GetMessage(i)
 
 
                 ' Parameters with empty values skip all of the checks below.
-                If Not RGS.IsEmpty Then
+                If Not gpValue.IsEmpty Then
 
                     If i = 0 Then
-                        If gpUtils.Exists(RGS) Then
-                            Dim tempPath As String = RGS.GetAsText
+                        If gpUtils.Exists(gpValue) Then
+                            Dim tempPath As String = gpValue.GetAsText
                             If tempPath.Contains(StringTable.GetString(51533)) Then tempPath = TextNormalizer.FromLayerObjectToStringPath(tempPath)
                         End If
                     Else
                         If i = 1 Then
                             'check fields
 
-                            Dim OutFieldName As String = RGS.GetAsText()
-                            If OutFieldName.Contains(StringTable.GetString(51533)) Then
-                                OutFieldName = TextNormalizer.FromLayerObjectToStringPath(OutFieldName)
+                            Dim outputPath As String = gpValue.GetAsText()
+                            If outputPath.Contains(StringTable.GetString(51533)) Then
+                                outputPath = TextNormalizer.FromLayerObjectToStringPath(outputPath)
                             End If
 
-                            ' avo sorts the output path into a kind. An empty result skips the
+                            ' ValidateOutputFilePaths sorts the output path into a kind. An empty result skips the
                             ' schema update, and an unknown kind raises an error on the output
                             ' parameter.
-                            Dim FieldNamePath As String = FieldHelper.ValidateOutputFilePaths(OutFieldName)
+                            Dim FieldNamePath As String = FieldHelper.ValidateOutputFilePaths(outputPath)
 
                             If FieldNamePath <> String.Empty Then
                                 Dim inputParam As IGPParameter = paramvalues.Element(0)
@@ -288,13 +288,13 @@ Public Class LORBEVANRedefineFields
                                 Dim tmpAllFields As IFields = Nothing
 
                                 If FieldNamePath = StringTable.GetString(53541) Then
-                                    tmpAllFields = FieldHelper.GetFeatureClassFields(CType(outFieldsEdit, IFields), Nothing)
+                                    tmpAllFields = FieldHelper.GetFeatureClassFields(outFieldsEdit, Nothing)
                                 Else
                                     If FieldNamePath = StringTable.GetString(53651) Or FieldNamePath = StringTable.GetString(53743) Then
                                         Dim addtionalField As Boolean = True
-                                        ' The error is raised only when axp returns True and
+                                        ' The error is raised only when IsFileGeodatabaseFeatureClass returns True and
                                         ' clears addtionalField.
-                                        If FieldHelper.IsFileGeodatabaseFeatureClass(OutFieldName, addtionalField) Then
+                                        If FieldHelper.IsFileGeodatabaseFeatureClass(outputPath, addtionalField) Then
                                             If Not addtionalField Then
                                                 'did not validate. Exit
                                                 messages.ReplaceError(i, 2, myParameter.DisplayName & StringTable.GetString(139518))
@@ -302,7 +302,7 @@ Public Class LORBEVANRedefineFields
                                             End If
                                         End If
 
-                                        tmpAllFields = FieldHelper.PrepareFields(CType(outFieldsEdit, IFields))
+                                        tmpAllFields = FieldHelper.PrepareFields(outFieldsEdit)
                                     Else
                                         messages.ReplaceError(i, 2, myParameter.DisplayName & StringTable.GetString(139670))
                                         Exit For
@@ -327,7 +327,7 @@ Public Class LORBEVANRedefineFields
 
 
                                 'Update output
-                                Dim myClone As IClone = RGS
+                                Dim myClone As IClone = gpValue
                                 ' The output value is cloned and takes the input's shape type, so
                                 ' the packed output shows the input geometry with the edited
                                 ' fields.
@@ -351,18 +351,17 @@ Public Class LORBEVANRedefineFields
                         Else
                             If i = 2 Then
                                 Dim inputParam As IGPParameter = paramvalues.Element(0)
-                                Dim tableParam As IGPParameter = paramvalues.Element(1)
+                                Dim outputParam As IGPParameter = paramvalues.Element(1)
                                 Dim inputValue As IGPValue = gpUtils.UnpackGPValue(inputParam)
-                                Dim tableValue As IGPValue = gpUtils.UnpackGPValue(tableParam)
+                                Dim outputValue As IGPValue = gpUtils.UnpackGPValue(outputParam)
 
-                                ' Element(1) is the output feature class, so despite its name
-                                ' OutFieldName holds the output path here, not a field name.
-                                Dim OutFieldName As String = tableValue.GetAsText()
-                                If OutFieldName.Contains(StringTable.GetString(51533)) Then
-                                    OutFieldName = TextNormalizer.FromLayerObjectToStringPath(OutFieldName)
+                                ' Element(1) is the output feature class.
+                                Dim outputPath As String = outputValue.GetAsText()
+                                If outputPath.Contains(StringTable.GetString(51533)) Then
+                                    outputPath = TextNormalizer.FromLayerObjectToStringPath(outputPath)
                                 End If
 
-                                Dim FieldNamePath As String = FieldHelper.ValidateOutputFilePaths(OutFieldName)
+                                Dim FieldNamePath As String = FieldHelper.ValidateOutputFilePaths(outputPath)
 
                                 Dim FCLayer As IDETable = gpUtils.DecodeDETable(inputValue)
                                 If FCLayer Is Nothing Then Exit For
@@ -396,7 +395,7 @@ Public Class LORBEVANRedefineFields
 
 
                                 'Check Field values
-                                Dim fields2Create As IGPValueTable = RGS
+                                Dim fields2Create As IGPValueTable = gpValue
 
                                 Dim outFieldName2 As String = String.Empty
                                 Dim listOfUsedNames As New List(Of String)
@@ -549,14 +548,14 @@ Public Class LORBEVANRedefineFields
                                 Next
 
 
-                                Dim FieldLayerName As String = ""
+                                Dim errorText As String = ""
 
                                 ' OutputDiffersFromPlan returns True when it finds a problem, and puts the error
-                                ' text in FieldLayerName.
-                                Dim difference As Boolean = FieldHelper.OutputDiffersFromPlan(OutFieldName, StringTable.GetString(71238), GeometryName, usedOutputFieldNames, FieldLayerName)
+                                ' text in errorText.
+                                Dim difference As Boolean = FieldHelper.OutputDiffersFromPlan(outputPath, StringTable.GetString(71238), GeometryName, usedOutputFieldNames, errorText)
 
                                 If difference Then
-                                    messages.ReplaceError(i, 2, FieldLayerName)
+                                    messages.ReplaceError(i, 2, errorText)
                                 End If
 
 
@@ -594,37 +593,37 @@ Public Class LORBEVANRedefineFields
 
             'Set parameters
             Dim param As IGPParameter = listParameterInfo.Element(0)
-            RGS = param.Value
+            gpValue = param.Value
 
 
             Dim fcheck As Boolean
             ' A parameter may hold a variable rather than a value, so it is unpacked before use.
-            If TypeOf RGS Is IGPVariable Then RGS = gpUtils.UnpackGPValue(RGS)
+            If TypeOf gpValue Is IGPVariable Then gpValue = gpUtils.UnpackGPValue(gpValue)
 
             ' fc is filled by this call. It stays Nothing until then.
-            gpUtils.DecodeFeatureLayer(RGS, fc, Nothing)
+            gpUtils.DecodeFeatureLayer(gpValue, fc, Nothing)
 
 
             param = listParameterInfo.Element(1)
-            RGS = param.Value 'output feature class
-            If TypeOf RGS Is IGPVariable Then RGS = gpUtils.UnpackGPValue(RGS)
-            Dim fcName2 As String = RGS.GetAsText
+            gpValue = param.Value 'output feature class
+            If TypeOf gpValue Is IGPVariable Then gpValue = gpUtils.UnpackGPValue(gpValue)
+            Dim fcName2 As String = gpValue.GetAsText
 
             Dim settings As IGeoProcessorSettings = envMgr
 
             ' An existing output is deleted only when overwriting is enabled. Otherwise an error
             ' is added.
-            If gpUtils.Exists(RGS) Then
+            If gpUtils.Exists(gpValue) Then
                 If settings.OverwriteOutput Then
                     message.AddWarning(fcName2 & StringTable.GetString(138355))
-                    gpUtils.Delete(RGS)
+                    gpUtils.Delete(gpValue)
                 Else
                     message.AddError(2, fcName2 & StringTable.GetString(138418))
                     Return
                 End If
             End If
 
-            Dim featureClassExtension As String = ErrorReporter.GetGeometryTypeName(fc)
+            Dim geometryTypeName As String = ErrorReporter.GetGeometryTypeName(fc)
 
             Dim shortFieldNames As IFields = fc.Fields
             Dim originalFieldProperties As New Dictionary(Of String, String)
@@ -668,10 +667,10 @@ Public Class LORBEVANRedefineFields
 
 
             param = listParameterInfo.Element(2)
-            RGS = param.Value          'fields table
-            If TypeOf RGS Is IGPVariable Then RGS = gpUtils.UnpackGPValue(RGS)
+            gpValue = param.Value          'fields table
+            If TypeOf gpValue Is IGPVariable Then gpValue = gpUtils.UnpackGPValue(gpValue)
 
-            Dim deTable As IGPValueTable = RGS
+            Dim deTable As IGPValueTable = gpValue
 
             Dim inFieldName As String
             Dim newFieldIndex As Integer
