@@ -61,7 +61,7 @@ Public Class DissolveTests
         Assert.Equal(0, r.Item3.Count)
         Assert.Equal(-1, ShapefileClass.Open(polys).FindField("69603"))
 
-        Assert.True(DissolveRunner.Run(ShapefileClass.Open(polys), 3))
+        Assert.True(DissolveRunner.AddPolygonCharacteristics(ShapefileClass.Open(polys), 3))
         Assert.Equal({16.0, 8.0}, GeoprocessingTests.Column(polys, "69603"))
         Assert.Equal({1.128, 1.596}, GeoprocessingTests.Column(polys, "74762"))
         Assert.Equal({4.0, 8.0}, GeoprocessingTests.Column(polys, "98096"))

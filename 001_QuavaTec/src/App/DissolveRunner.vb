@@ -112,7 +112,7 @@ Public Module DissolveRunner
     ''' area)), 1 for a circle and null without area, the number of vertices (the closing one not
     ''' counted twice) and the number of parts (outer rings). False on failure.
     ''' </summary>
-    Public Function Run(ByVal fc As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByVal precision As Short) As Boolean
+    Public Function AddPolygonCharacteristics(ByVal fc As ESRI.ArcGIS.Geodatabase.IFeatureClass, ByVal precision As Short) As Boolean
         Try
             Dim pIndexes As Integer() = {69603, 74762, 98096, 98113}.Select(Function(n) FieldHelper.EnsureField(fc, StringTable.GetString(n), ESRI.ArcGIS.Geodatabase.esriFieldType.esriFieldTypeDouble)).ToArray()
             FieldHelper.UpdateEachFeature(fc, Sub(pFeature)
@@ -130,7 +130,7 @@ Public Module DissolveRunner
             End Sub)
             Return True
         Catch ex As Exception
-            MessageHelper.LogAction(ex.Message & ErrorReporter.GetErrorLocation(), "DissolveRunner.Run", False)
+            MessageHelper.LogAction(ex.Message & ErrorReporter.GetErrorLocation(), "DissolveRunner.AddPolygonCharacteristics", False)
             Return False
         End Try
     End Function

@@ -308,7 +308,7 @@ Public Class LORBEVANPolygonCharacteristics
             MessageHelper.LogAction(info1, loc1, output1)
 
             ' CShort cannot overflow here because the domain keeps precision within 0 to 8.
-            bOKShape = DissolveRunner.Run(inFL, CShort(intPrecision))
+            bOKShape = DissolveRunner.AddPolygonCharacteristics(inFL, CShort(intPrecision))
 
             ' On failure an error with code 2 is added and the run ends after two messages. On
             ' success two messages are set up and no error is added.
