@@ -130,7 +130,7 @@ Public Class CleanPseudoWizard
 
     Private Sub MainWizard_FinishClick() Handles MainWizard.FinishClick
         Dim pApp As ESRI.ArcGIS.Framework.IApplication
-        pApp = CType(ApplicationHost.ArcApplication, ESRI.ArcGIS.Framework.IApplication)
+        pApp = ApplicationHost.ArcApplication
         Dim pDocument As ESRI.ArcGIS.ArcMapUI.IMxDocument
         Dim pMap As ESRI.ArcGIS.Carto.IMap
 

@@ -98,7 +98,7 @@ Public Class GenerateWizard
     ''' </summary>
     Private Sub MainWizard_FinishClick() Handles MainWizard.FinishClick
 
-        Dim pApp As IApplication = DirectCast(ApplicationHost.ArcApplication, IApplication)
+        Dim pApp As IApplication = ApplicationHost.ArcApplication
         Dim pDoc As IMxDocument = DirectCast(pApp.Document, IMxDocument)
         Dim pMap As IMap = pDoc.FocusMap
 
@@ -546,7 +546,7 @@ Public Class GenerateWizard
     End Function
 
     Private Sub BrowseReferenceButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BrowseReferenceButton.Click
-        Dim pApp As IApplication = DirectCast(ApplicationHost.ArcApplication, IApplication)
+        Dim pApp As IApplication = ApplicationHost.ArcApplication
         Dim pDoc As IMxDocument = DirectCast(pApp.Document, IMxDocument)
         Dim pMap As IMap = pDoc.FocusMap
         Dim pTempSr As ISpatialReference = pMap.SpatialReference
