@@ -67,8 +67,7 @@ Public Class GenerateWizard
 
     Private Sub MainWizard_HelpClick() Handles MainWizard.HelpClick
 
-        Dim msg As Integer = Handle.ToInt32
-        Call HelpLauncher.ShowHelp(msg, StringTable.GetString(219785))
+        Call HelpLauncher.ShowHelp(Handle.ToInt32, StringTable.GetString(219785))
 
     End Sub
 
@@ -664,21 +663,16 @@ skip:
         ' Ties between totals fall to the later choice. For example, counts 5, 5, 0 return 87081,
         ' and 3, 1, 3 return 157098.
         If (pSemicolonCnt > pCommaCnt) Then
-            Dim pMapChoice As String
             If (pSemicolonCnt > pOtherCnt) Then
-                pMapChoice = StringTable.GetString(87070)
-                Return pMapChoice
+                Return StringTable.GetString(87070)
             Else
-                pMapChoice = StringTable.GetString(157098)
-                Return pMapChoice
+                Return StringTable.GetString(157098)
             End If
         Else
             If pCommaCnt > pOtherCnt Then
-                Dim pMapChoice As String = StringTable.GetString(87081)
-                Return pMapChoice
+                Return StringTable.GetString(87081)
             Else
-                Dim pMapChoice As String = StringTable.GetString(157098)
-                Return pMapChoice
+                Return StringTable.GetString(157098)
             End If
         End If
     End Function
