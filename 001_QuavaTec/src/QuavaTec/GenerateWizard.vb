@@ -27,7 +27,7 @@ Public Class GenerateWizard
     ''' The last clicked row's name. While it is blank, no pick list opens and length and decimals
     ''' typing is blocked.
     ''' </summary>
-    Dim m_Pg As String = String.Empty
+    Dim m_FieldName As String = String.Empty
     ''' <summary>
     ''' The last clicked row's type, which decides whether column 3 accepts digits.
     ''' </summary>
@@ -225,16 +225,16 @@ Public Class GenerateWizard
             Me.txtResult.Text = String.Empty
         End If
 
-        EcEnableFinish()
+        EcEnableNext()
 
     End Sub
 
     ''' <summary>
     ''' Enables the Next button
     ''' </summary>
-    Private Sub EcEnableFinish()
+    Private Sub EcEnableNext()
 
-        ' Despite its name, this controls Next. Next is enabled only when a source file, a
+        ' Next is enabled only when a source file, a
         ' geometry type and an output are all set.
         If Me.txtSource.Text = String.Empty Then
             Me.MainWizard.CurrentPage.NextEnabled = False
@@ -322,7 +322,7 @@ Public Class GenerateWizard
             'what the label contains
             '
             If Me.FieldGrid(0, m_rownum).Value Is Nothing = False Then
-                Me.m_Pg = Me.FieldGrid(0, m_rownum).Value.ToString
+                Me.m_FieldName = Me.FieldGrid(0, m_rownum).Value.ToString
             End If
             '
             'if pattern then we save that
@@ -343,7 +343,7 @@ Public Class GenerateWizard
             Me.FieldsList.Visible = False
 
             ' A row without a name gets no pick list.
-            If Len(Trim(m_Pg)) = 0 Then
+            If Len(Trim(m_FieldName)) = 0 Then
                 Exit Sub
             End If
 
@@ -432,13 +432,13 @@ Public Class GenerateWizard
             Case Is = 0
                 e.Handled = ErrorReporter.InpOnly(pTextBox, e.KeyChar)
             Case Is = 2
-                If Len(Trim(m_Pg)) = 0 Then
+                If Len(Trim(m_FieldName)) = 0 Then
                     e.Handled = True
                     Exit Sub
                 End If
                 e.Handled = ErrorReporter.DecimalOnly(pTextBox, e.KeyChar)
             Case Is = 3
-                If Len(Trim(m_Pg)) = 0 Then
+                If Len(Trim(m_FieldName)) = 0 Then
                     e.Handled = True
                     Exit Sub
                 End If
@@ -474,7 +474,7 @@ Public Class GenerateWizard
             Me.PreviewButton.Enabled = False
         End If
 
-        EcEnableFinish()
+        EcEnableNext()
     End Sub
 
     Private Sub TypeCombo_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TypeCombo.SelectedIndexChanged
@@ -488,7 +488,7 @@ Public Class GenerateWizard
         '
         'Enable wizard past page 1
         '
-        EcEnableFinish()
+        EcEnableNext()
     End Sub
 
     Private Sub PreviewButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles PreviewButton.Click
@@ -568,7 +568,7 @@ Public Class GenerateWizard
             Else
                 m_pOutputSpRef = pTempSr
             End If
-            EcEnableFinish()
+            EcEnableNext()
         Catch ex As Exception
             MsgBox(StringTable.GetString(190065) & ex.Message)
         Finally
