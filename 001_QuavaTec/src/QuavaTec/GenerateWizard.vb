@@ -678,11 +678,11 @@ skip:
     End Function
 
     ''' <summary>
-    ''' Returns the first non-blank line trimmed and, through sFirstLine, the line after it: the
+    ''' Returns the first non-blank line trimmed and, through sSecondLine, the line after it: the
     ''' header and the sample row. Returns empty when the file is missing, holds only blank lines,
     ''' or an error occurs.
     ''' </summary>
-    Private Function GetFirstLineDC(ByVal FileName As String, ByRef sFirstLine As String) As String
+    Private Function GetFirstLineDC(ByVal FileName As String, ByRef sSecondLine As String) As String
         Dim pFileInfo As New System.IO.FileInfo(FileName)
         Try
             If (pFileInfo.Exists) Then
@@ -701,11 +701,11 @@ skip:
                     Return String.Empty
                 End If
 
-                sFirstLine = objReader.ReadLine()
+                sSecondLine = objReader.ReadLine()
                 objReader.Close()
 
                 strLine = ErrorReporter.EcTrimAll(strLine)
-                sFirstLine = ErrorReporter.EcTrimAll(sFirstLine)
+                sSecondLine = ErrorReporter.EcTrimAll(sSecondLine)
 
                 Return strLine
 
@@ -724,17 +724,17 @@ skip:
     ''' </summary>
     Private Sub AttachCheck_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles AttachCheck.Click
 
-        Dim sFirstLine As String = String.Empty
+        Dim sSecondLine As String = String.Empty
         Dim pSeparator As String = ErrorReporter.EcSeparator()
 
         If Me.AttachCheck.Checked Then
 
             Dim pSeparatorType As String = FileCtl(txtSource.Text)
 
-            Dim firstLine As String = GetFirstLineDC(txtSource.Text, sFirstLine)
+            Dim firstLine As String = GetFirstLineDC(txtSource.Text, sSecondLine)
 
             Dim pMapChoice As Dictionary(Of String, String) = BuildFieldMap(firstLine, _
-                                                                 sFirstLine, _
+                                                                 sSecondLine, _
                                                                  pSeparatorType)
 
             If (Not pMapChoice Is Nothing) Then
