@@ -924,29 +924,29 @@ skip:
 
                 If Len(Trim(sTemp)) > 0 Then
                     Dim txt As String = Me.FieldGrid.Rows.Item(x).Cells(1).Value.ToString()
-                    Dim pLongitude As String
+                    Dim pLength As String
 
                     ' An empty or unset length or decimals cell becomes the 61621 string before
                     ' the numeric checks.
                     If Not (Me.FieldGrid.Rows.Item(x).Cells(2).Value Is Nothing) Then
                         If Len(Me.FieldGrid.Rows.Item(x).Cells(2).Value) = 0 Then
-                            pLongitude = StringTable.GetString(61621)
+                            pLength = StringTable.GetString(61621)
                         Else
-                            pLongitude = Me.FieldGrid.Rows.Item(x).Cells(2).Value.ToString()
+                            pLength = Me.FieldGrid.Rows.Item(x).Cells(2).Value.ToString()
                         End If
                     Else
-                        pLongitude = StringTable.GetString(61621)
+                        pLength = StringTable.GetString(61621)
                     End If
 
-                    Dim pDecession As String
+                    Dim pDecimals As String
                     If Not (Me.FieldGrid.Rows.Item(x).Cells(3).Value Is Nothing) Then
                         If Len(Me.FieldGrid.Rows.Item(x).Cells(3).Value) = 0 Then
-                            pDecession = StringTable.GetString(61621)
+                            pDecimals = StringTable.GetString(61621)
                         Else
-                            pDecession = Me.FieldGrid.Rows.Item(x).Cells(3).Value.ToString
+                            pDecimals = Me.FieldGrid.Rows.Item(x).Cells(3).Value.ToString
                         End If
                     Else
-                        pDecession = StringTable.GetString(61621)
+                        pDecimals = StringTable.GetString(61621)
                     End If
 
                     '
@@ -955,17 +955,17 @@ skip:
                     Select Case txt
                         Case StringTable.GetString(56073), StringTable.GetString(56099), StringTable.GetString(56119)
                             ' A length of zero or less is replaced by the 190138 default.
-                            If CInt(pLongitude) <= 0 Then
-                                pLongitude = StringTable.GetString(190138)
+                            If CInt(pLength) <= 0 Then
+                                pLength = StringTable.GetString(190138)
                             End If
                         Case StringTable.GetString(56086)
-                            If CInt(pLongitude) <= 0 Then
-                                pLongitude = StringTable.GetString(190138)
+                            If CInt(pLength) <= 0 Then
+                                pLength = StringTable.GetString(190138)
                             End If
                             ' Decimals must stay below the length. With length 5, decimals 5 are
                             ' reset and 4 are kept.
-                            If CInt(pDecession) > CInt(pLongitude) - 1 Then
-                                pDecession = StringTable.GetString(61621)
+                            If CInt(pDecimals) > CInt(pLength) - 1 Then
+                                pDecimals = StringTable.GetString(61621)
                             End If
 
                         ' An unrecognised type only shows a message; the row is still added with
@@ -977,7 +977,7 @@ skip:
                             Dim pErr As Boolean = False
                             Dim pRes As Boolean = MessageHelper.LogAction(pCaption, pTitle, pErr)
                     End Select
-                    Dim pValue As String = txt & StringTable.GetString(53933) & pLongitude & StringTable.GetString(53933) & pDecession
+                    Dim pValue As String = txt & StringTable.GetString(53933) & pLength & StringTable.GetString(53933) & pDecimals
 
                     ' A repeated name keeps the first entry and reports the duplicate.
                     If pMapChoice.ContainsKey(sTemp) = False Then
