@@ -137,11 +137,11 @@ Public Class CleanPseudoWizard
         pDocument = CType(pApp.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument)
         pMap = pDocument.FocusMap
 
-        Dim pearlRiver As String
+        Dim strTitle As String
 
         Try
 
-            pearlRiver = Me.Text
+            strTitle = Me.Text
 
             Dim strRoadLay As String
             strRoadLay = LayerCombo.Text
@@ -211,7 +211,7 @@ Public Class CleanPseudoWizard
 
             Dim frm As New ResultDialog
 
-            frm.Text = pearlRiver
+            frm.Text = strTitle
 
             pNewRoadsFC = Nothing
             Dim pLayer2 As IFeatureLayer = LayerLookup.GetFeatureLayer(strRoadLay)
@@ -234,16 +234,16 @@ Public Class CleanPseudoWizard
 
             strCaption = StringTable.GetString(139784)
             showProgress = True
-            MessageHelper.LogAction(strCaption, pearlRiver, showProgress)
+            MessageHelper.LogAction(strCaption, strTitle, showProgress)
 
             ' The check gets 100 and the feature count of the whole layer; a Nothing filter counts
             ' every feature. If it is not allowed, the limit message is shown, progress is updated
             ' and the wizard closes.
             If Not LicenseChecker.IsAllowed(LicenseChecker.CheckFeatureLimit(100, pRoadsFC.FeatureCount(Nothing))) Then
-                ErrorReporter.ShowError(pearlRiver)
+                ErrorReporter.ShowError(strTitle)
                 strCaption = StringTable.GetString(138790)
                 showProgress = True
-                MessageHelper.LogAction(strCaption, pearlRiver, showProgress)
+                MessageHelper.LogAction(strCaption, strTitle, showProgress)
                 Me.Close()
                 Me.Finalize()
                 Exit Sub
@@ -258,7 +258,7 @@ Public Class CleanPseudoWizard
 
                 strCaption = StringTable.GetString(138790)
                 showProgress = True
-                MessageHelper.LogAction(strCaption, pearlRiver, showProgress)
+                MessageHelper.LogAction(strCaption, strTitle, showProgress)
 
                 ' This second call, with showProgress False, ends the progress display.
                 strCaption = StringTable.GetString(138699)
@@ -274,7 +274,7 @@ Public Class CleanPseudoWizard
 
                 strCaption = StringTable.GetString(138684)
                 showProgress = True
-                MessageHelper.LogAction(strCaption, pearlRiver, showProgress)
+                MessageHelper.LogAction(strCaption, strTitle, showProgress)
 
                 strCaption = StringTable.GetString(138699)
                 showProgress = False
