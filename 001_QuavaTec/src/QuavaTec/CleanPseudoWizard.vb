@@ -108,9 +108,7 @@ Public Class CleanPseudoWizard
                 For I As Integer = 0 To .RowCount - 1
                     arrSave = AvailableFieldsList.Items.Item(I).ToString
                     .Rows(I).Cells(0).Value = arrSave
-                    Dim Val As String
-                    Val = LayerCombo.Text
-                    Dim fieldType As String = LayerLookup.GetFieldType(Val, arrSave)
+                    Dim fieldType As String = LayerLookup.GetFieldType(LayerCombo.Text, arrSave)
                     ' The two known types get a default policy; any other type string is written
                     ' into the cell as it is.
                     Select Case fieldType
@@ -214,9 +212,8 @@ Public Class CleanPseudoWizard
             frm.Text = strTitle
 
             pNewRoadsFC = Nothing
-            Dim pLayer2 As IFeatureLayer = LayerLookup.GetFeatureLayer(strRoadLay)
 
-            pFullLayer = pLayer2
+            pFullLayer = LayerLookup.GetFeatureLayer(strRoadLay)
             pRoadsFC = pFullLayer.FeatureClass
             ' If validation fails, its message is shown slightly offset from the wizard, and the
             ' wizard closes without building anything.
@@ -319,13 +316,10 @@ Public Class CleanPseudoWizard
             Exit Sub
         End If
 
-        Dim boolAux As Boolean
         Dim strFilter As String = StringTable.GetString(181188)
 
         ' On cancel the output path is cleared, which keeps Next disabled.
-        boolAux = ApplicationHost.ShowSaveDialog(strFilter, _replaceTarget, Me)
-
-        If boolAux Then
+        If ApplicationHost.ShowSaveDialog(strFilter, _replaceTarget, Me) Then
             txtResult.Text = _replaceTarget.fullName
         Else
             txtResult.Text = String.Empty
