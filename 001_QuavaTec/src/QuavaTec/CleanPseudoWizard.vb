@@ -104,11 +104,11 @@ Public Class CleanPseudoWizard
                 .RowCount = AvailableFieldsList.Items.Count
                 Dim _value As Double
                 _value = FieldGrid.Rows(0).Height
-                Dim arrSave As String
+                Dim fieldName As String
                 For I As Integer = 0 To .RowCount - 1
-                    arrSave = AvailableFieldsList.Items.Item(I).ToString
-                    .Rows(I).Cells(0).Value = arrSave
-                    Dim fieldType As String = LayerLookup.GetFieldType(LayerCombo.Text, arrSave)
+                    fieldName = AvailableFieldsList.Items.Item(I).ToString
+                    .Rows(I).Cells(0).Value = fieldName
+                    Dim fieldType As String = LayerLookup.GetFieldType(LayerCombo.Text, fieldName)
                     ' The two known types get a default policy; any other type string is written
                     ' into the cell as it is.
                     Select Case fieldType
@@ -305,7 +305,7 @@ Public Class CleanPseudoWizard
         cmdResultShape.Visible = True
         txtResult.Visible = True
         ResultShapeLabel.Visible = True
-        poblateDropdownListTable1(LayerCombo.Text)
+        PopulateAvailableFields(LayerCombo.Text)
         SelectedFieldsList.Items.Clear()
         NextPage1()
     End Sub
@@ -333,7 +333,7 @@ Public Class CleanPseudoWizard
     ''' Lists only editable fields that are not blob, geometry, OID or date, and not the field named
     ''' by string 54859. These are the candidates for matching and for policies.
     ''' </summary>
-    Private Sub poblateDropdownListTable1(ByVal tbl As String)
+    Private Sub PopulateAvailableFields(ByVal tbl As String)
         Dim pFlayer As IFeatureLayer
         Dim pFt As IFeatureClass
 
