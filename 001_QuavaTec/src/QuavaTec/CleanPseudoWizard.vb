@@ -504,7 +504,7 @@ Public Class CleanPseudoWizard
                 Dim tmpLeft As Integer
                 Dim tmpTop As Integer
                 Dim tmpWidthCol As Integer
-                Dim totalWidth As Integer
+                Dim totalHeight As Integer
                 Dim strAux() As String
                 Dim strAux2() As String
                 tmpLeft = Me.MainWizard.Left + Me.FieldPage.Left + Me.FieldGrid.Left + _rect.Left
@@ -524,13 +524,13 @@ Public Class CleanPseudoWizard
                 ' The list is 15 px per item up to five items, so three options give 45 px; above
                 ' five it is fixed at 80 px and scrolls.
                 If OptionDropdown.Items.Count > 5 Then
-                    totalWidth = 80
+                    totalHeight = 80
                 Else
-                    totalWidth = OptionDropdown.Items.Count * 15
+                    totalHeight = OptionDropdown.Items.Count * 15
                 End If
                 OptionDropdown.Location = New Point(tmpLeft, tmpTop)
                 OptionDropdown.Width = tmpWidthCol
-                OptionDropdown.Height = totalWidth
+                OptionDropdown.Height = totalHeight
                 OptionDropdown.SelectedItem = strCaption
                 OptionDropdown.Visible = True
             ElseIf _CurrentColumn = 2 Then
@@ -561,14 +561,14 @@ Public Class CleanPseudoWizard
                     Dim tmpLeft As Integer
                     Dim tmpTop As Integer
                     Dim tmpWidthCol As Integer
-                    Dim totalWidth As Integer
+                    Dim totalHeight As Integer
                     tmpLeft = Me.MainWizard.Left + Me.FieldPage.Left + Me.FieldGrid.Left + _rect.Left
                     tmpTop = Me.MainWizard.Top + Me.FieldPage.Top + Me.FieldGrid.Top + _rect.Top
                     tmpWidthCol = FieldGrid(_CurrentColumn, _CurrentRow).Size.Width
-                    totalWidth = 80
+                    totalHeight = 80
                     LayerFieldDropdown.Location = New Point(tmpLeft, tmpTop)
                     LayerFieldDropdown.Width = tmpWidthCol
-                    LayerFieldDropdown.Height = totalWidth
+                    LayerFieldDropdown.Height = totalHeight
                     LayerFieldDropdown.SelectedItem = strCaption
                     LayerFieldDropdown.Visible = True
                 End If
@@ -616,10 +616,10 @@ Public Class CleanPseudoWizard
     Private Sub LayerFieldDropdown_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles LayerFieldDropdown.Click
         FieldGrid(_CurrentColumn, _CurrentRow).Value = LayerFieldDropdown.Text
         LayerFieldDropdown.Visible = False
-        Dim tmpName As String
+        Dim tmpPolicy As String
         Dim tmpPair As String
         Dim tmpNew As String
-        tmpName = FieldGrid.Rows(_CurrentRow).Cells(1).Value.ToString
+        tmpPolicy = FieldGrid.Rows(_CurrentRow).Cells(1).Value.ToString
         tmpPair = FieldGrid.Rows(_CurrentRow).Cells(0).Value.ToString
         ' This is read after the cell was updated above, so it holds the partner just chosen, not
         ' the old one.
@@ -628,7 +628,7 @@ Public Class CleanPseudoWizard
             Dim tmpName2 As String
             tmpName2 = FieldGrid.Rows(I).Cells(0).Value.ToString
             If tmpName2 = tmpNew Then
-                FieldGrid.Rows(I).Cells(1).Value = tmpName
+                FieldGrid.Rows(I).Cells(1).Value = tmpPolicy
                 FieldGrid.Rows(I).Cells(2).Value = tmpPair
             End If
         Next
