@@ -167,12 +167,12 @@ Public Class CleanPseudoWizard
             End If
 
             'Add selected fields to the list.
-            Dim fieldPoints As New List(Of String)
+            Dim matchFields As New List(Of String)
             For i As Integer = 0 To SelectedFieldsList.Items.Count - 1
-                fieldPoints.Add(SelectedFieldsList.Items(i).ToString)
+                matchFields.Add(SelectedFieldsList.Items(i).ToString)
             Next
 
-            Dim fieldLyrs As New Dictionary(Of String, String)
+            Dim pairedFields As New Dictionary(Of String, String)
             Dim NewRoadsField As New Dictionary(Of String, String)
             Dim strRoadField As String
             Dim strRoadOption As String
@@ -180,7 +180,7 @@ Public Class CleanPseudoWizard
 
             ' Each grid row becomes one NewRoadsField entry, and rows with an empty policy are
             ' skipped. A paired row is stored as "policy+|+partner", so A with policy P and
-            ' partner B gives "P+|+B". The partner then goes into fieldLyrs, so exactly one row of
+            ' partner B gives "P+|+B". The partner then goes into pairedFields, so exactly one row of
             ' each mutual pair is added, whichever comes first.
             For I As Integer = 0 To FieldGrid.RowCount - 1
                 strRoadField = FieldGrid.Rows(I).Cells(0).Value.ToString
@@ -191,10 +191,10 @@ Public Class CleanPseudoWizard
                     strPairedField = FieldGrid.Rows(I).Cells(2).Value.ToString
                     If Len(strPairedField) <> 0 Then
 
-                        If Not fieldLyrs.ContainsKey(strRoadField) Then
+                        If Not pairedFields.ContainsKey(strRoadField) Then
                             NewRoadsField.Add(strRoadField, strRoadOption + "+|+" + strPairedField)
-                            If Not fieldLyrs.ContainsKey(strPairedField) Then
-                                fieldLyrs.Add(strPairedField, StringTable.GetString(266775))
+                            If Not pairedFields.ContainsKey(strPairedField) Then
+                                pairedFields.Add(strPairedField, StringTable.GetString(266775))
                             End If
                         End If
                     Else
@@ -247,7 +247,7 @@ Public Class CleanPseudoWizard
             End If
             ' A Nothing result means nothing is added to the map. The dialog then shows strFinish
             ' if validation left text there, else a general message.
-            pNewRoadsFC = FeatureClassBuilder.CleanPseudoTable(pRoadsFC, strRoadFeatures, fieldPoints, NewRoadsField)
+            pNewRoadsFC = FeatureClassBuilder.CleanPseudoTable(pRoadsFC, strRoadFeatures, matchFields, NewRoadsField)
 
             If Not pNewRoadsFC Is Nothing Then
                 LayerLookup.AddFeatureClassToMap(pNewRoadsFC, pMap)
