@@ -643,24 +643,24 @@ Public Class CleanPseudoWizard
     ''' </summary>
     Private Sub EvaluateFinishCheckPage4()
         Try
-            Dim strAux2 As String = String.Empty
-            Dim CurrentPair As String = String.Empty
-            Dim tmpstr2 As String = String.Empty
+            Dim currentField As String = String.Empty
+            Dim currentPolicy As String = String.Empty
+            Dim currentPartner As String = String.Empty
             For I As Integer = 0 To FieldGrid.Rows.Count - 1
-                If FieldGrid(0, I).Value IsNot Nothing Then strAux2 = FieldGrid(0, I).Value.ToString
-                If FieldGrid(1, I).Value IsNot Nothing Then CurrentPair = FieldGrid(1, I).Value.ToString
-                If FieldGrid(2, I).Value IsNot Nothing Then tmpstr2 = FieldGrid(2, I).Value.ToString
-                If CurrentPair = StringTable.GetString(171461) Or CurrentPair = StringTable.GetString(102070) Then
+                If FieldGrid(0, I).Value IsNot Nothing Then currentField = FieldGrid(0, I).Value.ToString
+                If FieldGrid(1, I).Value IsNot Nothing Then currentPolicy = FieldGrid(1, I).Value.ToString
+                If FieldGrid(2, I).Value IsNot Nothing Then currentPartner = FieldGrid(2, I).Value.ToString
+                If currentPolicy = StringTable.GetString(171461) Or currentPolicy = StringTable.GetString(102070) Then
                     For J As Integer = 0 To FieldGrid.Rows.Count - 1
                         If Not J = I Then
                             Dim _fld As String
 
                             _fld = FieldGrid(0, J).Value.ToString
-                            If _fld = tmpstr2 Then
+                            If _fld = currentPartner Then
                                 Dim strType As String = FieldGrid(1, J).Value.ToString
                                 Dim tmpPair2 As String = FieldGrid(2, J).Value.ToString
-                                If strType <> CurrentPair Or tmpPair2 <> strAux2 Then
-                                    Me.MainWizard.labDescription.Text = StringTable.GetString(266784) & strAux2
+                                If strType <> currentPolicy Or tmpPair2 <> currentField Then
+                                    Me.MainWizard.labDescription.Text = StringTable.GetString(266784) & currentField
                                     Me.MainWizard.labDescription.ForeColor = System.Drawing.Color.Red
                                     Me.MainWizard.CurrentPage.FinishEnabled = False
                                     Exit Sub
