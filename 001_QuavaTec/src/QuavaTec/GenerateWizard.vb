@@ -805,7 +805,7 @@ skip:
                                   ByVal secondLine As String, _
                                   ByVal result As String) As Dictionary(Of String, String)
 
-        Dim pNumberOfValues As Boolean
+        Dim pHasValues As Boolean
         Dim lineAttributes As Integer
         Dim n As Long
         Dim pMapChoice As New Dictionary(Of String, String)
@@ -824,9 +824,9 @@ skip:
             End If
 
             If (UBound(stringArray1) <> UBound(stringArray1_2)) Then
-                pNumberOfValues = False
+                pHasValues = False
             Else
-                pNumberOfValues = True
+                pHasValues = True
             End If
             For lineAttributes = 0 To UBound(stringArray1)
                 Dim substringArray1 As String = stringArray1(lineAttributes)
@@ -880,7 +880,7 @@ skip:
                         End While
                     End If
                 End If
-                If pNumberOfValues Then
+                If pHasValues Then
                     pMapChoice.Add(substringArray1Left, stringArray1_2(lineAttributes))
                 Else
                     pMapChoice.Add(substringArray1Left, StringTable.GetString(220175)) 'value not present
