@@ -104,13 +104,11 @@ Public Class CleanPseudoWizard
                 .RowCount = AvailableFieldsList.Items.Count
                 Dim _value As Double
                 _value = FieldGrid.Rows(0).Height
-                Dim arrSave As String
+                Dim fieldName As String
                 For I As Integer = 0 To .RowCount - 1
-                    arrSave = AvailableFieldsList.Items.Item(I).ToString
-                    .Rows(I).Cells(0).Value = arrSave
-                    Dim Val As String
-                    Val = LayerCombo.Text
-                    Dim fieldType As String = LayerLookup.GetFieldType(Val, arrSave)
+                    fieldName = AvailableFieldsList.Items.Item(I).ToString
+                    .Rows(I).Cells(0).Value = fieldName
+                    Dim fieldType As String = LayerLookup.GetFieldType(LayerCombo.Text, fieldName)
                     ' The two known types get a default policy; any other type string is written
                     ' into the cell as it is.
                     Select Case fieldType
@@ -130,18 +128,18 @@ Public Class CleanPseudoWizard
 
     Private Sub MainWizard_FinishClick() Handles MainWizard.FinishClick
         Dim pApp As ESRI.ArcGIS.Framework.IApplication
-        pApp = CType(ApplicationHost.ArcApplication, ESRI.ArcGIS.Framework.IApplication)
+        pApp = ApplicationHost.ArcApplication
         Dim pDocument As ESRI.ArcGIS.ArcMapUI.IMxDocument
         Dim pMap As ESRI.ArcGIS.Carto.IMap
 
         pDocument = CType(pApp.Document, ESRI.ArcGIS.ArcMapUI.IMxDocument)
         pMap = pDocument.FocusMap
 
-        Dim pearlRiver As String
+        Dim strTitle As String
 
         Try
 
-            pearlRiver = Me.Text
+            strTitle = Me.Text
 
             Dim strRoadLay As String
             strRoadLay = LayerCombo.Text
@@ -169,12 +167,12 @@ Public Class CleanPseudoWizard
             End If
 
             'Add selected fields to the list.
-            Dim fieldPoints As New List(Of String)
+            Dim matchFields As New List(Of String)
             For i As Integer = 0 To SelectedFieldsList.Items.Count - 1
-                fieldPoints.Add(SelectedFieldsList.Items(i).ToString)
+                matchFields.Add(SelectedFieldsList.Items(i).ToString)
             Next
 
-            Dim fieldLyrs As New Dictionary(Of String, String)
+            Dim pairedFields As New Dictionary(Of String, String)
             Dim NewRoadsField As New Dictionary(Of String, String)
             Dim strRoadField As String
             Dim strRoadOption As String
@@ -182,7 +180,7 @@ Public Class CleanPseudoWizard
 
             ' Each grid row becomes one NewRoadsField entry, and rows with an empty policy are
             ' skipped. A paired row is stored as "policy+|+partner", so A with policy P and
-            ' partner B gives "P+|+B". The partner then goes into fieldLyrs, so exactly one row of
+            ' partner B gives "P+|+B". The partner then goes into pairedFields, so exactly one row of
             ' each mutual pair is added, whichever comes first.
             For I As Integer = 0 To FieldGrid.RowCount - 1
                 strRoadField = FieldGrid.Rows(I).Cells(0).Value.ToString
@@ -193,10 +191,10 @@ Public Class CleanPseudoWizard
                     strPairedField = FieldGrid.Rows(I).Cells(2).Value.ToString
                     If Len(strPairedField) <> 0 Then
 
-                        If Not fieldLyrs.ContainsKey(strRoadField) Then
+                        If Not pairedFields.ContainsKey(strRoadField) Then
                             NewRoadsField.Add(strRoadField, strRoadOption + "+|+" + strPairedField)
-                            If Not fieldLyrs.ContainsKey(strPairedField) Then
-                                fieldLyrs.Add(strPairedField, StringTable.GetString(266775))
+                            If Not pairedFields.ContainsKey(strPairedField) Then
+                                pairedFields.Add(strPairedField, StringTable.GetString(266775))
                             End If
                         End If
                     Else
@@ -211,12 +209,11 @@ Public Class CleanPseudoWizard
 
             Dim frm As New ResultDialog
 
-            frm.Text = pearlRiver
+            frm.Text = strTitle
 
             pNewRoadsFC = Nothing
-            Dim pLayer2 As IFeatureLayer = LayerLookup.GetFeatureLayer(strRoadLay)
 
-            pFullLayer = pLayer2
+            pFullLayer = LayerLookup.GetFeatureLayer(strRoadLay)
             pRoadsFC = pFullLayer.FeatureClass
             ' If validation fails, its message is shown slightly offset from the wizard, and the
             ' wizard closes without building anything.
@@ -234,23 +231,23 @@ Public Class CleanPseudoWizard
 
             strCaption = StringTable.GetString(139784)
             showProgress = True
-            MessageHelper.LogAction(strCaption, pearlRiver, showProgress)
+            MessageHelper.LogAction(strCaption, strTitle, showProgress)
 
             ' The check gets 100 and the feature count of the whole layer; a Nothing filter counts
             ' every feature. If it is not allowed, the limit message is shown, progress is updated
             ' and the wizard closes.
             If Not LicenseChecker.IsAllowed(LicenseChecker.CheckFeatureLimit(100, pRoadsFC.FeatureCount(Nothing))) Then
-                ErrorReporter.ShowError(pearlRiver)
+                ErrorReporter.ShowError(strTitle)
                 strCaption = StringTable.GetString(138790)
                 showProgress = True
-                MessageHelper.LogAction(strCaption, pearlRiver, showProgress)
+                MessageHelper.LogAction(strCaption, strTitle, showProgress)
                 Me.Close()
                 Me.Finalize()
                 Exit Sub
             End If
             ' A Nothing result means nothing is added to the map. The dialog then shows strFinish
             ' if validation left text there, else a general message.
-            pNewRoadsFC = FeatureClassBuilder.CleanPseudoTable(pRoadsFC, strRoadFeatures, fieldPoints, NewRoadsField)
+            pNewRoadsFC = FeatureClassBuilder.CleanPseudoTable(pRoadsFC, strRoadFeatures, matchFields, NewRoadsField)
 
             If Not pNewRoadsFC Is Nothing Then
                 LayerLookup.AddFeatureClassToMap(pNewRoadsFC, pMap)
@@ -258,7 +255,7 @@ Public Class CleanPseudoWizard
 
                 strCaption = StringTable.GetString(138790)
                 showProgress = True
-                MessageHelper.LogAction(strCaption, pearlRiver, showProgress)
+                MessageHelper.LogAction(strCaption, strTitle, showProgress)
 
                 ' This second call, with showProgress False, ends the progress display.
                 strCaption = StringTable.GetString(138699)
@@ -274,7 +271,7 @@ Public Class CleanPseudoWizard
 
                 strCaption = StringTable.GetString(138684)
                 showProgress = True
-                MessageHelper.LogAction(strCaption, pearlRiver, showProgress)
+                MessageHelper.LogAction(strCaption, strTitle, showProgress)
 
                 strCaption = StringTable.GetString(138699)
                 showProgress = False
@@ -308,7 +305,7 @@ Public Class CleanPseudoWizard
         cmdResultShape.Visible = True
         txtResult.Visible = True
         ResultShapeLabel.Visible = True
-        poblateDropdownListTable1(LayerCombo.Text)
+        PopulateAvailableFields(LayerCombo.Text)
         SelectedFieldsList.Items.Clear()
         NextPage1()
     End Sub
@@ -319,13 +316,10 @@ Public Class CleanPseudoWizard
             Exit Sub
         End If
 
-        Dim boolAux As Boolean
         Dim strFilter As String = StringTable.GetString(181188)
 
         ' On cancel the output path is cleared, which keeps Next disabled.
-        boolAux = ApplicationHost.ShowSaveDialog(strFilter, _replaceTarget, Me)
-
-        If boolAux Then
+        If ApplicationHost.ShowSaveDialog(strFilter, _replaceTarget, Me) Then
             txtResult.Text = _replaceTarget.fullName
         Else
             txtResult.Text = String.Empty
@@ -339,7 +333,7 @@ Public Class CleanPseudoWizard
     ''' Lists only editable fields that are not blob, geometry, OID or date, and not the field named
     ''' by string 54859. These are the candidates for matching and for policies.
     ''' </summary>
-    Private Sub poblateDropdownListTable1(ByVal tbl As String)
+    Private Sub PopulateAvailableFields(ByVal tbl As String)
         Dim pFlayer As IFeatureLayer
         Dim pFt As IFeatureClass
 
@@ -510,7 +504,7 @@ Public Class CleanPseudoWizard
                 Dim tmpLeft As Integer
                 Dim tmpTop As Integer
                 Dim tmpWidthCol As Integer
-                Dim totalWidth As Integer
+                Dim totalHeight As Integer
                 Dim strAux() As String
                 Dim strAux2() As String
                 tmpLeft = Me.MainWizard.Left + Me.FieldPage.Left + Me.FieldGrid.Left + _rect.Left
@@ -530,13 +524,13 @@ Public Class CleanPseudoWizard
                 ' The list is 15 px per item up to five items, so three options give 45 px; above
                 ' five it is fixed at 80 px and scrolls.
                 If OptionDropdown.Items.Count > 5 Then
-                    totalWidth = 80
+                    totalHeight = 80
                 Else
-                    totalWidth = OptionDropdown.Items.Count * 15
+                    totalHeight = OptionDropdown.Items.Count * 15
                 End If
                 OptionDropdown.Location = New Point(tmpLeft, tmpTop)
                 OptionDropdown.Width = tmpWidthCol
-                OptionDropdown.Height = totalWidth
+                OptionDropdown.Height = totalHeight
                 OptionDropdown.SelectedItem = strCaption
                 OptionDropdown.Visible = True
             ElseIf _CurrentColumn = 2 Then
@@ -567,14 +561,14 @@ Public Class CleanPseudoWizard
                     Dim tmpLeft As Integer
                     Dim tmpTop As Integer
                     Dim tmpWidthCol As Integer
-                    Dim totalWidth As Integer
+                    Dim totalHeight As Integer
                     tmpLeft = Me.MainWizard.Left + Me.FieldPage.Left + Me.FieldGrid.Left + _rect.Left
                     tmpTop = Me.MainWizard.Top + Me.FieldPage.Top + Me.FieldGrid.Top + _rect.Top
                     tmpWidthCol = FieldGrid(_CurrentColumn, _CurrentRow).Size.Width
-                    totalWidth = 80
+                    totalHeight = 80
                     LayerFieldDropdown.Location = New Point(tmpLeft, tmpTop)
                     LayerFieldDropdown.Width = tmpWidthCol
-                    LayerFieldDropdown.Height = totalWidth
+                    LayerFieldDropdown.Height = totalHeight
                     LayerFieldDropdown.SelectedItem = strCaption
                     LayerFieldDropdown.Visible = True
                 End If
@@ -622,10 +616,10 @@ Public Class CleanPseudoWizard
     Private Sub LayerFieldDropdown_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles LayerFieldDropdown.Click
         FieldGrid(_CurrentColumn, _CurrentRow).Value = LayerFieldDropdown.Text
         LayerFieldDropdown.Visible = False
-        Dim tmpName As String
+        Dim tmpPolicy As String
         Dim tmpPair As String
         Dim tmpNew As String
-        tmpName = FieldGrid.Rows(_CurrentRow).Cells(1).Value.ToString
+        tmpPolicy = FieldGrid.Rows(_CurrentRow).Cells(1).Value.ToString
         tmpPair = FieldGrid.Rows(_CurrentRow).Cells(0).Value.ToString
         ' This is read after the cell was updated above, so it holds the partner just chosen, not
         ' the old one.
@@ -634,7 +628,7 @@ Public Class CleanPseudoWizard
             Dim tmpName2 As String
             tmpName2 = FieldGrid.Rows(I).Cells(0).Value.ToString
             If tmpName2 = tmpNew Then
-                FieldGrid.Rows(I).Cells(1).Value = tmpName
+                FieldGrid.Rows(I).Cells(1).Value = tmpPolicy
                 FieldGrid.Rows(I).Cells(2).Value = tmpPair
             End If
         Next
@@ -649,24 +643,24 @@ Public Class CleanPseudoWizard
     ''' </summary>
     Private Sub EvaluateFinishCheckPage4()
         Try
-            Dim strAux2 As String = String.Empty
-            Dim CurrentPair As String = String.Empty
-            Dim tmpstr2 As String = String.Empty
+            Dim currentField As String = String.Empty
+            Dim currentPolicy As String = String.Empty
+            Dim currentPartner As String = String.Empty
             For I As Integer = 0 To FieldGrid.Rows.Count - 1
-                If FieldGrid(0, I).Value IsNot Nothing Then strAux2 = FieldGrid(0, I).Value.ToString
-                If FieldGrid(1, I).Value IsNot Nothing Then CurrentPair = FieldGrid(1, I).Value.ToString
-                If FieldGrid(2, I).Value IsNot Nothing Then tmpstr2 = FieldGrid(2, I).Value.ToString
-                If CurrentPair = StringTable.GetString(171461) Or CurrentPair = StringTable.GetString(102070) Then
+                If FieldGrid(0, I).Value IsNot Nothing Then currentField = FieldGrid(0, I).Value.ToString
+                If FieldGrid(1, I).Value IsNot Nothing Then currentPolicy = FieldGrid(1, I).Value.ToString
+                If FieldGrid(2, I).Value IsNot Nothing Then currentPartner = FieldGrid(2, I).Value.ToString
+                If currentPolicy = StringTable.GetString(171461) Or currentPolicy = StringTable.GetString(102070) Then
                     For J As Integer = 0 To FieldGrid.Rows.Count - 1
                         If Not J = I Then
                             Dim _fld As String
 
                             _fld = FieldGrid(0, J).Value.ToString
-                            If _fld = tmpstr2 Then
+                            If _fld = currentPartner Then
                                 Dim strType As String = FieldGrid(1, J).Value.ToString
                                 Dim tmpPair2 As String = FieldGrid(2, J).Value.ToString
-                                If strType <> CurrentPair Or tmpPair2 <> strAux2 Then
-                                    Me.MainWizard.labDescription.Text = StringTable.GetString(266784) & strAux2
+                                If strType <> currentPolicy Or tmpPair2 <> currentField Then
+                                    Me.MainWizard.labDescription.Text = StringTable.GetString(266784) & currentField
                                     Me.MainWizard.labDescription.ForeColor = System.Drawing.Color.Red
                                     Me.MainWizard.CurrentPage.FinishEnabled = False
                                     Exit Sub

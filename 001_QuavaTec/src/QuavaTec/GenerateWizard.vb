@@ -27,7 +27,7 @@ Public Class GenerateWizard
     ''' The last clicked row's name. While it is blank, no pick list opens and length and decimals
     ''' typing is blocked.
     ''' </summary>
-    Dim m_Pg As String = String.Empty
+    Dim m_FieldName As String = String.Empty
     ''' <summary>
     ''' The last clicked row's type, which decides whether column 3 accepts digits.
     ''' </summary>
@@ -67,8 +67,7 @@ Public Class GenerateWizard
 
     Private Sub MainWizard_HelpClick() Handles MainWizard.HelpClick
 
-        Dim msg As Integer = Handle.ToInt32
-        Call HelpLauncher.ShowHelp(msg, StringTable.GetString(219785))
+        Call HelpLauncher.ShowHelp(Handle.ToInt32, StringTable.GetString(219785))
 
     End Sub
 
@@ -98,7 +97,7 @@ Public Class GenerateWizard
     ''' </summary>
     Private Sub MainWizard_FinishClick() Handles MainWizard.FinishClick
 
-        Dim pApp As IApplication = DirectCast(ApplicationHost.ArcApplication, IApplication)
+        Dim pApp As IApplication = ApplicationHost.ArcApplication
         Dim pDoc As IMxDocument = DirectCast(pApp.Document, IMxDocument)
         Dim pMap As IMap = pDoc.FocusMap
 
@@ -226,16 +225,16 @@ Public Class GenerateWizard
             Me.txtResult.Text = String.Empty
         End If
 
-        EcEnableFinish()
+        EcEnableNext()
 
     End Sub
 
     ''' <summary>
     ''' Enables the Next button
     ''' </summary>
-    Private Sub EcEnableFinish()
+    Private Sub EcEnableNext()
 
-        ' Despite its name, this controls Next. Next is enabled only when a source file, a
+        ' Next is enabled only when a source file, a
         ' geometry type and an output are all set.
         If Me.txtSource.Text = String.Empty Then
             Me.MainWizard.CurrentPage.NextEnabled = False
@@ -323,7 +322,7 @@ Public Class GenerateWizard
             'what the label contains
             '
             If Me.FieldGrid(0, m_rownum).Value Is Nothing = False Then
-                Me.m_Pg = Me.FieldGrid(0, m_rownum).Value.ToString
+                Me.m_FieldName = Me.FieldGrid(0, m_rownum).Value.ToString
             End If
             '
             'if pattern then we save that
@@ -344,7 +343,7 @@ Public Class GenerateWizard
             Me.FieldsList.Visible = False
 
             ' A row without a name gets no pick list.
-            If Len(Trim(m_Pg)) = 0 Then
+            If Len(Trim(m_FieldName)) = 0 Then
                 Exit Sub
             End If
 
@@ -433,13 +432,13 @@ Public Class GenerateWizard
             Case Is = 0
                 e.Handled = ErrorReporter.InpOnly(pTextBox, e.KeyChar)
             Case Is = 2
-                If Len(Trim(m_Pg)) = 0 Then
+                If Len(Trim(m_FieldName)) = 0 Then
                     e.Handled = True
                     Exit Sub
                 End If
                 e.Handled = ErrorReporter.DecimalOnly(pTextBox, e.KeyChar)
             Case Is = 3
-                If Len(Trim(m_Pg)) = 0 Then
+                If Len(Trim(m_FieldName)) = 0 Then
                     e.Handled = True
                     Exit Sub
                 End If
@@ -475,7 +474,7 @@ Public Class GenerateWizard
             Me.PreviewButton.Enabled = False
         End If
 
-        EcEnableFinish()
+        EcEnableNext()
     End Sub
 
     Private Sub TypeCombo_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TypeCombo.SelectedIndexChanged
@@ -489,7 +488,7 @@ Public Class GenerateWizard
         '
         'Enable wizard past page 1
         '
-        EcEnableFinish()
+        EcEnableNext()
     End Sub
 
     Private Sub PreviewButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles PreviewButton.Click
@@ -546,7 +545,7 @@ Public Class GenerateWizard
     End Function
 
     Private Sub BrowseReferenceButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BrowseReferenceButton.Click
-        Dim pApp As IApplication = DirectCast(ApplicationHost.ArcApplication, IApplication)
+        Dim pApp As IApplication = ApplicationHost.ArcApplication
         Dim pDoc As IMxDocument = DirectCast(pApp.Document, IMxDocument)
         Dim pMap As IMap = pDoc.FocusMap
         Dim pTempSr As ISpatialReference = pMap.SpatialReference
@@ -569,7 +568,7 @@ Public Class GenerateWizard
             Else
                 m_pOutputSpRef = pTempSr
             End If
-            EcEnableFinish()
+            EcEnableNext()
         Catch ex As Exception
             MsgBox(StringTable.GetString(190065) & ex.Message)
         Finally
@@ -664,31 +663,26 @@ skip:
         ' Ties between totals fall to the later choice. For example, counts 5, 5, 0 return 87081,
         ' and 3, 1, 3 return 157098.
         If (pSemicolonCnt > pCommaCnt) Then
-            Dim pMapChoice As String
             If (pSemicolonCnt > pOtherCnt) Then
-                pMapChoice = StringTable.GetString(87070)
-                Return pMapChoice
+                Return StringTable.GetString(87070)
             Else
-                pMapChoice = StringTable.GetString(157098)
-                Return pMapChoice
+                Return StringTable.GetString(157098)
             End If
         Else
             If pCommaCnt > pOtherCnt Then
-                Dim pMapChoice As String = StringTable.GetString(87081)
-                Return pMapChoice
+                Return StringTable.GetString(87081)
             Else
-                Dim pMapChoice As String = StringTable.GetString(157098)
-                Return pMapChoice
+                Return StringTable.GetString(157098)
             End If
         End If
     End Function
 
     ''' <summary>
-    ''' Returns the first non-blank line trimmed and, through sFirstLine, the line after it: the
+    ''' Returns the first non-blank line trimmed and, through sSecondLine, the line after it: the
     ''' header and the sample row. Returns empty when the file is missing, holds only blank lines,
     ''' or an error occurs.
     ''' </summary>
-    Private Function GetFirstLineDC(ByVal FileName As String, ByRef sFirstLine As String) As String
+    Private Function GetFirstLineDC(ByVal FileName As String, ByRef sSecondLine As String) As String
         Dim pFileInfo As New System.IO.FileInfo(FileName)
         Try
             If (pFileInfo.Exists) Then
@@ -707,11 +701,11 @@ skip:
                     Return String.Empty
                 End If
 
-                sFirstLine = objReader.ReadLine()
+                sSecondLine = objReader.ReadLine()
                 objReader.Close()
 
                 strLine = ErrorReporter.EcTrimAll(strLine)
-                sFirstLine = ErrorReporter.EcTrimAll(sFirstLine)
+                sSecondLine = ErrorReporter.EcTrimAll(sSecondLine)
 
                 Return strLine
 
@@ -730,17 +724,17 @@ skip:
     ''' </summary>
     Private Sub AttachCheck_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles AttachCheck.Click
 
-        Dim sFirstLine As String = String.Empty
+        Dim sSecondLine As String = String.Empty
         Dim pSeparator As String = ErrorReporter.EcSeparator()
 
         If Me.AttachCheck.Checked Then
 
             Dim pSeparatorType As String = FileCtl(txtSource.Text)
 
-            Dim firstLine As String = GetFirstLineDC(txtSource.Text, sFirstLine)
+            Dim firstLine As String = GetFirstLineDC(txtSource.Text, sSecondLine)
 
             Dim pMapChoice As Dictionary(Of String, String) = BuildFieldMap(firstLine, _
-                                                                 sFirstLine, _
+                                                                 sSecondLine, _
                                                                  pSeparatorType)
 
             If (Not pMapChoice Is Nothing) Then
@@ -811,7 +805,7 @@ skip:
                                   ByVal secondLine As String, _
                                   ByVal result As String) As Dictionary(Of String, String)
 
-        Dim pNumberOfValues As Boolean
+        Dim pHasValues As Boolean
         Dim lineAttributes As Integer
         Dim n As Long
         Dim pMapChoice As New Dictionary(Of String, String)
@@ -830,9 +824,9 @@ skip:
             End If
 
             If (UBound(stringArray1) <> UBound(stringArray1_2)) Then
-                pNumberOfValues = False
+                pHasValues = False
             Else
-                pNumberOfValues = True
+                pHasValues = True
             End If
             For lineAttributes = 0 To UBound(stringArray1)
                 Dim substringArray1 As String = stringArray1(lineAttributes)
@@ -886,7 +880,7 @@ skip:
                         End While
                     End If
                 End If
-                If pNumberOfValues Then
+                If pHasValues Then
                     pMapChoice.Add(substringArray1Left, stringArray1_2(lineAttributes))
                 Else
                     pMapChoice.Add(substringArray1Left, StringTable.GetString(220175)) 'value not present
@@ -930,29 +924,29 @@ skip:
 
                 If Len(Trim(sTemp)) > 0 Then
                     Dim txt As String = Me.FieldGrid.Rows.Item(x).Cells(1).Value.ToString()
-                    Dim pLongitude As String
+                    Dim pLength As String
 
                     ' An empty or unset length or decimals cell becomes the 61621 string before
                     ' the numeric checks.
                     If Not (Me.FieldGrid.Rows.Item(x).Cells(2).Value Is Nothing) Then
                         If Len(Me.FieldGrid.Rows.Item(x).Cells(2).Value) = 0 Then
-                            pLongitude = StringTable.GetString(61621)
+                            pLength = StringTable.GetString(61621)
                         Else
-                            pLongitude = Me.FieldGrid.Rows.Item(x).Cells(2).Value.ToString()
+                            pLength = Me.FieldGrid.Rows.Item(x).Cells(2).Value.ToString()
                         End If
                     Else
-                        pLongitude = StringTable.GetString(61621)
+                        pLength = StringTable.GetString(61621)
                     End If
 
-                    Dim pDecession As String
+                    Dim pDecimals As String
                     If Not (Me.FieldGrid.Rows.Item(x).Cells(3).Value Is Nothing) Then
                         If Len(Me.FieldGrid.Rows.Item(x).Cells(3).Value) = 0 Then
-                            pDecession = StringTable.GetString(61621)
+                            pDecimals = StringTable.GetString(61621)
                         Else
-                            pDecession = Me.FieldGrid.Rows.Item(x).Cells(3).Value.ToString
+                            pDecimals = Me.FieldGrid.Rows.Item(x).Cells(3).Value.ToString
                         End If
                     Else
-                        pDecession = StringTable.GetString(61621)
+                        pDecimals = StringTable.GetString(61621)
                     End If
 
                     '
@@ -961,17 +955,17 @@ skip:
                     Select Case txt
                         Case StringTable.GetString(56073), StringTable.GetString(56099), StringTable.GetString(56119)
                             ' A length of zero or less is replaced by the 190138 default.
-                            If CInt(pLongitude) <= 0 Then
-                                pLongitude = StringTable.GetString(190138)
+                            If CInt(pLength) <= 0 Then
+                                pLength = StringTable.GetString(190138)
                             End If
                         Case StringTable.GetString(56086)
-                            If CInt(pLongitude) <= 0 Then
-                                pLongitude = StringTable.GetString(190138)
+                            If CInt(pLength) <= 0 Then
+                                pLength = StringTable.GetString(190138)
                             End If
                             ' Decimals must stay below the length. With length 5, decimals 5 are
                             ' reset and 4 are kept.
-                            If CInt(pDecession) > CInt(pLongitude) - 1 Then
-                                pDecession = StringTable.GetString(61621)
+                            If CInt(pDecimals) > CInt(pLength) - 1 Then
+                                pDecimals = StringTable.GetString(61621)
                             End If
 
                         ' An unrecognised type only shows a message; the row is still added with
@@ -983,7 +977,7 @@ skip:
                             Dim pErr As Boolean = False
                             Dim pRes As Boolean = MessageHelper.LogAction(pCaption, pTitle, pErr)
                     End Select
-                    Dim pValue As String = txt & StringTable.GetString(53933) & pLongitude & StringTable.GetString(53933) & pDecession
+                    Dim pValue As String = txt & StringTable.GetString(53933) & pLength & StringTable.GetString(53933) & pDecimals
 
                     ' A repeated name keeps the first entry and reports the duplicate.
                     If pMapChoice.ContainsKey(sTemp) = False Then
