@@ -154,7 +154,7 @@ Public Class GenerateWizard
             Dim pRes2 As Boolean = MessageHelper.LogAction(pMsg2, pForm, pBreak2)
 
             ' Nothing here selects the failure text for the result dialog.
-            Dim pFc As ESRI.ArcGIS.Geodatabase.IFeatureClass = FeatureClassBuilder2.FC_CreateAndReplaceCheckExists2(pLayerPath, pLayerName, pShpType, pClose, pHasAtt, pAttDic, pDS, m_pOutputSpRef)
+            Dim pFc As ESRI.ArcGIS.Geodatabase.IFeatureClass = FeatureClassBuilder.FC_CreateAndReplaceCheckExists(pLayerPath, pLayerName, pShpType, pClose, pHasAtt, pAttDic, pDS, m_pOutputSpRef)
             If Not (pFc Is Nothing) Then
                 LayerLookup.AddFeatureClassToMap(pFc, pMap)
                 x.lblText.Text = StringTable.GetString(122590)

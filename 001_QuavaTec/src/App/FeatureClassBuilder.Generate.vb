@@ -1,7 +1,7 @@
 Namespace App
 
 ''' <summary>Feature classes built from delimited coordinate files.</summary>
-Public Module FeatureClassBuilder2
+Partial Public Module FeatureClassBuilder
     ''' <summary>
     ''' Creates outFullName (a shapefile; an existing class of that name is replaced) from the text
     ''' file sourceFile and returns it; Nothing on failure or when the file holds no rows. Blank lines
@@ -17,7 +17,7 @@ Public Module FeatureClassBuilder2
     ''' column of the feature's first row; types 56119 short and 56099 long integer, 56086 double, any
     ''' other text. No spatialRef: the focus map's.
     ''' </summary>
-    Public Function FC_CreateAndReplaceCheckExists2(ByVal sourceFile As String, ByVal outFullName As String, ByVal shapeType As String, ByVal closeGeometries As Boolean, ByVal withAttributes As Boolean, ByVal attributes As Dictionary(Of String, String), ByVal separatorCode As String, ByVal spatialRef As ESRI.ArcGIS.Geometry.ISpatialReference) As ESRI.ArcGIS.Geodatabase.IFeatureClass
+    Public Function FC_CreateAndReplaceCheckExists(ByVal sourceFile As String, ByVal outFullName As String, ByVal shapeType As String, ByVal closeGeometries As Boolean, ByVal withAttributes As Boolean, ByVal attributes As Dictionary(Of String, String), ByVal separatorCode As String, ByVal spatialRef As ESRI.ArcGIS.Geometry.ISpatialReference) As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Try
             Dim pType As Integer = Array.FindIndex({8981, 8814, 16102, 85519, 85526, 85421, 85459, 85493, 85440, 85476, 85506}, Function(n) StringTable.GetString(n) = shapeType)
             If pType < 0 Then Return Nothing
