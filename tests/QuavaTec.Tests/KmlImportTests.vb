@@ -83,7 +83,7 @@ Public Class KmlImportTests
             For Each expected In {gdb, mdb, Folder}
                 w.cmdResultShape.PerformClick()
                 Assert.Equal(expected, w.txtResult.Text)
-                categories.Add(CType(Member(w, "m_pCycle"), ApplicationHost.ExportContext).wsCategory)
+                categories.Add(CType(Member(w, "m_pWorkspace"), ApplicationHost.ExportContext).wsCategory)
             Next
             w.cmdResultShape.PerformClick()
         End Sub, gdb, mdb, Folder, Nothing)

@@ -6,7 +6,7 @@ Partial Public Module ApplicationHost
     ''' ctx with the folder, its category (113138 for a .gdb folder, 113105 for an .mdb one, 113092 for a
     ''' folder of shapefiles) and wsValid True; cancel returns False and leaves wsValid False.
     ''' </summary>
-    Public Function GetGeoDBFeatureClass(ByVal caption As String, ByRef ctx As ExportContext, ByVal owner As Form) As Boolean
+    Public Function ChooseWorkspace(ByVal caption As String, ByRef ctx As ExportContext, ByVal owner As Form) As Boolean
         ctx.wsValid = False
         Using pDialog As New FolderBrowserDialog With {.Description = caption}
             If pDialog.ShowDialog(owner) <> DialogResult.OK Then Return False

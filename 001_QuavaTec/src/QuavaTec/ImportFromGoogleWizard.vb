@@ -19,10 +19,10 @@ Public Class ImportFromGoogleWizard
     Private Shared sformRefs As New List(Of System.WeakReference)
 
     ''' <summary>
-    ''' Passed to GetGeoDBFeatureClass when the output is chosen. Its wsName, wsCategory and wsValid
+    ''' Passed to ChooseWorkspace when the output is chosen. Its wsName, wsCategory and wsValid
     ''' drive the import target and the Finish button.
     ''' </summary>
-    Private m_pCycle As ApplicationHost.ExportContext
+    Private m_pWorkspace As ApplicationHost.ExportContext
     ''' <summary>
     ''' Namespace URI of the current file's root. Every XPath helper registers it under the same
     ''' prefix, so it must be set before searchNodes runs.
@@ -143,11 +143,11 @@ Public Class ImportFromGoogleWizard
             Dim winCap As String = Me.Text
             Dim sInputFile As String = txtIn.Text
             Dim catalog As String = String.Empty
-            If Me.m_pCycle.wsCategory = StringTable.GetString(113105) Then
+            If Me.m_pWorkspace.wsCategory = StringTable.GetString(113105) Then
                 catalog = StringTable.GetString(53743)
-            ElseIf Me.m_pCycle.wsCategory = StringTable.GetString(113138) Then
+            ElseIf Me.m_pWorkspace.wsCategory = StringTable.GetString(113138) Then
                 catalog = StringTable.GetString(53651)
-            ElseIf Me.m_pCycle.wsCategory = StringTable.GetString(113092) Then
+            ElseIf Me.m_pWorkspace.wsCategory = StringTable.GetString(113092) Then
                 catalog = StringTable.GetString(56307)
             Else
                 catalog = StringTable.GetString(56283)
@@ -160,8 +160,8 @@ Public Class ImportFromGoogleWizard
             '
             Call MessageHelper.LogAction(StringTable.GetString(139784), winCap, True)
             If Me.ImportFile(sInputFile,
-                               Me.m_pCycle.wsName,
-                               Me.m_pCycle.wsCategory,
+                               Me.m_pWorkspace.wsName,
+                               Me.m_pWorkspace.wsCategory,
                               bLoad,
                               pMap) Then
                 '
@@ -226,8 +226,8 @@ Public Class ImportFromGoogleWizard
             '
         End If
         Dim caption As String = StringTable.GetString(144514)
-        If ApplicationHost.GetGeoDBFeatureClass(caption, Me.m_pCycle, Me) Then
-            Me.txtResult.Text = Me.m_pCycle.wsName
+        If ApplicationHost.ChooseWorkspace(caption, Me.m_pWorkspace, Me) Then
+            Me.txtResult.Text = Me.m_pWorkspace.wsName
         Else
             Me.txtResult.Text = String.Empty
         End If
@@ -244,7 +244,7 @@ Public Class ImportFromGoogleWizard
             Me.WizardControl.CurrentPage.FinishEnabled = False
             Exit Sub
         End If
-        If Me.m_pCycle.wsValid = False Then
+        If Me.m_pWorkspace.wsValid = False Then
             Me.WizardControl.CurrentPage.FinishEnabled = False
             Exit Sub
         End If
