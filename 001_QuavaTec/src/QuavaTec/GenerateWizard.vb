@@ -234,8 +234,7 @@ Public Class GenerateWizard
     ''' </summary>
     Private Sub EcEnableNext()
 
-        ' Next is enabled only when a source file, a
-        ' geometry type and an output are all set.
+        ' Next is enabled only when a source file, a geometry type and an output are all set.
         If Me.txtSource.Text = String.Empty Then
             Me.MainWizard.CurrentPage.NextEnabled = False
             Exit Sub

@@ -530,7 +530,7 @@ Public Class LORBEVANExportToGoogleEarth
                             gpParameter = DirectCast(paramvalues.Element(10), IGPParameterEdit3)
                             gpParameter.Enabled = True
                             ' The 63510 choice is accepted only when the input layer was found to
-                            ' be a curve layer.
+                            ' be Z-aware.
                             If Not isZAware Then
                                 _gpMessages.ReplaceError(index, 2, StringTable.GetString(155871))
                             End If
