@@ -268,9 +268,9 @@ Public Class LORBEVANRedefineFields
                             ' ValidateOutputFilePaths sorts the output path into a kind. An empty result skips the
                             ' schema update, and an unknown kind raises an error on the output
                             ' parameter.
-                            Dim FieldNamePath As String = FieldHelper.ValidateOutputFilePaths(outputPath)
+                            Dim outputKind As String = FieldHelper.ValidateOutputFilePaths(outputPath)
 
-                            If FieldNamePath <> String.Empty Then
+                            If outputKind <> String.Empty Then
                                 Dim inputParam As IGPParameter = paramvalues.Element(0)
                                 Dim inputValue As IGPValue = gpUtils.UnpackGPValue(inputParam)
                                 Dim FCLayer As IDETable = gpUtils.DecodeDETable(inputValue)
@@ -287,10 +287,10 @@ Public Class LORBEVANRedefineFields
 
                                 Dim tmpAllFields As IFields = Nothing
 
-                                If FieldNamePath = StringTable.GetString(53541) Then
+                                If outputKind = StringTable.GetString(53541) Then
                                     tmpAllFields = FieldHelper.GetFeatureClassFields(outFieldsEdit, Nothing)
                                 Else
-                                    If FieldNamePath = StringTable.GetString(53651) Or FieldNamePath = StringTable.GetString(53743) Then
+                                    If outputKind = StringTable.GetString(53651) Or outputKind = StringTable.GetString(53743) Then
                                         Dim addtionalField As Boolean = True
                                         ' The error is raised only when IsFileGeodatabaseFeatureClass returns True and
                                         ' clears addtionalField.
@@ -361,7 +361,7 @@ Public Class LORBEVANRedefineFields
                                     outputPath = TextNormalizer.FromLayerObjectToStringPath(outputPath)
                                 End If
 
-                                Dim FieldNamePath As String = FieldHelper.ValidateOutputFilePaths(outputPath)
+                                Dim outputKind As String = FieldHelper.ValidateOutputFilePaths(outputPath)
 
                                 Dim FCLayer As IDETable = gpUtils.DecodeDETable(inputValue)
                                 If FCLayer Is Nothing Then Exit For
@@ -485,7 +485,7 @@ Public Class LORBEVANRedefineFields
                                                         messages.ReplaceError(i, 2, StringTable.GetString(153382) & outFieldName2)
                                                         Exit For
                                                     Else
-                                                        If FieldNamePath = StringTable.GetString(53541) Then
+                                                        If outputKind = StringTable.GetString(53541) Then
                                                             ' The name is trimmed before measuring. For this
                                                             ' output kind, a name of 12 characters such as
                                                             ' "STREET_NAME1" fails, and one of 10 passes.

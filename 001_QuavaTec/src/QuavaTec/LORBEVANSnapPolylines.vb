@@ -245,8 +245,8 @@ Public Class LORBEVANSnapPolylines
                         End If
                         ' An empty result skips output schema derivation entirely. The returned
                         ' text also chooses which field builder is used below.
-                        Dim outputDirectory As String = FieldHelper.ValidateOutputFilePaths(outputNames)
-                        If Not outputDirectory = String.Empty Then
+                        Dim outputKind As String = FieldHelper.ValidateOutputFilePaths(outputNames)
+                        If Not outputKind = String.Empty Then
                             Dim pInputParam As ESRI.ArcGIS.Geoprocessing.IGPParameter = paramvalues.Element(0)
                             Dim pInputValue As ESRI.ArcGIS.Geodatabase.IGPValue = m_GPUtilities.UnpackGPValue(pInputParam)
                             Dim pInputDETable As ESRI.ArcGIS.Geodatabase.IDETable = m_GPUtilities.DecodeDETable(pInputValue)
@@ -262,9 +262,9 @@ Public Class LORBEVANSnapPolylines
                             Dim pOutputDEFields As ESRI.ArcGIS.Geodatabase.IFieldsEdit = pInputClone.Clone
                             Dim pOutputFields As ESRI.ArcGIS.Geodatabase.IFields = Nothing
 
-                            If outputDirectory = StringTable.GetString(53541) Then
+                            If outputKind = StringTable.GetString(53541) Then
                                 pOutputFields = FieldHelper.GetFeatureClassFields(pOutputDEFields, Nothing)
-                            ElseIf outputDirectory = StringTable.GetString(53651) Or outputDirectory = StringTable.GetString(53743) Then
+                            ElseIf outputKind = StringTable.GetString(53651) Or outputKind = StringTable.GetString(53743) Then
                                 Dim bAddFields As Boolean = True
                                 If FieldHelper.IsFileGeodatabaseFeatureClass(outputNames, bAddFields) Then
                                     ' When the output format cannot take added fields, the error
