@@ -868,10 +868,10 @@ ExitFor:
             ' Split never returns an empty array. An empty coordinate text yields one empty tuple,
             ' which is skipped, so the result is an empty collection that callers treat as a
             ' failure.
-            Dim arrayointS() As String = Split(Trim(strPointsEe), StringTable.GetString(54618))
-            If arrayointS.Length > 0 Then
-                For k As Integer = 0 To arrayointS.Length - 1
-                    Dim arrayPoint As String = Trim(arrayointS(k))
+            Dim arrayPoints() As String = Split(Trim(strPointsEe), StringTable.GetString(54618))
+            If arrayPoints.Length > 0 Then
+                For k As Integer = 0 To arrayPoints.Length - 1
+                    Dim arrayPoint As String = Trim(arrayPoints(k))
                     If Len(Trim(arrayPoint)) > 0 Then
                         Dim arrayCoord() As String = Split(arrayPoint, StringTable.GetString(53933))
                         ' Tuples with fewer than two components are skipped. Z is read only when
@@ -988,7 +988,7 @@ ExitFor:
         ' Declare new object variables
         Dim pFeatureClass As IFeatureClass = Nothing
         Dim pFeatureWorkspace As IFeatureWorkspace = Nothing
-        Dim pSrs3 As ISpatialReference2
+        Dim pWGS84 As ISpatialReference2
         ' Declare local variables
         Dim wsSourcWS As String = String.Empty
         Dim wsDocWS As String = String.Empty
@@ -1001,9 +1001,9 @@ ExitFor:
             ' WGS 1984 geographic coordinates. A units value of 1000000 gives an XY resolution of
             ' 1/1000000 degree, about 0.11 m at the equator, from an origin of -180/-90. Z may
             ' range from -1000000 to 1000000.
-            pSrs3 = pSpatialreferenceSys.CreateGeographicCoordinateSystem(esriSRGeoCSType.esriSRGeoCS_WGS1984)
-            pSrs3.SetFalseOriginAndUnits(-180, -90, 1000000)
-            pSrs3.SetZDomain(-1000000, 1000000)
+            pWGS84 = pSpatialreferenceSys.CreateGeographicCoordinateSystem(esriSRGeoCSType.esriSRGeoCS_WGS1984)
+            pWGS84.SetFalseOriginAndUnits(-180, -90, 1000000)
+            pWGS84.SetZDomain(-1000000, 1000000)
             Dim pWorkspaceFactory As IWorkspaceFactory = Nothing
             'check the Workspace file GDB or SHP connection
             If wsCategory = StringTable.GetString(113105) Or wsCategory = StringTable.GetString(113138) Then
@@ -1070,7 +1070,7 @@ ExitFor:
                 ElseIf geomType = StringTable.GetString(53988) Then
                     .GeometryType = esriGeometryType.esriGeometryMultipoint
                 End If
-                .SpatialReference = pSrs3
+                .SpatialReference = pWGS84
                 .HasM = False
                 ' HasZ must stay True, because every geometry built in insertMeasureGoogleShape is
                 ' made Z-aware.
@@ -1167,33 +1167,33 @@ ExitFor:
     ''' </summary>
     Private Function copyNiceDict(ByRef originalDict As Dictionary(Of String, String), ByRef wsCategory As String) As Dictionary(Of String, String)
         Dim sFldvalue As String = String.Empty 'neuer Name
-        Dim ilisSt As New List(Of String)
+        Dim usedNames As New List(Of String)
         Dim nicedict As New Dictionary(Of String, String) 'Original Feldername, Wert + neuer Kurzname
         For Each var As String In originalDict.Keys
-            Dim reaAll As String = System.Text.RegularExpressions.Regex.Replace(var, StringTable.GetString(221675), StringTable.GetString(54621))
+            Dim cleanName As String = System.Text.RegularExpressions.Regex.Replace(var, StringTable.GetString(221675), StringTable.GetString(54621))
             ' In the shapefile category, cleaned names longer than 10 characters are cut to 10,
             ' the field name limit of the shapefile format. The reserved-name checks below apply
             ' only to names of 10 characters or fewer.
-            If Len(reaAll) > 10 Then
+            If Len(cleanName) > 10 Then
                 If wsCategory = StringTable.GetString(113092) Then
                     'cut the longName
-                    sFldvalue = Strings.Left(reaAll, 10)
+                    sFldvalue = Strings.Left(cleanName, 10)
                 Else
                     'Copy the longName
-                    sFldvalue = reaAll
+                    sFldvalue = cleanName
                 End If
             Else
-                If UCase(reaAll) = StringTable.GetString(153319) Then
+                If UCase(cleanName) = StringTable.GetString(153319) Then
                     'value reserve own Fieldname...
                     sFldvalue = StringTable.GetString(86764)
-                ElseIf UCase(reaAll) = StringTable.GetString(54016) Then
+                ElseIf UCase(cleanName) = StringTable.GetString(54016) Then
                     'value reserve own Fieldname...
                     sFldvalue = StringTable.GetString(86764)
-                ElseIf UCase(reaAll) = StringTable.GetString(153308) Then
+                ElseIf UCase(cleanName) = StringTable.GetString(153308) Then
                     sFldvalue = StringTable.GetString(220186)
                 Else
                     'Copy the longName
-                    sFldvalue = reaAll
+                    sFldvalue = cleanName
                 End If
             End If
 
@@ -1201,14 +1201,14 @@ ExitFor:
             ' "StationNameA" and "StationNameB" both cut to "StationNam", so the second becomes
             ' "StationN1". Suffixes 1 through 98 are tried, and after that the duplicate name
             ' stays; addFieldTextbox then skips it and both source names point at one column.
-            If ilisSt.Contains(sFldvalue) Then
+            If usedNames.Contains(sFldvalue) Then
                 Dim z As Integer = 1
-                Do While ilisSt.Contains(sFldvalue)
+                Do While usedNames.Contains(sFldvalue)
                     If wsCategory = StringTable.GetString(113092) Then
                         'cut the longName
-                        sFldvalue = Strings.Left(reaAll, 8) & z
+                        sFldvalue = Strings.Left(cleanName, 8) & z
                     Else
-                        sFldvalue = reaAll & z
+                        sFldvalue = cleanName & z
                     End If
                     z += 1
                     If z > 98 Then
@@ -1217,7 +1217,7 @@ ExitFor:
                 Loop
             End If
             '
-            ilisSt.Add(sFldvalue)
+            usedNames.Add(sFldvalue)
             nicedict.Add(var, originalDict(var) & StringTable.GetString(52233) & sFldvalue)
         Next var
         Return nicedict
@@ -1273,7 +1273,7 @@ ExitFor:
     ''' time. Any exception reports the error and skips the feature.
     ''' </summary>
     Private Sub insertMeasureGoogleShape(ByVal pNewShapeclass As IFeatureClass, ByVal geomType As String, ByVal subName As String, ByVal textstyle As String, ByVal _pGeoCol As IGeometryCollection, ByRef pAttributeFields As Dictionary(Of String, String), ByRef pSchemaFields As Dictionary(Of String, String))
-        Dim growset As IFeatureCursor = Nothing
+        Dim insertCursor As IFeatureCursor = Nothing
         Dim rowbuffer As IFeatureBuffer = Nothing
         Dim wsLayerSetField As IField = Nothing
         '
@@ -1282,15 +1282,14 @@ ExitFor:
             Dim iSubNameField As Integer = pNewShapeclass.FindField(StringTable.GetString(222722))
             Dim iTextStyleField As Integer = pNewShapeclass.FindField(StringTable.GetString(222737))
             '
-            growset = pNewShapeclass.Insert(True)
+            insertCursor = pNewShapeclass.Insert(True)
             rowbuffer = pNewShapeclass.CreateFeatureBuffer
             'Point Line oder Poly
             If geomType = StringTable.GetString(16102) Then
                 Dim _pPoint As IPoint = New ESRI.ArcGIS.Geometry.Point
                 ' Only the first geometry of the point collection is used. An empty point leaves
                 ' the feature without a shape.
-                Dim _gotPoint As IGeometry = _pGeoCol.Geometry(0)
-                _pPoint = _gotPoint
+                _pPoint = _pGeoCol.Geometry(0)
                 'is not empty?
                 If _pPoint.IsEmpty = False Then
                     Dim izaw As IZAware = _pPoint
@@ -1393,13 +1392,13 @@ ExitFor:
                     End If
                 Next simpleField
             End If
-            Dim rowid As Object = growset.InsertFeature(rowbuffer)
-            growset.Flush()
+            Dim rowid As Object = insertCursor.InsertFeature(rowbuffer)
+            insertCursor.Flush()
         Catch ex As Exception
             Dim winCaption As String = StringTable.GetString(52104) & Err.Description & ErrorReporter.GetErrorLocation()
             Call MessageHelper.LogAction(winCaption, StringTable.GetString(222831), False)
         Finally
-            ErrorReporter.ReleaseComObject(growset)
+            ErrorReporter.ReleaseComObject(insertCursor)
             ErrorReporter.ReleaseComObject(rowbuffer)
         End Try
     End Sub
