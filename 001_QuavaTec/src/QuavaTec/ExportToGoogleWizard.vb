@@ -206,8 +206,8 @@ Namespace QuavaTec
                 Dim nDecimals As Integer = CInt(Me.PrecisionTextBox.Text)
                 Dim stypeDefaultLabel As String = String.Empty
                 Dim bSuccess As Boolean
-                Dim mycB As New ResultDialog
-                mycB.Text = sDlgTitle
+                Dim pResultDialog As New ResultDialog
+                pResultDialog.Text = sDlgTitle
                 Dim sUserName As String = g_oMsg.getMessage("namesUserName")
                 Dim bRet As Boolean = MessageHelper.LogAction(sUserName, sDlgTitle, True)
 
@@ -215,23 +215,23 @@ Namespace QuavaTec
                 ' collection.
                 bSuccess = exportOutput(sdocName, sDocDesc, sOutputPath, spatialRel, nDecimals, Me.LayersTable, m_layerList)
                 If bSuccess Then
-                    mycB.lblText.Text = g_oMsg.getMessage("completeExp")
+                    pResultDialog.lblText.Text = g_oMsg.getMessage("completeExp")
                     sUserName = g_oMsg.getMessage("completeMessage")
                     bRet = MessageHelper.LogAction(sUserName, sDlgTitle, True)
                     sUserName = g_oMsg.getMessage("doneExp")
                     bRet = MessageHelper.LogAction(sUserName, "", False)
                 Else
-                    mycB.lblText.Text = g_oMsg.getMessage("incompExp")
+                    pResultDialog.lblText.Text = g_oMsg.getMessage("incompExp")
                     sUserName = g_oMsg.getMessage("incompMessage")
                     bRet = MessageHelper.LogAction(sUserName, sDlgTitle, True)
                     sUserName = g_oMsg.getMessage("doneExp")
                     Call MessageHelper.LogAction(sUserName, "", False)
                 End If
-                mycB.StartPosition = FormStartPosition.Manual
-                mycB.Left = Me.Left
-                mycB.Top = Me.Top
-                mycB.Owner = Me.Owner
-                mycB.ShowDialog()
+                pResultDialog.StartPosition = FormStartPosition.Manual
+                pResultDialog.Left = Me.Left
+                pResultDialog.Top = Me.Top
+                pResultDialog.Owner = Me.Owner
+                pResultDialog.ShowDialog()
                 Call Me.Close()
                 Call Me.Finalize()
                 Exit Sub

@@ -147,8 +147,8 @@ Public Class GenerateWizard
 
             Dim pLengthValidType As String = String.Empty
 
-            Dim x As New ResultDialog()
-            x.Text = pForm
+            Dim pResultDialog As New ResultDialog()
+            pResultDialog.Text = pForm
             Dim pMsg2 As String = StringTable.GetString(139784)
             Dim pBreak2 As Boolean = True
             Dim pRes2 As Boolean = MessageHelper.LogAction(pMsg2, pForm, pBreak2)
@@ -157,7 +157,7 @@ Public Class GenerateWizard
             Dim pFc As ESRI.ArcGIS.Geodatabase.IFeatureClass = FeatureClassBuilder.FC_CreateAndReplaceCheckExists(pLayerPath, pLayerName, pShpType, pClose, pHasAtt, pAttDic, pDS, m_pOutputSpRef)
             If Not (pFc Is Nothing) Then
                 LayerLookup.AddFeatureClassToMap(pFc, pMap)
-                x.lblText.Text = StringTable.GetString(122590)
+                pResultDialog.lblText.Text = StringTable.GetString(122590)
                 Dim pStr As String = StringTable.GetString(138790)
                 Dim pBreak1 As Boolean = True
                 Dim pRes1 As Boolean = MessageHelper.LogAction(pStr, pForm, pBreak1)
@@ -167,9 +167,9 @@ Public Class GenerateWizard
                 pRes1 = MessageHelper.LogAction(pStr, pCaption1, pBreak1)
             Else
                 If pLengthValidType = String.Empty Then
-                    x.lblText.Text = StringTable.GetString(180998)
+                    pResultDialog.lblText.Text = StringTable.GetString(180998)
                 Else
-                    x.lblText.Text = pLengthValidType
+                    pResultDialog.lblText.Text = pLengthValidType
                 End If
                 Dim pStr As String = StringTable.GetString(138684)
                 Dim pBreak1 As Boolean = True
@@ -181,11 +181,11 @@ Public Class GenerateWizard
             End If
             ' The result dialog opens at the wizard's top-left corner with the same owner, and the
             ' wizard closes only after it is dismissed.
-            x.StartPosition = FormStartPosition.Manual
-            x.Left = Me.Left
-            x.Top = Me.Top
-            x.Owner = Me.Owner
-            Dim breakres As DialogResult = x.ShowDialog()
+            pResultDialog.StartPosition = FormStartPosition.Manual
+            pResultDialog.Left = Me.Left
+            pResultDialog.Top = Me.Top
+            pResultDialog.Owner = Me.Owner
+            Dim breakres As DialogResult = pResultDialog.ShowDialog()
             Me.Close()
             Me.Finalize()
 

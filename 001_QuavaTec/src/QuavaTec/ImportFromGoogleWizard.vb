@@ -155,8 +155,8 @@ Public Class ImportFromGoogleWizard
             Dim bLoad As Boolean = LoadCheckBox.Checked
             Dim strResult As String = String.Empty
             '
-            Dim f1 As New ResultDialog
-            f1.Text = winCap
+            Dim pResultDialog As New ResultDialog
+            pResultDialog.Text = winCap
             '
             Call MessageHelper.LogAction(StringTable.GetString(139784), winCap, True)
             If Me.ImportFile(sInputFile,
@@ -165,22 +165,22 @@ Public Class ImportFromGoogleWizard
                               bLoad,
                               pMap) Then
                 '
-                f1.lblText.Text = StringTable.GetString(122590)
+                pResultDialog.lblText.Text = StringTable.GetString(122590)
                 Call MessageHelper.LogAction(StringTable.GetString(138790), winCap, True)
                 Call MessageHelper.LogAction(StringTable.GetString(138699), "", False)
             Else
-                f1.lblText.Text = StringTable.GetString(180998)
+                pResultDialog.lblText.Text = StringTable.GetString(180998)
                 Call MessageHelper.LogAction(StringTable.GetString(138684), winCap, True)
                 Call MessageHelper.LogAction(StringTable.GetString(138699), "", False)
             End If
             'show the dialog
-            f1.StartPosition = FormStartPosition.Manual
+            pResultDialog.StartPosition = FormStartPosition.Manual
             ' The result dialog opens at the wizard's position and shares its owner.
-            f1.Left = Me.Left
-            f1.Top = Me.Top
-            f1.Owner = Me.Owner
+            pResultDialog.Left = Me.Left
+            pResultDialog.Top = Me.Top
+            pResultDialog.Owner = Me.Owner
             '
-            Dim dr1 As System.Windows.Forms.DialogResult = f1.ShowDialog()
+            Dim dr1 As System.Windows.Forms.DialogResult = pResultDialog.ShowDialog()
             'the end
             Me.Close()
             Me.Finalize()
