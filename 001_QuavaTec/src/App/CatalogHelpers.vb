@@ -12,9 +12,9 @@ Module CatalogHelpers
 
             Dim pDEUtils As IDEUtilities = New DEUtilities
             Dim pDEBrowseOptions As IDEBrowseOptions = New DEBrowseOptions
-            Dim pGPDataTypeC As IGPDataType = New DEWorkspaceType
+            Dim pWorkspaceType As IGPDataType = New DEWorkspaceType
 
-            Dim pCurDE As IDataElement = pDEUtils.MakeDataElement(sPath, pDEBrowseOptions, pGPDataTypeC)
+            Dim pCurDE As IDataElement = pDEUtils.MakeDataElement(sPath, pDEBrowseOptions, pWorkspaceType)
             pDEUtils.RefreshCatalog(pCurDE)
         Catch
         End Try
